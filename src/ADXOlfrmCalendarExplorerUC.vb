@@ -45,7 +45,7 @@ Public Class ADXOlfrmCalendarExplorerUC
 
         Finally
             ' http://support.microsoft.com/kb/317109
-            If (myFolder IsNot Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(myFolder)
+            If (myFolder IsNot Nothing) Then Marshal.ReleaseComObject(myFolder)
         End Try
     End Sub
 End Class

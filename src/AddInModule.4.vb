@@ -176,33 +176,33 @@ Partial Public Class AddinModule
                 MyDebug.HandleError(ex, "MoveEmailToNewAction")
             Finally
                 If Not obj Is Nothing Then
-                    Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(obj) > 0)
+                    Do While (Marshal.ReleaseComObject(obj) > 0)
                     Loop
                 End If
                 If Not MItem Is Nothing Then
-                    Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(MItem) > 0)
+                    Do While (Marshal.ReleaseComObject(MItem) > 0)
                     Loop
                 End If
                 If Not Prop Is Nothing Then
-                    Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(Prop) > 0)
+                    Do While (Marshal.ReleaseComObject(Prop) > 0)
                     Loop
                 End If
                 If Not Props Is Nothing Then
-                    Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(Props) > 0)
+                    Do While (Marshal.ReleaseComObject(Props) > 0)
                     Loop
                 End If
                 If Not MFolder Is Nothing Then
-                    Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(MFolder) > 0)
+                    Do While (Marshal.ReleaseComObject(MFolder) > 0)
                     Loop
                 End If
                 If Not OutSelection Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(OutSelection)
+                    Marshal.ReleaseComObject(OutSelection)
                 End If
                 If Not OutExplorer Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(OutExplorer)
+                    Marshal.ReleaseComObject(OutExplorer)
                 End If
                 If Not FromOutlookApp Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(FromOutlookApp)
+                    Marshal.ReleaseComObject(FromOutlookApp)
                 End If
             End Try
         End If
@@ -347,23 +347,23 @@ Partial Public Class AddinModule
             MyDebug.HandleLogMsg("ERROR", "ScanForEmails", ex.Message & vbNewLine & ex.StackTrace)
         Finally
             If Not outFolderItems_ Is Nothing Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(outFolderItems_) > 0)
+                Do While (Marshal.ReleaseComObject(outFolderItems_) > 0)
                 Loop
             End If
             If Not outInboxentry Is Nothing Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(outInboxentry) > 0)
+                Do While (Marshal.ReleaseComObject(outInboxentry) > 0)
                 Loop
             End If
             If Not outFolderItems Is Nothing Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(outFolderItems) > 0)
+                Do While (Marshal.ReleaseComObject(outFolderItems) > 0)
                 Loop
             End If
             If Not HAiNameSpace Is Nothing Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(HAiNameSpace) > 0)
+                Do While (Marshal.ReleaseComObject(HAiNameSpace) > 0)
                 Loop
             End If
             If Not HAMItem Is Nothing Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(HAMItem) > 0)
+                Do While (Marshal.ReleaseComObject(HAMItem) > 0)
                 Loop
             End If
             ' Set in Finally, so init is marked complete even when the scan failed.

@@ -630,17 +630,17 @@ Partial Public Class AddinModule
             ' the wrapper. No other reference to the same object in this process may be used
             ' afterwards.
             If Not Events_olIitems Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(Events_olIitems) > 0
+                Do While Marshal.ReleaseComObject(Events_olIitems) > 0
                 Loop
             End If
 
             If Not olFolder Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(olFolder) > 0
+                Do While Marshal.ReleaseComObject(olFolder) > 0
                 Loop
             End If
 
             If Not olNaspace Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(olNaspace) > 0
+                Do While Marshal.ReleaseComObject(olNaspace) > 0
                 Loop
             End If
         End Try
@@ -734,22 +734,22 @@ Partial Public Class AddinModule
         Finally
             ' Do not forget to release used COM objects and set to Nothing
             If Not _olitems Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(_olitems) > 0
+                Do While Marshal.ReleaseComObject(_olitems) > 0
                 Loop
             End If
 
             If Not _UserProperties Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(_UserProperties) > 0
+                Do While Marshal.ReleaseComObject(_UserProperties) > 0
                 Loop
             End If
 
             If Not _olMail Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(_olMail) > 0
+                Do While Marshal.ReleaseComObject(_olMail) > 0
                 Loop
             End If
 
             If Not _Item Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(_Item) > 0
+                Do While Marshal.ReleaseComObject(_Item) > 0
                 Loop
             End If
         End Try

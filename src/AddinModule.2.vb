@@ -263,10 +263,10 @@ Partial Public Class AddinModule
             Catch
             Finally
                 If Not olInboxFolder Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(olInboxFolder)
+                    Marshal.ReleaseComObject(olInboxFolder)
                 End If
                 If Not objNameSpace Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(objNameSpace)
+                    Marshal.ReleaseComObject(objNameSpace)
                 End If
             End Try
         End If
@@ -507,19 +507,19 @@ Partial Public Class AddinModule
             If Not objNameSpace Is Nothing Then
                 ' ReleaseComObject is called until it returns 0, so the runtime wrapper is fully
                 ' released rather than decremented once.
-                While (System.Runtime.InteropServices.Marshal.ReleaseComObject(objNameSpace) > 0)
+                While (Marshal.ReleaseComObject(objNameSpace) > 0)
                 End While
             End If
             If Not myItem Is Nothing Then
-                While (System.Runtime.InteropServices.Marshal.ReleaseComObject(myItem) > 0)
+                While (Marshal.ReleaseComObject(myItem) > 0)
                 End While
             End If
             If Not _recipients Is Nothing Then
-                While (System.Runtime.InteropServices.Marshal.ReleaseComObject(_recipients) > 0)
+                While (Marshal.ReleaseComObject(_recipients) > 0)
                 End While
             End If
             If Not _reply Is Nothing Then
-                While (System.Runtime.InteropServices.Marshal.ReleaseComObject(_reply) > 0)
+                While (Marshal.ReleaseComObject(_reply) > 0)
                 End While
             End If
             ' The bar is driven to _total so it shows complete even when the loop stopped early.

@@ -212,26 +212,26 @@ Partial Class AddinModule
                 ' Each reference is released until its count reaches zero. Only the items held
                 ' last in Mi and o are released here.
                 If olItems IsNot Nothing Then
-                    Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItems) > 0
+                    Do While Marshal.ReleaseComObject(olItems) > 0
                     Loop
                 End If
                 If olallItems IsNot Nothing Then
-                    Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(olallItems) > 0
+                    Do While Marshal.ReleaseComObject(olallItems) > 0
                     Loop
                 End If
 
                 If olItemProps IsNot Nothing Then
-                    Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItemProps) > 0
+                    Do While Marshal.ReleaseComObject(olItemProps) > 0
                     Loop
                 End If
 
                 If Mi IsNot Nothing Then
-                    Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(Mi) > 0
+                    Do While Marshal.ReleaseComObject(Mi) > 0
                     Loop
                 End If
 
                 If o IsNot Nothing Then
-                    Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(o) > 0
+                    Do While Marshal.ReleaseComObject(o) > 0
                     Loop
                 End If
 

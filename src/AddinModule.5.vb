@@ -387,8 +387,8 @@ Partial Public Class AddinModule
                 Finally
 
                     ' The COM references are released whether or not the folder lookup succeeded.
-                    If Not olNameSpace Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(olNameSpace)
-                    If Not olMAPIFolder Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(olMAPIFolder)
+                    If Not olNameSpace Is Nothing Then Marshal.ReleaseComObject(olNameSpace)
+                    If Not olMAPIFolder Is Nothing Then Marshal.ReleaseComObject(olMAPIFolder)
 
                 End Try
 
@@ -541,8 +541,8 @@ Partial Public Class AddinModule
 
             Finally
 
-                If Not olread Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(olread)
-                If Not olNameSpace Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(olNameSpace)
+                If Not olread Is Nothing Then Marshal.ReleaseComObject(olread)
+                If Not olNameSpace Is Nothing Then Marshal.ReleaseComObject(olNameSpace)
 
             End Try
         End If

@@ -91,23 +91,23 @@ Partial Public Class AddinModule
             ' Runs on success and on failure, releasing only the COM objects that were actually
             ' obtained.
             If Not inspector Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(inspector)
+                Marshal.ReleaseComObject(inspector)
             End If
 
             If Not objNewMail Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(objNewMail)
+                Marshal.ReleaseComObject(objNewMail)
             End If
 
             If Not [property] Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject([property])
+                Marshal.ReleaseComObject([property])
             End If
 
             If Not properties Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(properties)
+                Marshal.ReleaseComObject(properties)
             End If
 
             If Not currentApplication Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(currentApplication)
+                Marshal.ReleaseComObject(currentApplication)
             End If
 
 
@@ -183,7 +183,7 @@ Partial Public Class AddinModule
             ' based on feedback from the ddl
         Finally
             If Not currentApplication Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(currentApplication)
+                Marshal.ReleaseComObject(currentApplication)
             End If
             HandleSecurityManager(False)
         End Try

@@ -255,13 +255,13 @@ Public Class EmailHandler
         Finally
             ds.Dispose()
             If Temp IsNot Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(Temp)
+                Marshal.ReleaseComObject(Temp)
             End If
             If UserProperties IsNot Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(UserProperties)
+                Marshal.ReleaseComObject(UserProperties)
             End If
             If myRecipients IsNot Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(myRecipients)
+                Marshal.ReleaseComObject(myRecipients)
             End If
         End Try
         Return PrepResult
@@ -347,14 +347,14 @@ Public Class EmailHandler
 
                     If myRecipients.Item(1).AddressEntry.Address = "HomeOfficeCommunications@brokerage.example" Then
                         StillProcessing = True
-                        If Item IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(Item)
+                        If Item IsNot Nothing Then Marshal.ReleaseComObject(Item)
                         Exit Try
                     End If
                 End If
             End If
         Catch ex As Exception
         Finally
-            If myRecipients IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(myRecipients)
+            If myRecipients IsNot Nothing Then Marshal.ReleaseComObject(myRecipients)
         End Try
         Return StillProcessing
     End Function
@@ -741,7 +741,7 @@ Public Class EmailHandler
                             Else
                                 'Automatic
                                 ds.Dispose()
-                                If Item IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(Item)
+                                If Item IsNot Nothing Then Marshal.ReleaseComObject(Item)
                                 Exit Sub
                             End If
                         End If
@@ -992,12 +992,12 @@ Public Class EmailHandler
         Finally
 
             ds.Dispose()
-            If myRecipients IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(myRecipients)
-            If myRecipients2 IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(myRecipients2)
-            If Item IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(Item)
-            If adrEntry IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(adrEntry)
-            If Temp IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(Temp)
-            If UserProperties IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(UserProperties)
+            If myRecipients IsNot Nothing Then Marshal.ReleaseComObject(myRecipients)
+            If myRecipients2 IsNot Nothing Then Marshal.ReleaseComObject(myRecipients2)
+            If Item IsNot Nothing Then Marshal.ReleaseComObject(Item)
+            If adrEntry IsNot Nothing Then Marshal.ReleaseComObject(adrEntry)
+            If Temp IsNot Nothing Then Marshal.ReleaseComObject(Temp)
+            If UserProperties IsNot Nothing Then Marshal.ReleaseComObject(UserProperties)
             If Not SkipSecurity Then HandleSecurityManager(False)
         End Try
     End Sub
@@ -1129,11 +1129,11 @@ Public Class EmailHandler
         Catch ex As Exception
             MyDebug.HandleLogMsg("ERROR", "SMTPAddress", "Address = " & EmailAdd & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
         Finally
-            If TempContact IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(TempContact)
-            If olItems IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(olItems)
-            If objNS IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(objNS)
-            If TempFolder IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(TempFolder)
-            If objTemp IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(objTemp)
+            If TempContact IsNot Nothing Then Marshal.ReleaseComObject(TempContact)
+            If olItems IsNot Nothing Then Marshal.ReleaseComObject(olItems)
+            If objNS IsNot Nothing Then Marshal.ReleaseComObject(objNS)
+            If TempFolder IsNot Nothing Then Marshal.ReleaseComObject(TempFolder)
+            If objTemp IsNot Nothing Then Marshal.ReleaseComObject(objTemp)
         End Try
         Return SMTPAdd
     End Function
@@ -1618,8 +1618,8 @@ Public Class EmailHandler
                             If TempMapi IsNot Nothing Then
                                 ' Releases until the count reaches zero, so the replay holds no
                                 ' reference to the item.
-                                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(TempMapi) > 0
-                                    System.Runtime.InteropServices.Marshal.ReleaseComObject(TempMapi)
+                                Do While Marshal.ReleaseComObject(TempMapi) > 0
+                                    Marshal.ReleaseComObject(TempMapi)
                                 Loop
                             End If
 

@@ -266,84 +266,84 @@ Public Class HandleContacts
             If Not myFolders Is Nothing Then
                 ' Releasing until the count reaches 0 drops every reference this runtime wrapper
                 ' holds. Any other variable still pointing at the same wrapper becomes unusable.
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (myFolders) > 0
                 Loop
             End If
 
             If Not subFolders Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (subFolders) > 0
                 Loop
             End If
 
             If Not fld Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (fld) > 0
                 Loop
             End If
 
             If Not items Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (items) > 0
                 Loop
             End If
 
             If Not itemsItem Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (itemsItem) > 0
                 Loop
             End If
 
             If Not aNameSpace Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (aNameSpace) > 0
                 Loop
             End If
 
             If Not m_fld2 Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (m_fld2) > 0
                 Loop
             End If
             If Not myFolder Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (myFolder) > 0
                 Loop
             End If
 
             If Not thisFolder Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (thisFolder) > 0
                 Loop
             End If
             If Not AL Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (AL) > 0
                 Loop
             End If
             If Not Ae Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (Ae) > 0
                 Loop
             End If
             If Not OLUser Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (OLUser) > 0
                 Loop
             End If
             If Not ALs Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (ALs) > 0
                 Loop
             End If
             If Not AEs Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (AEs) > 0
                 Loop
             End If
             If Not m_fld22 Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                Do While Marshal.ReleaseComObject _
                     (m_fld22) > 0
                 Loop
             End If
@@ -404,7 +404,7 @@ Public Class HandleContacts
             If Not subFolders Is Nothing Then
                 ' Each level releases its own Folders collection once, whether the loop finished
                 ' or failed.
-                Runtime.InteropServices.Marshal.ReleaseComObject _
+                Marshal.ReleaseComObject _
                     (subFolders)
             End If
 
@@ -482,13 +482,13 @@ Public Class HandleContacts
 
                         Finally
                             If Not Item Is Nothing Then
-                                Do While Runtime.InteropServices.Marshal.ReleaseComObject(Item) > 0
+                                Do While Marshal.ReleaseComObject(Item) > 0
                                 Loop
                             End If
                             ' Items is released on every pass and fetched again from MyFolder at
                             ' the top of the next one.
                             If Not Items Is Nothing Then
-                                Do While Runtime.InteropServices.Marshal.ReleaseComObject(Items) > 0
+                                Do While Marshal.ReleaseComObject(Items) > 0
                                 Loop
                             End If
                         End Try
@@ -514,16 +514,16 @@ Public Class HandleContacts
             MyDebug.HandleError(ex, "Update Outlook Contacts")
         Finally
             If Not Items Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject(Items) > 0
+                Do While Marshal.ReleaseComObject(Items) > 0
                 Loop
             End If
             If Not UP_Contacts Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject(UP_Contacts) > 0
+                Do While Marshal.ReleaseComObject(UP_Contacts) > 0
                 Loop
             End If
 
             If Not UPs_Contacts Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject(UPs_Contacts) > 0
+                Do While Marshal.ReleaseComObject(UPs_Contacts) > 0
                 Loop
             End If
 
@@ -635,7 +635,7 @@ Public Class HandleContacts
         Finally
             If Not Item Is Nothing Then
                 ' Item is released once here, and the caller may release it again.
-                Runtime.InteropServices.Marshal.ReleaseComObject(Item)
+                Marshal.ReleaseComObject(Item)
             End If
 
         End Try
@@ -781,13 +781,13 @@ Public Class HandleContacts
     Public Function HandleContactJX(ByVal Item As Outlook._ContactItem, ByVal IsFromQue As Boolean)
         'Handles writing data from Contacts to the Temp table and then pulls the ClientID field back to write to the Outlook Item UserProperty ID
         If s_ConnectionString = "" Then
-            Runtime.InteropServices.Marshal.ReleaseComObject _
+            Marshal.ReleaseComObject _
                 (Item)
             Return False
         End If
         Try
             If Not Item.FullName Is Nothing AndAlso Item.FullName.ToUpper.StartsWith("_JXTEMP") Then
-                Runtime.InteropServices.Marshal.ReleaseComObject _
+                Marshal.ReleaseComObject _
                 (Item)
                 Return False
             End If
@@ -798,7 +798,7 @@ Public Class HandleContacts
         ' Contacts marked Private are never sent. Only their full name is logged.
         If Item.Sensitivity = Outlook.OlSensitivity.olPrivate Then
             MyDebug.HandleLogMsg("Sensitivity", "HandleContactJX", Item.FullName)
-            Runtime.InteropServices.Marshal.ReleaseComObject _
+            Marshal.ReleaseComObject _
                 (Item)
             Return False
         End If
@@ -810,7 +810,7 @@ Public Class HandleContacts
         Try
             SQLConn.Open()
         Catch ex As Exception
-            Runtime.InteropServices.Marshal.ReleaseComObject _
+            Marshal.ReleaseComObject _
                 (Item)
             Return False
         End Try
@@ -957,15 +957,15 @@ Public Class HandleContacts
                 SQLCmd.Dispose()
             End If
             If Not Item Is Nothing Then
-                Do While System.Runtime.InteropServices.Marshal.ReleaseComObject(Item) > 0
+                Do While Marshal.ReleaseComObject(Item) > 0
                 Loop
             End If
             If Not UP_Contacts Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject(UP_Contacts) > 0
+                Do While Marshal.ReleaseComObject(UP_Contacts) > 0
                 Loop
             End If
             If Not UPs_Contacts Is Nothing Then
-                Do While Runtime.InteropServices.Marshal.ReleaseComObject(UPs_Contacts) > 0
+                Do While Marshal.ReleaseComObject(UPs_Contacts) > 0
                 Loop
             End If
 
@@ -1000,7 +1000,7 @@ Public Class HandleContacts
                 MyFolder.Items.Remove(I)
             Next
         End If
-        Runtime.InteropServices.Marshal.ReleaseComObject(MyFolder)
+        Marshal.ReleaseComObject(MyFolder)
     End Sub
 
     Public Sub ClearFolderByRestricted(ByRef MyFolder As Outlook.MAPIFolder, ByVal Restricted As String)
@@ -1016,15 +1016,15 @@ Public Class HandleContacts
         Catch ex As Exception
         Finally
             If Not Item Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(Item)
+                Marshal.ReleaseComObject(Item)
             End If
 
             If Not MyFolder Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(MyFolder)
+                Marshal.ReleaseComObject(MyFolder)
             End If
 
             If Not Items Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(Items)
+                Marshal.ReleaseComObject(Items)
             End If
 
         End Try
@@ -1278,27 +1278,27 @@ Public Class HandleContacts
             secure.Dispose()
 
             If Not TheApp Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(TheApp)
+                Marshal.ReleaseComObject(TheApp)
             End If
 
             If Not TheItem Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(TheItem)
+                Marshal.ReleaseComObject(TheItem)
             End If
 
             If Not TheFolder Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(TheFolder)
+                Marshal.ReleaseComObject(TheFolder)
             End If
 
             If Not TheOnamespace Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(TheOnamespace)
+                Marshal.ReleaseComObject(TheOnamespace)
             End If
 
             If Not Items Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(Items)
+                Marshal.ReleaseComObject(Items)
             End If
 
             If Not Item Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(Item)
+                Marshal.ReleaseComObject(Item)
             End If
 
         End Try
@@ -1442,46 +1442,46 @@ Public Class HandleContacts
                     Kill(FileName)
                 End If
                 If Not Items Is Nothing Then
-                    Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                    Do While Marshal.ReleaseComObject _
                         (Items) > 0
-                        Runtime.InteropServices.Marshal.ReleaseComObject _
+                        Marshal.ReleaseComObject _
                         (Items)
                     Loop
                 End If
 
                 If Not ItemsItem Is Nothing Then
-                    Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                    Do While Marshal.ReleaseComObject _
                         (ItemsItem) > 0
-                        Runtime.InteropServices.Marshal.ReleaseComObject _
+                        Marshal.ReleaseComObject _
                         (ItemsItem)
                     Loop
                 End If
 
                 If Not Item Is Nothing Then
-                    Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                    Do While Marshal.ReleaseComObject _
                         (Item) > 0
-                        Runtime.InteropServices.Marshal.ReleaseComObject _
+                        Marshal.ReleaseComObject _
                         (Item)
                     Loop
                 End If
 
                 If Not fld Is Nothing Then
-                    Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                    Do While Marshal.ReleaseComObject _
                         (fld) > 0
-                        Runtime.InteropServices.Marshal.ReleaseComObject _
+                        Marshal.ReleaseComObject _
                         (fld)
                     Loop
                 End If
 
                 If Not UPs_Contacts Is Nothing Then
-                    Do While Runtime.InteropServices.Marshal.ReleaseComObject _
+                    Do While Marshal.ReleaseComObject _
                         (UPs_Contacts) > 0
-                        Runtime.InteropServices.Marshal.ReleaseComObject _
+                        Marshal.ReleaseComObject _
                         (UPs_Contacts)
                     Loop
                 End If
 
-                Runtime.InteropServices.Marshal.ReleaseComObject _
+                Marshal.ReleaseComObject _
                     (aNameSpace)
             End Try
         End If

@@ -274,13 +274,13 @@ Partial Public Class JXMail
             MyDebug.HandleLogMsg("ERROR", "InsertHTML", ex.Message + vbNewLine + ex.StackTrace)
         Finally
             If Not ThisWord Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(ThisWord)
+                Marshal.ReleaseComObject(ThisWord)
             End If
             If Not WordApp Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(WordApp)
+                Marshal.ReleaseComObject(WordApp)
             End If
             If Not selection Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(selection)
+                Marshal.ReleaseComObject(selection)
             End If
             HandleSecurityManager(False)
         End Try
@@ -355,14 +355,14 @@ Partial Public Class JXMail
             MyDebug.HandleError(ex, "HasJxDictionary")
         Finally
             If Not MyDictionary Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(MyDictionary)
+                Marshal.ReleaseComObject(MyDictionary)
             End If
 
             If Not ThisWord Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(ThisWord)
+                Marshal.ReleaseComObject(ThisWord)
             End If
             If Not WordApp Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(WordApp)
+                Marshal.ReleaseComObject(WordApp)
             End If
         End Try
     End Sub
@@ -461,7 +461,7 @@ Partial Public Class JXMail
                 Next
 
                 If Not oRecips Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecips)
+                    Marshal.ReleaseComObject(oRecips)
                 End If
                 If strFirstEmail = "" Then
 
@@ -567,24 +567,24 @@ Partial Public Class JXMail
                 ' ReleaseComObject is repeated until the count reaches zero, so no reference held
                 ' by this wrapper survives the call.
                 Do
-                Loop Until System.Runtime.InteropServices.Marshal.ReleaseComObject(oMailItem) <= 0
+                Loop Until Marshal.ReleaseComObject(oMailItem) <= 0
             End If
             If Not oInspector Is Nothing Then
                 Do
-                Loop Until System.Runtime.InteropServices.Marshal.ReleaseComObject(oInspector) <= 0
+                Loop Until Marshal.ReleaseComObject(oInspector) <= 0
             End If
             If Not UserPropertyItem Is Nothing Then
                 Do
-                Loop Until System.Runtime.InteropServices.Marshal.ReleaseComObject(UserPropertyItem) <= 0
+                Loop Until Marshal.ReleaseComObject(UserPropertyItem) <= 0
             End If
             If Not UserPropertyCol Is Nothing Then
                 Do
-                Loop Until System.Runtime.InteropServices.Marshal.ReleaseComObject(UserPropertyCol) <= 0
+                Loop Until Marshal.ReleaseComObject(UserPropertyCol) <= 0
             End If
 
             If Not oRecipients Is Nothing Then
                 Do
-                Loop Until System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecipients) <= 0
+                Loop Until Marshal.ReleaseComObject(oRecipients) <= 0
             End If
 
             HandleSecurityManager(False)

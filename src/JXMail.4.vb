@@ -127,11 +127,11 @@ Partial Public Class JXMail
             MyDebug.HandleLogMsg("ERROR", "DeleteDraft", ex.Message & vbNewLine & ex.StackTrace)
         Finally
             If oMail Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oMail)
+                Marshal.ReleaseComObject(oMail)
             End If
 
             If ns Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(ns)
+                Marshal.ReleaseComObject(ns)
             End If
 
             ' The entry ID is cleared even when deletion fails, so the same draft is never
@@ -168,7 +168,7 @@ Partial Public Class JXMail
             MyDebug.HandleLogMsg("ERROR", "Form Activated", ex.Message & vbNewLine & ex.StackTrace)
             MyDebug.HandleError(ex, "Form Activated")
         Finally
-            If Not ThisInspector Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(ThisInspector)
+            If Not ThisInspector Is Nothing Then Marshal.ReleaseComObject(ThisInspector)
             HandleSecurityManager(False)
         End Try
     End Sub
@@ -267,7 +267,7 @@ Partial Public Class JXMail
             MsgBox(ex.Message)
             Return False
         Finally
-            If Not myInspector Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(myInspector)
+            If Not myInspector Is Nothing Then Marshal.ReleaseComObject(myInspector)
             HandleSecurityManager(False)
         End Try
     End Function
@@ -317,10 +317,10 @@ Partial Public Class JXMail
             MsgBox(ex.Message)
             MyDebug.HandleLogMsg("ERROR", "JXMail_ADXAfterFormShow", ex.Message & vbNewLine & ex.StackTrace)
         Finally
-            If AcctSend Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(AcctSend)
-            If UserAccount Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(UserAccount)
-            If UserAccountCol Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(UserAccountCol)
-            If SessionCol Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(SessionCol)
+            If AcctSend Is Nothing = False Then Marshal.ReleaseComObject(AcctSend)
+            If UserAccount Is Nothing = False Then Marshal.ReleaseComObject(UserAccount)
+            If UserAccountCol Is Nothing = False Then Marshal.ReleaseComObject(UserAccountCol)
+            If SessionCol Is Nothing = False Then Marshal.ReleaseComObject(SessionCol)
             HandleSecurityManager(False)
         End Try
     End Sub

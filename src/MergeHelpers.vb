@@ -148,7 +148,7 @@ Public Class MergeHelpers
 
             Return True
         Finally
-            If Recipients IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(Recipients)
+            If Recipients IsNot Nothing Then Marshal.ReleaseComObject(Recipients)
         End Try
 
     End Function
@@ -305,42 +305,42 @@ Public Class MergeHelpers
             If objNS IsNot Nothing Then
                 ' Each wrapper is released until its count reaches 0. None of these variables may
                 ' be used after this block.
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(objNS) > 0
+                While Marshal.ReleaseComObject(objNS) > 0
                     ' Do nothing 
                 End While
             End If
             If olMail IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(olMail) > 0
+                While Marshal.ReleaseComObject(olMail) > 0
                     ' Do nothing 
                 End While
             End If
             If objFolder IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolder) > 0
+                While Marshal.ReleaseComObject(objFolder) > 0
                     ' Do nothing 
                 End While
             End If
             If TempMailItem IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(TempMailItem) > 0
+                While Marshal.ReleaseComObject(TempMailItem) > 0
                     ' Do nothing 
                 End While
             End If
             If objInspector IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(objInspector) > 0
+                While Marshal.ReleaseComObject(objInspector) > 0
                     ' Do nothing 
                 End While
             End If
             If iprop IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(iprop) > 0
+                While Marshal.ReleaseComObject(iprop) > 0
                     ' Do nothing 
                 End While
             End If
             If prop IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(prop) > 0
+                While Marshal.ReleaseComObject(prop) > 0
                     ' Do nothing 
                 End While
             End If
             If Recipients IsNot Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(Recipients) > 0
+                While Marshal.ReleaseComObject(Recipients) > 0
                     ' Do nothing 
                 End While
             End If

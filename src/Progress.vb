@@ -297,8 +297,8 @@ Public Class Progress
             Catch ex As Exception
                 MsgBox("RunImport ERROR" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
             Finally
-                If Not olContItem Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(olContItem)
-                If Not olItms Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(olItms)
+                If Not olContItem Is Nothing Then Marshal.ReleaseComObject(olContItem)
+                If Not olItms Is Nothing Then Marshal.ReleaseComObject(olItms)
             End Try
             ' The timestamp column depends on the provider: TS for the CRM provider, TableTS for
             ' the local sync table. TimeStamp is Shared, so it only ever rises across runs in the
@@ -331,19 +331,19 @@ Public Class Progress
         ' object. Any later use of the same wrapper would throw.
         If Not olItems Is Nothing Then
             Do
-            Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItems) > 0
+            Loop While Marshal.ReleaseComObject(olItems) > 0
         End If
         If Not olUserProperty Is Nothing Then
             Do
-            Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olUserProperty) > 0
+            Loop While Marshal.ReleaseComObject(olUserProperty) > 0
         End If
         If Not olAllProps Is Nothing Then
             Do
-            Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olAllProps) > 0
+            Loop While Marshal.ReleaseComObject(olAllProps) > 0
         End If
         If Not olItemsx Is Nothing Then
             Do
-            Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItemsx) > 0
+            Loop While Marshal.ReleaseComObject(olItemsx) > 0
         End If
         conn.Close()
         ' Setting Cancel makes RunWorkerCompleted take the cancelled branch.
@@ -502,19 +502,19 @@ Public Class Progress
         Finally
             If Not olItem Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItem) > 0
+                Loop While Marshal.ReleaseComObject(olItem) > 0
             End If
             If Not olContact Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olContact) > 0
+                Loop While Marshal.ReleaseComObject(olContact) > 0
             End If
             If Not olItemsx Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItemsx) > 0
+                Loop While Marshal.ReleaseComObject(olItemsx) > 0
             End If
             If Not olAllProps Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olAllProps) > 0
+                Loop While Marshal.ReleaseComObject(olAllProps) > 0
             End If
         End Try
         e.Cancel = Abortme
@@ -724,7 +724,7 @@ Public Class Progress
             ' before use.
             If Not ps_olMAPIFolder Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(ps_olMAPIFolder) > 0
+                Loop While Marshal.ReleaseComObject(ps_olMAPIFolder) > 0
             End If
             SetImRunning = False
             HandleSecurityManager(False)
@@ -797,31 +797,31 @@ Public Class Progress
         Finally
             If Not olItems Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItems) > 0
+                Loop While Marshal.ReleaseComObject(olItems) > 0
             End If
             If Not olItem Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItem) > 0
+                Loop While Marshal.ReleaseComObject(olItem) > 0
             End If
             If Not olAllProps Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olAllProps) > 0
+                Loop While Marshal.ReleaseComObject(olAllProps) > 0
             End If
             If Not olUserProperty Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olUserProperty) > 0
+                Loop While Marshal.ReleaseComObject(olUserProperty) > 0
             End If
             If Not olMAPI Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olMAPI) > 0
+                Loop While Marshal.ReleaseComObject(olMAPI) > 0
             End If
             If Not olNameSpace Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olNameSpace) > 0
+                Loop While Marshal.ReleaseComObject(olNameSpace) > 0
             End If
             If Not olItem1 Is Nothing Then
                 Do
-                Loop While System.Runtime.InteropServices.Marshal.ReleaseComObject(olItem1) > 0
+                Loop While Marshal.ReleaseComObject(olItem1) > 0
             End If
         End Try
         Return rtn

@@ -14,7 +14,7 @@ Public Class clsPropAccessor
         ' InvokeMember.
         Dim PA As Object = GetType(Outlook.AddressEntry).InvokeMember("PropertyAccessor", System.Reflection.BindingFlags.GetProperty, Nothing, Item, Nothing)
         Dim SMTPAddress As String = GetMapiProperty(PA, MAPIPA.PR_SMTP_ADDRESS).ToString
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(PA)
+        Marshal.ReleaseComObject(PA)
         Return SMTPAddress
     End Function
     Public Function IsSentItem(ByVal Item As Microsoft.Office.Interop.Outlook.MailItem) As Boolean
@@ -25,7 +25,7 @@ Public Class clsPropAccessor
         If GetMapiProperty(PA, MAPIPA.PR_SENTMAIL_ENTRYID) IsNot Nothing Then
             ReturnValue = True
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(PA)
+        Marshal.ReleaseComObject(PA)
         Return ReturnValue
     End Function
     Public Function HandleEmail_ReadReceipt(ByVal item As Microsoft.Office.Interop.Outlook._MailItem, ByVal value As Boolean)
@@ -52,9 +52,9 @@ Public Class clsPropAccessor
                 MyDictonary.Add(i, strAttachmentFileName)
             End If
         Next
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(Attachments)
+        Marshal.ReleaseComObject(Attachments)
         If Attachment IsNot Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Attachment)
+            Marshal.ReleaseComObject(Attachment)
         End If
         Return MyDictonary
     End Function
@@ -67,7 +67,7 @@ Public Class clsPropAccessor
         If String.IsNullOrEmpty(strFileName) Then
             strFileName = Convert.ToString(GetMapiProperty(PA, MAPIPA.PR_ATTACH_LONGFILENAME))
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(PA)
+        Marshal.ReleaseComObject(PA)
         Return strFileName
     End Function
     ''' <summary>
@@ -104,7 +104,7 @@ Public Class clsPropAccessor
             ReturnValue = True
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(PA)
+        Marshal.ReleaseComObject(PA)
         Return ReturnValue
     End Function
 
@@ -126,7 +126,7 @@ Public Class clsPropAccessor
             ' GetAppointmentExtendedProperty must build the same name to read back what is written
             ' here.
             Dim ret As Object = PA.GetType.InvokeMember("SetProperty", System.Reflection.BindingFlags.InvokeMethod, Nothing, PA, New Object() {"http://schemas.microsoft.com/mapi/string/{" + jxExtended + "}/" + PropName, PropValue})
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(PA)
+            Marshal.ReleaseComObject(PA)
 
             Dim TestPropValue As Long = GetAppointmentExtendedProperty(Item, PropName)
 
@@ -144,7 +144,7 @@ Public Class clsPropAccessor
         Try
             Dim PA As Object = GetType(Outlook.AppointmentItem).InvokeMember("PropertyAccessor", System.Reflection.BindingFlags.GetProperty, Nothing, Item, Nothing)
             PropValue = PA.GetType.InvokeMember("GetProperty", System.Reflection.BindingFlags.InvokeMethod, Nothing, PA, New Object() {"http://schemas.microsoft.com/mapi/string/{" + jxExtended + "}/" + PropName})
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(PA)
+            Marshal.ReleaseComObject(PA)
         Catch ex As System.Exception
 
         End Try

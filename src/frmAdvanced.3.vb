@@ -190,31 +190,31 @@ Partial Public Class frmAdvanced
             ' Each ReleaseComObject loop drops every runtime reference to the object, so Outlook
             ' can free it. None of these variables may be used after this point.
             If Not oResults Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oResults) > 0
+                While Marshal.ReleaseComObject(oResults) > 0
                 End While
             End If
             If Not oProperty Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oProperty) > 0
+                While Marshal.ReleaseComObject(oProperty) > 0
                 End While
             End If
             If Not oProperties Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oProperties) > 0
+                While Marshal.ReleaseComObject(oProperties) > 0
                 End While
             End If
             If Not oFolder Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolder) > 0
+                While Marshal.ReleaseComObject(oFolder) > 0
                 End While
             End If
             If Not oResults1 Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oResults1) > 0
+                While Marshal.ReleaseComObject(oResults1) > 0
                 End While
             End If
             If Not oNS Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oNS) > 0
+                While Marshal.ReleaseComObject(oNS) > 0
                 End While
             End If
             If Not oMail Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oMail) > 0
+                While Marshal.ReleaseComObject(oMail) > 0
                 End While
             End If
             ' Finally runs on every exit from the Try, including the early Exit Sub when no emails
@@ -279,11 +279,11 @@ Partial Public Class frmAdvanced
             MsgBox(ex.Message & vbCrLf & ex.StackTrace)
         Finally
             If Not oMail Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oMail) > 0
+                While Marshal.ReleaseComObject(oMail) > 0
                 End While
             End If
             If Not oNs Is Nothing Then
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(oNs) > 0
+                While Marshal.ReleaseComObject(oNs) > 0
                 End While
             End If
         End Try
@@ -430,19 +430,19 @@ Partial Public Class frmAdvanced
             MsgBox(ex.Message)
         Finally
             If Not oGAB Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oGAB)
+                Marshal.ReleaseComObject(oGAB)
             End If
             If Not oAE Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oAE)
+                Marshal.ReleaseComObject(oAE)
             End If
             If Not oNS Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oNS)
+                Marshal.ReleaseComObject(oNS)
             End If
             If Not oCalendarFolder Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oCalendarFolder)
+                Marshal.ReleaseComObject(oCalendarFolder)
             End If
             If Not oRecipient Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecipient)
+                Marshal.ReleaseComObject(oRecipient)
             End If
         End Try
 
@@ -477,16 +477,16 @@ Partial Public Class frmAdvanced
             MsgBox(ex.Message)
         Finally
             If Not oNs Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oNs)
+                Marshal.ReleaseComObject(oNs)
             End If
             If Not oFolder Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolder)
+                Marshal.ReleaseComObject(oFolder)
             End If
             If Not oRecipient Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecipient)
+                Marshal.ReleaseComObject(oRecipient)
             End If
             If Not oAppoinment Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oAppoinment)
+                Marshal.ReleaseComObject(oAppoinment)
             End If
         End Try
     End Sub

@@ -240,11 +240,11 @@ Public Class frmMoveEmails
         Finally
             HandleSecurityManager(False)
             If Not (myNamespace Is Nothing) Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(myNamespace) > 0)
+                Do While (Marshal.ReleaseComObject(myNamespace) > 0)
                 Loop
             End If
             If Not (MailItem Is Nothing) Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(MailItem) > 0)
+                Do While (Marshal.ReleaseComObject(MailItem) > 0)
                 Loop
             End If
         End Try
@@ -548,19 +548,19 @@ Public Class frmMoveEmails
         Catch ex As Exception
         Finally
             If Not (MailItem Is Nothing) Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(MailItem) > 0)
+                Do While (Marshal.ReleaseComObject(MailItem) > 0)
                 Loop
             End If
             If Not (objProp Is Nothing) Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(objProp) > 0)
+                Do While (Marshal.ReleaseComObject(objProp) > 0)
                 Loop
             End If
             If Not (itemp Is Nothing) Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(itemp) > 0)
+                Do While (Marshal.ReleaseComObject(itemp) > 0)
                 Loop
             End If
             If Not (myFolder Is Nothing) Then
-                Do While (System.Runtime.InteropServices.Marshal.ReleaseComObject(myFolder) > 0)
+                Do While (Marshal.ReleaseComObject(myFolder) > 0)
                 Loop
             End If
 

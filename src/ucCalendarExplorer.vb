@@ -186,27 +186,27 @@ Public Class ucCalendarExplorer
         Catch ex As Exception
         Finally
             If olItems IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olItems)
+                Marshal.ReleaseComObject(olItems)
             End If
             If olItemsObj IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olItemsObj)
+                Marshal.ReleaseComObject(olItemsObj)
             End If
             If olCustomProps IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olCustomProps)
+                Marshal.ReleaseComObject(olCustomProps)
             End If
             If olApptthisCall IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olApptthisCall)
+                Marshal.ReleaseComObject(olApptthisCall)
             End If
             If olAppts IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olAppts)
+                Marshal.ReleaseComObject(olAppts)
             End If
             If olMAPIFolder IsNot Nothing Then
                 ' LoadGrid releases the folder it was given, so a caller must not use that folder
                 ' afterwards.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olMAPIFolder)
+                Marshal.ReleaseComObject(olMAPIFolder)
             End If
             If olExplorer IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olExplorer)
+                Marshal.ReleaseComObject(olExplorer)
             End If
         End Try
     End Sub
@@ -291,28 +291,28 @@ Public Class ucCalendarExplorer
         Catch ex As Exception
         Finally
             If olItems IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olItems)
+                Marshal.ReleaseComObject(olItems)
             End If
             If olItemsObj IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olItemsObj)
+                Marshal.ReleaseComObject(olItemsObj)
             End If
             If olCustomProps IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olCustomProps)
+                Marshal.ReleaseComObject(olCustomProps)
             End If
             If olApptthisCall IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olApptthisCall)
+                Marshal.ReleaseComObject(olApptthisCall)
             End If
             If olAppts IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olAppts)
+                Marshal.ReleaseComObject(olAppts)
             End If
             If olFolder IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olFolder)
+                Marshal.ReleaseComObject(olFolder)
             End If
             If olExplorer IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olExplorer)
+                Marshal.ReleaseComObject(olExplorer)
             End If
             If olNS IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(olNS)
+                Marshal.ReleaseComObject(olNS)
             End If
         End Try
 
