@@ -19,7 +19,7 @@ Module Server
                 props("Name") = String.Empty
                 props("portName") = IPCChannel
                 props("exclusiveAddressUse") = False
-                ChannelServices.RegisterChannel(New Ipc.IpcServerChannel(props, Nothing, Nothing), False)
+                ChannelServices.RegisterChannel(New Ipc.IpcServerChannel(props, Nothing), False)
                 Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(ImplementationClass), "server.rem", Runtime.Remoting.WellKnownObjectMode.Singleton)
             End If
             If My.Computer.FileSystem.FileExists(AddinModule.s_FolderWatcherName & "IPCChannel") = False Then
