@@ -16,12 +16,6 @@ Imports System.Data.SqlClient
 Partial Public Class AddinModule
     Inherits AddinExpress.MSO.ADXAddinModule
 
-
-    ''' <summary>
-    ''' WM_USER-based progress message: 1024 + 1000 + 32 = 2056.
-    ''' </summary>
-    Private Const WM_MYMESSAGES32 As Int32 = &H400 + 1000 + 32
-
 #Region " DATABASE METHODS"
 
     ''' <summary>

@@ -18,9 +18,6 @@ Imports jxOutlookCore
 Partial Public Class AddinModule
     Inherits AddinExpress.MSO.ADXAddinModule
 
-    Private Const WM_MYMESSAGES13 As Integer = 2037
-    Private Const FLAGS As Integer = &H0002 Or &H0001
-
     ''' <summary>
     ''' Runs only when HandleGlobalEmails is not mid-run. It re-scans while fewer items are
     ''' processed than requested, or while none are counted as sent.
@@ -287,10 +284,8 @@ Partial Public Class AddinModule
                 Exit Sub
             End If
             RanCheckForUpdate = True
-            ' The skip file is found by replacing the exact text "PrivoRio.DLL" in CodeBase. If
-            ' that text is absent, the path is unchanged and still names the DLL itself.
-            Dim theFile As String = Replace(System.Reflection.Assembly.GetExecutingAssembly.CodeBase, "PrivoRio.DLL", "skipversioncheck.txt")
-            theFile = Replace(theFile, "file:///", "")
+            ' The skip file sits beside the add-in's DLL.
+            Dim theFile As String = Path.Combine(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase).LocalPath), "skipversioncheck.txt")
             If My.Computer.FileSystem.FileExists(theFile) Then
                 Exit Sub
             End If

@@ -44,17 +44,6 @@ Partial Public Class AddinModule
     Private LastContact As String = ""
     Private RunManualCount As Integer = 0
 
-    ''' <summary>
-    ''' Nothing converts to IntPtr.Zero, so a dialog given this object as owner has no owner window.
-    ''' </summary>
-    Private Class ParentWindow
-        Implements System.Windows.Forms.IWin32Window
-        Public ReadOnly Property Handle() As System.IntPtr Implements System.Windows.Forms.IWin32Window.Handle
-            Get
-                Return Nothing
-            End Get
-        End Property
-    End Class
     Private parent As ParentWindow = New ParentWindow()
 
     Private loadtestcount As Long = 0

@@ -375,7 +375,7 @@ Partial Class AddinModule
                 If AppSetting = "ViewURLBase" AndAlso s_UrlBase <> "" Then Return s_UrlBase
                 ' This reads the add-in assembly's own .config file, not the host's. A missing key
                 ' makes Settings(key) Nothing, and the resulting exception returns "".
-                configvalue = ConfigurationManager.OpenExeConfiguration(Replace(Assembly.GetExecutingAssembly.CodeBase, "file:///", "")).AppSettings.Settings(AppSetting).Value
+                configvalue = ConfigurationManager.OpenExeConfiguration(New Uri(Assembly.GetExecutingAssembly.CodeBase).LocalPath).AppSettings.Settings(AppSetting).Value
             Catch ex As Exception
             End Try
             Return configvalue

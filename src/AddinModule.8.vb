@@ -6,7 +6,7 @@ Imports System.Threading
 Imports System.Data.SqlClient
 Imports System.Runtime.InteropServices
 Imports AddinExpress.MSO
-Imports PrivoRio.MyDebug
+Imports PrivoRio.Debug
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
 Partial Public Class AddinModule

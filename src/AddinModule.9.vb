@@ -21,8 +21,6 @@ Imports PrivoRio.SharedDll.IxreniaLocalBridge
 Partial Public Class AddinModule
     Inherits AddinExpress.MSO.ADXAddinModule
 
-    Private Const WM_MYMESSAGES19 As Integer = 2043
-
 
     ''' <summary>
     ''' Errors are logged and reported, not thrown, so the caller sees only False.

@@ -43,7 +43,7 @@ Friend Module JxEncrypt
             Try
                 ' A MachineDataProtectionScope value starting with F, in any case, selects
                 ' CurrentUser; a missing key or unreadable config keeps LocalMachine.
-                Dim fcd As String = ConfigurationManager.OpenExeConfiguration(Replace(Assembly.GetExecutingAssembly().CodeBase, "file:///", "")).AppSettings.Settings("MachineDataProtectionScope").Value
+                Dim fcd As String = ConfigurationManager.OpenExeConfiguration(New Uri(Assembly.GetExecutingAssembly().CodeBase).LocalPath).AppSettings.Settings("MachineDataProtectionScope").Value
                 If Not String.IsNullOrEmpty(fcd) AndAlso fcd.ToUpper.StartsWith("F") Then
                     scope = DataProtectionScope.CurrentUser
                 End If
