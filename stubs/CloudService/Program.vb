@@ -3,7 +3,8 @@
 ' reach on this machine.
 '
 ' Start:  mono CloudService.exe [HttpPort=8733] [TcpPort=8734] [CrmDatabase=<file>] [UserName=<name>]
-'                               [Password=<pw>] [UIEmpID=1] [MsgFolder=<dir>]
+'                               [Password=<pw>] [UIEmpID=1] [MsgFolder=<dir>] [MinVersion=4.0.70.0]
+'                               [VersionHelpURL=<url>]
 ' Each setting can also sit in CloudService.exe.config <appSettings>; the command line wins.
 ' Once the hosts are open the program writes one line "CloudService ready <urlBase>,<data>,<duplex>".
 Imports System.Configuration
@@ -20,6 +21,8 @@ Namespace Global.CloudService
         Public Password As String = "password"
         Public UIEmpID As Integer = 1
         Public MsgFolder As String = ""
+        Public MinVersion As String = ""
+        Public VersionHelpURL As String = ""
 
         ''' <summary>Reads appSettings first, then "Name=value" (or "--Name=value") arguments.</summary>
         Public Shared Function Load(args As String()) As CloudSettings
@@ -43,6 +46,8 @@ Namespace Global.CloudService
                 Case "password" : Password = value
                 Case "uiempid" : UIEmpID = CInt(value)
                 Case "msgfolder" : MsgFolder = value
+                Case "minversion" : MinVersion = value
+                Case "versionhelpurl" : VersionHelpURL = value
             End Select
         End Sub
 
@@ -95,8 +100,8 @@ Namespace Global.CloudService
             streamBinding.ReaderQuotas = Xml.XmlDictionaryReaderQuotas.Max
 
             s_DataHost = New ServiceHost(New AddinDataService(Data))
-            s_DataHost.AddServiceEndpoint(GetType(PrivoRio.SRData.IOutlookAddinData), dataBinding, settings.DataEndpoint)
             s_DataHost.AddServiceEndpoint(GetType(PrivoRio.SRData.IOutlookAddinService), streamBinding, settings.DataEndpoint & "/uploadEmailMsg")
+            s_DataHost.AddServiceEndpoint(GetType(PrivoRio.SRData.IOutlookAddinData), dataBinding, settings.DataEndpoint)
             s_DataHost.Open()
 
             Dim tcpBinding As New NetTcpBinding(SecurityMode.None)
