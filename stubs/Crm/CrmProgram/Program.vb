@@ -9,12 +9,13 @@
 '   CrmProgram <anything else>  (how the add-in starts it, s_IxreniaPath)
 '       appends its arguments as one line to %PRIVORIO_CRM_LOG%, or to CrmProgram.args.log beside
 '       the exe, and exits.
+Imports System.Collections
 Imports System.Runtime.Remoting.Channels
 Imports System.Runtime.Remoting.Channels.Ipc
 
 Namespace CrmProgram
 
-    Module Program
+    Public Module Program
 
         ' The parameter columns HandleIPCCommand reads for each command, with their types and the
         ' values used when the command line leaves them out. The second table of NewEmail holds
@@ -118,8 +119,12 @@ Namespace CrmProgram
         End Function
 
         Public Function Send(ByVal channelName As String, ByVal xml As String) As String
-            If ChannelServices.GetChannel("ipc client") Is Nothing Then
-                ChannelServices.RegisterChannel(New IpcClientChannel(), False)
+            ' A name of its own, so the client can share a process with the add-in's server channel
+            ' (on Mono both would otherwise be named "unix").
+            If ChannelServices.GetChannel("CrmProgram client") Is Nothing Then
+                Dim props As New Hashtable
+                props("name") = "CrmProgram client"
+                ChannelServices.RegisterChannel(New IpcClientChannel(props, Nothing), False)
             End If
             Dim server = CType(Activator.GetObject(GetType(SharedInterface.ISharedInterface), "ipc://" & channelName & "/server.rem"), SharedInterface.ISharedInterface)
             Return server.HandleXML(xml)
