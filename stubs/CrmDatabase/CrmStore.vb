@@ -165,7 +165,14 @@ Namespace CrmDatabase
                 Next
                 Using rd As SqliteDataReader = cmd.ExecuteReader()
                     If rd.FieldCount = 0 Then
-                        result.Results.Add(New CrmStatementResult With {.RowCount = Math.Max(rd.RecordsAffected, 0)})
+                        rd.Close()
+                        Dim n As Integer = rd.RecordsAffected
+                        If n < 0 Then
+                            Using changes As New SqliteCommand("select changes()", m_Conn)
+                                n = CInt(changes.ExecuteScalar())
+                            End Using
+                        End If
+                        result.Results.Add(New CrmStatementResult With {.RowCount = n})
                         Return
                     End If
                     Dim names(rd.FieldCount - 1) As String, types(rd.FieldCount - 1) As String
@@ -217,7 +224,7 @@ Namespace CrmDatabase
                         While table.Columns.Contains(colName)
                             colName = names(i) & n : n += 1
                         End While
-                        table.Columns.Add(colName, ClrType(types(i)))
+                        table.Columns.Add(colName, ClrType(types(i))).ExtendedProperties("SqlType") = types(i)
                     Next
                     For Each row In rows
                         Dim values(row.Length - 1) As Object
