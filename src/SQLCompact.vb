@@ -44,7 +44,7 @@ Public Class SQLCompact
                 If Not My.Computer.FileSystem.FileExists(ProfileDb) Then
                     ' CodeBase is a URI, so the directory comes back as "file:\C:\..."; removing
                     ' "file:\" leaves a plain path for File.Exists and File.Copy.
-                    Dim strGetFile As Object = Replace(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\Essentials\" & "EssentialsData.sdf", "file:\", "")
+                    Dim strGetFile As Object = Replace(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath) & "\Essentials\" & "EssentialsData.sdf", "file:\", "")
                     If File.Exists(strGetFile) Then
                         ' If the shipped file is missing, no path is cached and the getter returns
                         ' an empty string, so every caller skips its work.
@@ -76,7 +76,7 @@ Public Class SQLCompact
         Try
             Dim OBFProfile = AddinModule.CurrentInstance.OutlookProfileName()
             Dim currentMD5 As String = "db not found"
-            Dim shippedDb As String = Replace(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) &
+            Dim shippedDb As String = Replace(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath) &
                                                "\Essentials\" & "EssentialsData.sdf", "file:\", "")
             ' Collapses doubled separators left by joining the directory with "\Essentials\".
             shippedDb = shippedDb.Replace("\\", "\")
@@ -130,7 +130,7 @@ Public Class SQLCompact
                 Dim DeleteDb As Boolean = False
                 Try
                     Dim ds As New DataSet
-                    Dim CurrentVersion As String = My.Application.Info.Version.ToString
+                    Dim CurrentVersion As String = GetType(SQLCompact).Assembly.GetName().Version.ToString
                     cn.Open()
                     If AddinModule.IsMinimumVersion("4.0.66.0") Then
                         Dim cmd1 As New SqlCeCommand("SELECT version FROM [tblVersion] Where version = @version", cn)
