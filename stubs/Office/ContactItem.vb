@@ -521,6 +521,15 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
+        Public Property CustomerID As String
+            Get
+                Return Text("CustomerID")
+            End Get
+            Set(value As String)
+                SetProp("CustomerID", value)
+            End Set
+        End Property
+
         ''' <summary>The name set, or else first, middle and last name joined.</summary>
         Public Property FullName As String
             Get
