@@ -90,6 +90,7 @@ Namespace Global.CloudService
                 .OfficeID = IdGuid(1),
                 .SupportID = m_Settings.UIEmpID,
                 .UIEmpID = m_Settings.UIEmpID,
+                .UserName = m_Settings.UserName,
                 .Options = GetOptions(m_Settings.UIEmpID)}
         End Function
 
@@ -337,11 +338,9 @@ Namespace Global.CloudService
             Using f As IO.FileStream = IO.File.Create(file)
                 request.FileByteStream.CopyTo(f)
             End Using
-            Dim bytes As Byte() = IO.File.ReadAllBytes(file)
-            Proc("proc_EmailBlob", Args("@EmailID", request.EmailID, "@Blob", bytes))
-            Store.RunSql("Update tblClientActionsEmails Set InFolder = IFNULL(@InFolder, InFolder), SentOn = IFNULL(@SentOn, SentOn)," &
+            Store.RunSql("Update tblClientActionsEmails Set EmailBlob = @Blob, InFolder = IFNULL(@InFolder, InFolder), SentOn = IFNULL(@SentOn, SentOn)," &
                          " ReceivedOn = IFNULL(@ReceivedOn, ReceivedOn) Where EmailID = @EmailID",
-                         Args("@EmailID", request.EmailID, "@InFolder", request.InFolder,
+                         Args("@EmailID", request.EmailID, "@Blob", IO.File.ReadAllBytes(file), "@InFolder", request.InFolder,
                               "@SentOn", If(request.SentOn.HasValue, CObj(request.SentOn.Value.ToLocalTime()), DBNull.Value),
                               "@ReceivedOn", If(request.ReceivedOn.HasValue, CObj(request.ReceivedOn.Value.ToLocalTime()), DBNull.Value)))
         End Sub

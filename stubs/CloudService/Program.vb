@@ -2,11 +2,14 @@
 ' (SRData.IOutlookAddinData, SRData.IOutlookAddinService and the duplex SRDuplex.IOutlookAddinDataNotification)
 ' reach on this machine.
 '
-' Start:  mono CloudService.exe [HttpPort=8733] [TcpPort=8734] [CrmDatabase=<file>] [UserName=<name>]
-'                               [Password=<pw>] [UIEmpID=1] [MsgFolder=<dir>] [MinVersion=4.0.70.0]
-'                               [VersionHelpURL=<url>]
-' Each setting can also sit in CloudService.exe.config <appSettings>; the command line wins.
-' Once the hosts are open the program writes one line "CloudService ready <urlBase>,<data>,<duplex>".
+' Start:  mono CloudService.exe [--httpport 8733] [--tcpport 8734] [--db crm.db] [--user user]
+'                               [--password password] [--empid 1] [--msgfolder <dir>]
+'                               [--minversion 4.0.70.0] [--versionhelpurl <url>]
+' --db is the CRM's SQLite file (the one stubs/CrmDatabase serves); --user/--password/--empid are the
+' one user InitUser answers for (the CRM employee EmpID); uploaded .msg files go to --msgfolder
+' (default <temp>/CloudServiceMsgs). The same names can sit as keys in CloudService.exe.config
+' <appSettings>; the command line wins. Once the hosts are open the program writes one line
+' "CloudService ready <urlBase>,<dataEndpoint>,<duplexEndpoint>" and serves until it is killed.
 Imports System.Configuration
 Imports System.ServiceModel
 
@@ -16,7 +19,7 @@ Namespace Global.CloudService
     Public Class CloudSettings
         Public HttpPort As Integer = 8733
         Public TcpPort As Integer = 8734
-        Public CrmDatabase As String = ""
+        Public CrmDatabase As String = "crm.db"
         Public UserName As String = "user"
         Public Password As String = "password"
         Public UIEmpID As Integer = 1
@@ -24,15 +27,14 @@ Namespace Global.CloudService
         Public MinVersion As String = ""
         Public VersionHelpURL As String = ""
 
-        ''' <summary>Reads appSettings first, then "Name=value" (or "--Name=value") arguments.</summary>
+        ''' <summary>Reads appSettings first, then "--name value" arguments.</summary>
         Public Shared Function Load(args As String()) As CloudSettings
             Dim s As New CloudSettings
             For Each key As String In ConfigurationManager.AppSettings.AllKeys
                 s.SetValue(key, ConfigurationManager.AppSettings(key))
             Next
-            For Each arg As String In args
-                Dim pos As Integer = arg.IndexOf("="c)
-                If pos > 0 Then s.SetValue(arg.Substring(0, pos).TrimStart("-"c), arg.Substring(pos + 1))
+            For i As Integer = 0 To args.Length - 2 Step 2
+                s.SetValue(args(i).TrimStart("-"c), args(i + 1))
             Next
             Return s
         End Function
@@ -41,10 +43,10 @@ Namespace Global.CloudService
             Select Case name.ToLower
                 Case "httpport" : HttpPort = CInt(value)
                 Case "tcpport" : TcpPort = CInt(value)
-                Case "crmdatabase" : CrmDatabase = value
-                Case "username" : UserName = value
+                Case "db" : CrmDatabase = value
+                Case "user" : UserName = value
                 Case "password" : Password = value
-                Case "uiempid" : UIEmpID = CInt(value)
+                Case "empid" : UIEmpID = CInt(value)
                 Case "msgfolder" : MsgFolder = value
                 Case "minversion" : MinVersion = value
                 Case "versionhelpurl" : VersionHelpURL = value
