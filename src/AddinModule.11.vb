@@ -203,6 +203,153 @@ Partial Public Class AddinModule
         AppIsLoading = False
     End Sub
 
+#Region "Start and Quit"
+
+    ''' <summary>
+    ''' Facts about the host that need no settings: COM parts beside the DLL, terminal server,
+    ''' mail editor, Outlook's version year and bitness.
+    ''' </summary>
+    Private Sub AddinModule_AddinStartupComplete(ByVal sender As Object, ByVal e As EventArgs) Handles Me.AddinStartupComplete
+        Try
+            MyDebug.HandleLogMsg("Message", "StartUp", "AddinStartupComplete")
+            registeredFiles = New System.Collections.SortedList
+            RegisterCOMComponents()
+            SetTerminalServer()
+            MailEditorType()
+            Select Case Split(OutlookApp.Version, ".")(0)
+                Case "11" : s_OutlookVersionYear = "2003"
+                Case "12" : s_OutlookVersionYear = "2007"
+                Case "14" : s_OutlookVersionYear = "2010"
+                Case "15" : s_OutlookVersionYear = "2013"
+                Case "16" : s_OutlookVersionYear = "2016"
+            End Select
+            ' The add-in runs inside Outlook, so Outlook's bitness is this process's.
+            Is64BitOutlook = Environment.Is64BitProcess
+        Catch ex As Exception
+            MyDebug.HandleLogMsg("ERROR", "StartUp", ex.Message & vbCrLf & ex.StackTrace)
+            MyDebug.HandleError(ex, "AddinModule_AddinStartupComplete")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Outlook's MAPI session must answer before the add-in starts; False ends Outlook.
+    ''' </summary>
+    Private Function OKToIntMAPI() As Boolean
+        Dim olNS As Outlook._NameSpace = Nothing
+        Dim olInbox As Outlook.MAPIFolder = Nothing
+        Try
+            olNS = OutlookApp.GetNamespace("MAPI")
+            olInbox = olNS.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
+            Return olInbox IsNot Nothing
+        Catch ex As Exception
+            MyDebug.HandleLogMsg("ERROR", "OKToIntMAPI", ex.Message & vbCrLf & ex.StackTrace)
+            Return False
+        Finally
+            If olInbox IsNot Nothing Then Marshal.ReleaseComObject(olInbox)
+            If olNS IsNot Nothing Then Marshal.ReleaseComObject(olNS)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The add-in's start once the folders and the data provider exist (Timer_Init, messages 19
+    ''' and 31): the mail stores and user, the Ixrenia program, the watched folder and its
+    ''' Configuration.xml, requests left while Outlook was closed, then the pane's status. Later
+    ''' calls only test the database and show the status again.
+    ''' </summary>
+    Private Sub IntMAPI()
+        Dim olNS As Outlook._NameSpace = Nothing
+        Dim olInbox As Outlook.MAPIFolder = Nothing
+        Dim olSent As Outlook.MAPIFolder = Nothing
+        Try
+            MyDebug.HandleLogMsg("Message", "StartUp", "IntMAPI")
+            If Not startup_IntMAPI_hasRan Then
+                startup_IntMAPI_hasRan = True
+                olNS = OutlookApp.GetNamespace("MAPI")
+                olInbox = olNS.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
+                olSent = olNS.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
+                s_StoreIDInbox = olInbox.StoreID
+                s_StoreIDSentItems = olSent.StoreID
+                Try
+                    s_CurrentUserAddress = olNS.CurrentUser.Address & ""
+                Catch ex As Exception
+                    MyDebug.HandleLogMsg("Message", "IntMAPI", "No current user address: " & ex.Message)
+                End Try
+                ' Online mode (800 and up) is Exchange without the local cache.
+                s_ExchangeCachedModeOff = OutlookApp.Session.ExchangeConnectionMode >= 800
+
+                objInboxEvent = New OutlookItemsEventsInbox(Me)
+                objInboxEvent.ConnectTo(olInbox, True)
+
+                GetIxreniaPath()
+                WatchFolderInit()
+                If My.Computer.FileSystem.FileExists(FolderWatcherName & "Configuration.xml") Then
+                    HandleConfiguration()
+                Else
+                    TestDBConnection(False)
+                End If
+                CheckForMissedRequest()
+            Else
+                TestDBConnection(False)
+            End If
+
+            If AdxOlFormsCollectionItem3.FormInstanceCount > 0 Then
+                CType(AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1).HandleDataProviderStatus(s_AddinDataProviderStatus)
+            End If
+        Catch ex As Exception
+            MyDebug.HandleLogMsg("ERROR", "IntMAPI", ex.Message & vbCrLf & ex.StackTrace)
+            MyDebug.HandleError(ex, "IntMAPI")
+        Finally
+            If olSent IsNot Nothing Then Marshal.ReleaseComObject(olSent)
+            If olInbox IsNot Nothing Then Marshal.ReleaseComObject(olInbox)
+            If olNS IsNot Nothing Then Marshal.ReleaseComObject(olNS)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' EntryID of the default Sent Items folder.
+    ''' </summary>
+    Private Function GetDefaultSentItems() As String
+        Dim olNS As Outlook._NameSpace = Nothing
+        Dim olSent As Outlook.MAPIFolder = Nothing
+        Try
+            olNS = OutlookApp.GetNamespace("MAPI")
+            olSent = olNS.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
+            Return olSent.EntryID
+        Finally
+            If olSent IsNot Nothing Then Marshal.ReleaseComObject(olSent)
+            If olNS IsNot Nothing Then Marshal.ReleaseComObject(olNS)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Clean-up at Quit: timers off, the watched folder and the folder listeners let go, the IPC
+    ''' server and its channel file removed, the COM parts unregistered.
+    ''' </summary>
+    Private Sub KillThis()
+        Try
+            MyDebug.HandleLogMsg("Message", "Quit", "KillThis")
+            For Each t As System.Windows.Forms.Timer In New System.Windows.Forms.Timer() {Timer1, TimerGlobalEmail, TimerOutlookNewEmailEvent, TimerEssentialsSubscribe, Timer_Init, SentItemsTimer, HandleEmailTimer, TimerOutlookSentItemsEvent}
+                t.Enabled = False
+            Next
+            If m_objFolderWatcher IsNot Nothing Then
+                m_objFolderWatcher.EnableRaisingEvents = False
+                m_objFolderWatcher.Dispose()
+                m_objFolderWatcher = Nothing
+            End If
+            If objInboxEvent IsNot Nothing AndAlso objInboxEvent.IsConnected Then objInboxEvent.RemoveConnection()
+            If objSentItemsEvent IsNot Nothing AndAlso objSentItemsEvent.IsConnected Then objSentItemsEvent.RemoveConnection()
+            If objContactEvents IsNot Nothing AndAlso objContactEvents.IsConnected Then objContactEvents.RemoveConnection()
+            Server.KillServer()
+            Server.KillIPCConfigFile()
+            UnregisterCOMComponents()
+        Catch ex As Exception
+            MyDebug.HandleLogMsg("ERROR", "KillThis", ex.Message & vbCrLf & ex.StackTrace)
+            MyDebug.HandleError(ex, "KillThis")
+        End Try
+    End Sub
+
+#End Region
+
     Private Sub UpdateLastProcessedSent()
         Try
 

@@ -247,7 +247,7 @@ Partial Public Class AddinModule
 							frmImport.SetOlApp(olApp)
 							If s_ContactSyncOption = "ON" Then
 								frmImport.SetMode("Que")
-								frmImport.GooseQue()
+								frmImport.GooseQue(False)
 								If frmImport IsNot Nothing Then frmImport.Show()
 							Else
 								If CInt(frmImport.CheckDbForContacts()) > 0 Then 'There are contacts to export by rule
