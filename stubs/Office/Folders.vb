@@ -238,7 +238,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         Public Sub Sort([Property] As String, Optional Descending As Object = Nothing)
-            m_SortBy = [Property]
+            m_SortBy = [Property].Trim("["c, "]"c)
             m_Descending = Descending IsNot Nothing AndAlso CBool(Descending)
         End Sub
 

@@ -212,12 +212,13 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         ''' <summary>
-        ''' Raises ItemSend (a handler may cancel), then marks the mail sent by the current user and
+        ''' Resolves the recipients, raises ItemSend (a handler may cancel), then marks the mail sent by the current user and
         ''' files it in its SaveSentMessageFolder (Sent Items); a copy addressed to the user arrives in
         ''' the Inbox.
         ''' </summary>
         Public Sub Send()
             If RecipientList.Count = 0 Then Throw New System.Runtime.InteropServices.COMException("There must be at least one name or contact group in the To, Cc, or Bcc box.", &H80004005)
+            If Not RecipientList.ResolveAll() Then Throw New System.Runtime.InteropServices.COMException("Outlook does not recognize one or more names.", &H80004005)
             If Store.App.OnItemSend(Me) Then Return
             If ItemInspector IsNot Nothing Then ItemInspector.Close(OlInspectorClose.olDiscard)
             Dim target = SaveSentMessageFolder

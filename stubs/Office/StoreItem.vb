@@ -232,7 +232,11 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Function FieldValue(name As String) As Object
             If name.IndexOf(":"c) > 0 Then Return MapiGet(Mapi.Key(name))
             Dim p = Me.GetType().GetProperty(name, System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.IgnoreCase)
-            If p IsNot Nothing AndAlso p.GetIndexParameters().Length = 0 Then Return p.GetValue(Me, Nothing)
+            If p IsNot Nothing AndAlso p.GetIndexParameters().Length = 0 Then
+                Dim v = p.GetValue(Me, Nothing)
+                If TypeOf v Is Date AndAlso CDate(v) = NoDate Then Return Nothing
+                Return v
+            End If
             Dim up = UserPropertyList.Find(name)
             Return If(up Is Nothing, Nothing, up.Value)
         End Function
