@@ -196,6 +196,13 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
+        ''' <summary>PR_MESSAGE_FLAGS: read (1), unsent (8), has attachments (16).</summary>
+        Friend ReadOnly Property MessageFlags As Integer
+            Get
+                Return If(UnRead, 0, 1) Or If(Sent, 0, 8) Or If(AttachmentList.Count > 0, 16, 0)
+            End Get
+        End Property
+
         Friend Overrides Function MappedName(key As String) As String
             Select Case key
                 Case "tag:1013" : Return "HTMLBody"
@@ -207,6 +214,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 Case "tag:0E04" : Return "To"
                 Case "tag:0E03" : Return "CC"
                 Case "tag:0023", "tag:0029" : Return "ReadReceiptRequested"
+                Case "tag:0E07" : Return "MessageFlags"
             End Select
             Return MyBase.MappedName(key)
         End Function
