@@ -49,6 +49,8 @@ CREATE TABLE tblClientActions (
   Note ntext,
   QuickTypeID bigint,
   DateReq datetime,
+  Completed bit DEFAULT 0,
+  DateCompleted datetime,
   Created datetime DEFAULT (datetime('now','localtime'))
 );
 
@@ -86,6 +88,7 @@ CREATE TABLE tblClientActionsEmailAttachments (
 CREATE TABLE tblEmailFolderNames (
   FolderName nvarchar(100) PRIMARY KEY
 );
+INSERT INTO tblEmailFolderNames (FolderName) VALUES ('Attachments'), ('Correspondence'), ('Documents');
 
 -- Routing rules (RouteType: BlockDomain, BlockAddress, BlockCC, RouteByAddress, RouteByDomain,
 -- RouteBySubject, RoutePhone).

@@ -1,0 +1,2 @@
+-- proc_EmailDeleteAttachments @EmailAttachID
+DELETE FROM tblClientActionsEmailAttachments WHERE EmailAttachID = @EmailAttachID;
