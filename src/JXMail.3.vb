@@ -9,7 +9,6 @@ Imports Infragistics.Win.UltraWinGrid
 
 Partial Public Class JXMail
     Inherits AddinExpress.OL.ADXOlForm
-    Const WM_MYMESSAGES11 As Integer = &H7EB ' message no. &H7EB, or 2035
 
     ''' <summary>
     ''' Returns the path of a freshly created TemplatesTempFolder under the folder-watcher path. On

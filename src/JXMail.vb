@@ -25,7 +25,6 @@ Partial Public Class JXMail
     Private m_HTMLPath As String
     Private m_ThisGUID As String
 
-    Dim parent1 As ParentWindow
     ''' <summary>
     ''' CharSet.Auto binds the Unicode FindWindowW on current Windows. SetLastError lets
     ''' Marshal.GetLastWin32Error read the failure cause. A result of IntPtr.Zero means no window
