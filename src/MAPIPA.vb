@@ -198,6 +198,7 @@ As Integer
     Public Const PR_SMTP_ADDRESS As String = "0x39FE001E"
     Public Const PR_SENTMAIL_ENTRYID As String = "0x0E0A0102"
     Public Const PR_SENT_REPRESENTING_EMAIL_ADDRESS As String = "0x0065001E"
+    Public Const PR_READ_RECEIPT_REQUESTED As String = "0x0029000B"
 
 
 End Class

@@ -40,9 +40,9 @@ Public Class OutlookItemsEventsSentItems
     Public Overrides Sub ProcessItemAdd(ByVal Item As Object)
 
         Try
-            ' The alert is sent only while the data provider reports eServerConnected; the added
+            ' The alert is sent only while the data provider reports Ready; the added
             ' item itself is never inspected.
-            If AddinModule.s_AddinDataProviderStatus = AddinModule.DataProvider.eServerConnected Then
+            If AddinModule.s_AddinDataProviderStatus = DataProviderStatus.Ready Then
                 AddinExpress.MSO.ADXAddinModule.CurrentInstance.SendMessage(WM_MYMESSAGES29, IntPtr.Zero, IntPtr.Zero)
             End If
 

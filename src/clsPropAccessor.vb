@@ -29,8 +29,11 @@ Public Class clsPropAccessor
         Return ReturnValue
     End Function
     Public Function HandleEmail_ReadReceipt(ByVal item As Microsoft.Office.Interop.Outlook._MailItem, ByVal value As Boolean)
-
-
+        Dim PA As Object = GetType(Outlook._MailItem).InvokeMember("PropertyAccessor", System.Reflection.BindingFlags.GetProperty, Nothing, item, Nothing)
+        Dim ReturnValue As Boolean = CBool(If(GetMapiProperty(PA, MAPIPA.PR_READ_RECEIPT_REQUESTED), False))
+        PA.GetType.InvokeMember("SetProperty", System.Reflection.BindingFlags.InvokeMethod, Nothing, PA, New Object() {"http://schemas.microsoft.com/mapi/proptag/" + MAPIPA.PR_READ_RECEIPT_REQUESTED, value})
+        Marshal.ReleaseComObject(PA)
+        Return ReturnValue
     End Function
 
     ''' <summary>
