@@ -79,6 +79,7 @@ Namespace Infragistics.Win.UltraWinGrid
                 Return View.Selected
             End Get
             Set(value As Boolean)
+                m_Grid.Picked()
                 View.Selected = value
             End Set
         End Property

@@ -27,7 +27,7 @@ Namespace Infragistics.Win.UltraWinGrid
             DisplayLayout = New UltraGridLayout(Me)
             Rows = New RowsCollection(Me)
             m_View.Dock = DockStyle.Fill
-            m_View.AutoGenerateColumns = True
+            m_View.AutoGenerateColumns = False
             m_View.AllowUserToAddRows = False
             m_View.AllowUserToDeleteRows = False
             m_View.SelectionMode = DataGridViewSelectionMode.FullRowSelect
@@ -87,7 +87,9 @@ Namespace Infragistics.Win.UltraWinGrid
                 If ds IsNot Nothing Then list = If(ds.Tables.Count > 0, ds.Tables(0), Nothing)
                 m_View.DataSource = Nothing
                 m_View.Columns.Clear()
+                If list IsNot Nothing Then AddColumns(list)
                 m_View.DataSource = list
+                m_Fresh = True
                 Dim band As UltraGridBand = Nothing
                 If list IsNot Nothing Then
                     band = New UltraGridBand
@@ -99,24 +101,66 @@ Namespace Infragistics.Win.UltraWinGrid
                 ApplySettings()
                 m_View.ClearSelection()
                 m_View.CurrentCell = Nothing
+                m_Selection = SelectionKey()
             Finally
                 m_Quiet -= 1
             End Try
             If m_DataSource IsNot Nothing Then RaiseEvent InitializeLayout(Me, New InitializeLayoutEventArgs(DisplayLayout))
         End Sub
 
+        ' The grid makes the columns itself: Mono's own columns are made anew when the grid first
+        ' shows, which would cut them off from the layout.
+        Private Sub AddColumns(list As Object)
+            For Each prop As PropertyDescriptor In ListBindingHelper.GetListItemProperties(list)
+                Dim col As DataGridViewColumn
+                If prop.PropertyType Is GetType(Boolean) Then col = New DataGridViewCheckBoxColumn Else col = New DataGridViewTextBoxColumn
+                col.Name = prop.Name
+                col.DataPropertyName = prop.Name
+                col.HeaderText = prop.DisplayName
+                col.ValueType = prop.PropertyType
+                col.SortMode = DataGridViewColumnSortMode.Automatic
+                m_View.Columns.Add(col)
+            Next
+        End Sub
+
+        ' A new binding starts with no active row, also after the DataGridView binds again on showing.
+        Private Sub m_View_DataBindingComplete(sender As Object, e As DataGridViewBindingCompleteEventArgs) Handles m_View.DataBindingComplete
+            If m_Fresh Then ClearPick()
+        End Sub
+
+        Private Sub ClearPick()
+            If Not m_Fresh Then Return
+            m_Quiet += 1
+            Try
+                m_View.ClearSelection()
+                m_View.CurrentCell = Nothing
+                m_Selection = SelectionKey()
+            Catch ex As InvalidOperationException
+                ' the DataGridView is still moving its current cell
+            Finally
+                m_Quiet -= 1
+            End Try
+        End Sub
+
+        Private m_Fresh As Boolean      ' True from a binding until a person or the code picks a row
+
         ''' <summary>Puts the layout's edit, add and row-header settings onto the DataGridView.</summary>
         Friend Sub ApplySettings()
             Dim ov As UltraGridOverride = DisplayLayout.Override
-            Dim canEdit As Boolean = ov.AllowUpdate <> DefaultableBoolean.False AndAlso ov.CellClickAction <> CellClickAction.RowSelect
             m_View.AllowUserToAddRows = False
             m_View.RowHeadersVisible = ov.RowSelectors <> DefaultableBoolean.False
-            m_View.ReadOnly = Not canEdit
-            If Not canEdit OrElse DisplayLayout.Bands.Count = 0 Then Return
+            If DisplayLayout.Bands.Count = 0 Then Return
             For Each col As UltraGridColumn In DisplayLayout.Bands(0).Columns
-                col.View.ReadOnly = col.CellActivation = Activation.Disabled
+                col.View.ReadOnly = Not CanEdit(col) OrElse TypeOf col.View Is DataGridViewCheckBoxColumn
             Next
         End Sub
+
+        ''' <summary>A person may edit the column's cells: updates allowed, clicks edit, column not disabled.</summary>
+        Private Function CanEdit(col As UltraGridColumn) As Boolean
+            Dim ov As UltraGridOverride = DisplayLayout.Override
+            Return ov.AllowUpdate <> DefaultableBoolean.False AndAlso ov.CellClickAction <> CellClickAction.RowSelect AndAlso
+                   col.CellActivation <> Activation.Disabled
+        End Function
 
         ''' <summary>Shows or hides the caption line.</summary>
         Friend Sub ShowCaption(visible As Boolean)
@@ -147,7 +191,13 @@ Namespace Infragistics.Win.UltraWinGrid
             End Try
         End Sub
 
+        ''' <summary>The code picks rows from now on: the DataGridView's own pick is no longer undone.</summary>
+        Friend Sub Picked()
+            m_Fresh = False
+        End Sub
+
         Friend Sub ActivateRow(row As UltraGridRow)
+            m_Fresh = False
             For Each cell As DataGridViewCell In row.View.Cells
                 If cell.Visible Then
                     m_View.CurrentCell = cell
@@ -163,19 +213,83 @@ Namespace Infragistics.Win.UltraWinGrid
             Return New UltraGridCell(Me, New UltraGridRow(Me, m_View.Rows(rowIndex)), col)
         End Function
 
+        ' Raised once per real change of the active or selected rows. Mono clears the selection before
+        ' it selects the newly active row; that passing state is skipped.
         Private Sub m_View_SelectionChanged(sender As Object, e As EventArgs) Handles m_View.SelectionChanged
-            If m_Quiet = 0 Then RaiseEvent AfterSelectChange(Me, New AfterSelectChangeEventArgs)
+            If m_Fresh AndAlso m_Quiet = 0 Then
+                ' The DataGridView picked a row by itself on showing: undo that once it is done.
+                If m_View.IsHandleCreated Then m_View.BeginInvoke(New MethodInvoker(AddressOf ClearPick))
+                Return
+            End If
+            If m_View.CurrentRow IsNot Nothing AndAlso m_View.SelectedRows.Count = 0 Then Return
+            Dim now As String = SelectionKey()
+            If m_Quiet > 0 OrElse now = m_Selection Then Return
+            m_Selection = now
+            RaiseEvent AfterSelectChange(Me, New AfterSelectChangeEventArgs)
         End Sub
 
-        Private Sub m_View_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles m_View.CellDoubleClick
-            Dim cell As UltraGridCell = CellAt(e.RowIndex, e.ColumnIndex)
+        Private m_Selection As String = ""
+
+        Private Function SelectionKey() As String
+            Dim key As String = If(m_View.CurrentRow Is Nothing, "-", m_View.CurrentRow.Index.ToString) & ":"
+            For Each row As DataGridViewRow In m_View.SelectedRows
+                key &= row.Index & ","
+            Next
+            Return key
+        End Function
+
+        ' The double-clicked cell is found from where the mouse went down (Mono raises no CellDoubleClick).
+        Private Sub m_View_MouseDown(sender As Object, e As MouseEventArgs) Handles m_View.MouseDown
+            m_LastDown = e.Location
+            m_Fresh = False
+        End Sub
+
+        Private m_LastDown As Point
+
+        Private Sub m_View_DoubleClick(sender As Object, e As EventArgs) Handles m_View.DoubleClick
+            Dim hit As DataGridView.HitTestInfo = m_View.HitTest(m_LastDown.X, m_LastDown.Y)
+            If hit.Type <> DataGridViewHitTestType.Cell Then Return
+            Dim cell As UltraGridCell = CellAt(hit.RowIndex, hit.ColumnIndex)
             If cell IsNot Nothing Then RaiseEvent DoubleClickCell(Me, New DoubleClickCellEventArgs(cell))
         End Sub
 
         Private Sub m_View_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles m_View.CellContentClick
-            If e.ColumnIndex < 0 OrElse Not TypeOf m_View.Columns(e.ColumnIndex) Is DataGridViewButtonColumn Then Return
-            Dim cell As UltraGridCell = CellAt(e.RowIndex, e.ColumnIndex)
-            If cell IsNot Nothing Then RaiseEvent ClickCellButton(Me, New CellEventArgs(cell))
+            If e.ColumnIndex < 0 OrElse e.RowIndex < 0 Then Return
+            Dim column As DataGridViewColumn = m_View.Columns(e.ColumnIndex)
+            If TypeOf column Is DataGridViewCheckBoxColumn Then
+                Toggle(m_View.Rows(e.RowIndex).Cells(e.ColumnIndex))
+            ElseIf TypeOf column Is DataGridViewButtonColumn Then
+                Dim cell As UltraGridCell = CellAt(e.RowIndex, e.ColumnIndex)
+                If cell IsNot Nothing Then RaiseEvent ClickCellButton(Me, New CellEventArgs(cell))
+            End If
+        End Sub
+
+        ' Check-box columns are read-only to the DataGridView; a click on an editable box flips the
+        ' bound value here (1/0 for a number field), which raises CellChange.
+        Private Sub Toggle(cell As DataGridViewCell)
+            Dim column As UltraGridColumn = DisplayLayout.Bands(0).Columns.Find(cell.OwningColumn)
+            If column Is Nothing OrElse Not CanEdit(column) Then Return
+            Dim box As DataGridViewCheckBoxColumn = CType(cell.OwningColumn, DataGridViewCheckBoxColumn)
+            Dim wasOn As Boolean = IsChecked(cell.Value)
+            cell.Value = If(box.TrueValue Is Nothing, CObj(Not wasOn), If(wasOn, box.FalseValue, box.TrueValue))
+        End Sub
+
+        Private Shared Function IsChecked(value As Object) As Boolean
+            If value Is Nothing OrElse TypeOf value Is DBNull Then Return False
+            If TypeOf value Is Boolean Then Return CBool(value)
+            Try
+                Return Convert.ToDouble(value) <> 0
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        ' A check box shows a number field as checked when it is not 0.
+        Private Sub m_View_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles m_View.CellFormatting
+            If e.ColumnIndex >= 0 AndAlso TypeOf m_View.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then
+                e.Value = IsChecked(e.Value)
+                e.FormattingApplied = True
+            End If
         End Sub
 
         Private Sub m_View_CellEnter(sender As Object, e As DataGridViewCellEventArgs) Handles m_View.CellEnter
@@ -193,10 +307,10 @@ Namespace Infragistics.Win.UltraWinGrid
             If m_Refused IsNot Nothing AndAlso m_Refused.RowIndex = e.RowIndex AndAlso m_Refused.ColumnIndex = e.ColumnIndex Then e.Cancel = True
         End Sub
 
-        ' A check box or drop-down change is written to the cell at once, so CellChange sees it.
+        ' A drop-down choice is written to the cell at once, so CellChange sees it.
         Private Sub m_View_CurrentCellDirtyStateChanged(sender As Object, e As EventArgs) Handles m_View.CurrentCellDirtyStateChanged
             If Not m_View.IsCurrentCellDirty OrElse m_View.CurrentCell Is Nothing Then Return
-            If TypeOf m_View.CurrentCell Is DataGridViewCheckBoxCell OrElse TypeOf m_View.CurrentCell Is DataGridViewComboBoxCell Then
+            If TypeOf m_View.CurrentCell Is DataGridViewComboBoxCell Then
                 m_View.CommitEdit(DataGridViewDataErrorContexts.Commit)
             End If
         End Sub
@@ -215,6 +329,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         ' The Delete key removes the selected rows when the layout allows deleting.
         Private Sub m_View_KeyDown(sender As Object, e As KeyEventArgs) Handles m_View.KeyDown
+            m_Fresh = False
             If e.KeyCode <> Keys.Delete OrElse m_View.IsCurrentCellInEditMode Then Return
             If DisplayLayout.Override.AllowDelete <> DefaultableBoolean.True Then Return
             e.Handled = True
