@@ -1,6 +1,6 @@
 ' Stands in for SQL Server's network side: a TDS 7.4 listener on 127.0.0.1 for System.Data.SqlClient
 ' (Mono's managed client, Encrypt off). It answers pre-login (no encryption), login, SQL batches,
-' RPC calls (stored procedures, sp_executesql), bulk loads and attention, and runs each request on
+' RPC calls (stored procedures, sp_executesql), SqlBulkCopy's bulk loads and attention, and runs each request on
 ' a CrmStore. Result sets go back with column metadata and typed rows, row counts as DONE tokens,
 ' RETURN values as RETURNSTATUS, output parameters as RETURNVALUE and failures as SQL errors.
 Imports System.Net
@@ -93,7 +93,6 @@ Namespace CrmDatabase
                     Case &H3 : Rpc(msg)
                     Case &H7 : BulkLoad(msg)
                     Case &H6 : Attention()
-                    Case &HE : TransactionRequest()
                     Case Else
                         Dim w As New TdsWriter
                         w.ErrorToken("Request type " & type & " is not supported.")
@@ -188,13 +187,6 @@ Namespace CrmDatabase
             Send(w)
         End Sub
 
-        Private Sub TransactionRequest()
-            ' Each call is already one transaction in CrmStore: begin/commit are acknowledged only.
-            Dim w As New TdsWriter
-            w.Done(&HFD, 0, 0)
-            Send(w)
-        End Sub
-
         Private Shared Function SkipHeaders(msg As Byte()) As Integer
             If msg.Length < 4 Then Return 0
             Dim total As Integer = BitConverter.ToInt32(msg, 0)
@@ -208,7 +200,7 @@ Namespace CrmDatabase
             Dim w As New TdsWriter
             Try
                 If Not BulkCopyBatch(sql, w) Then
-                    Dim r As CrmResult = m_Store.RunSql(StripSetStatements(sql), Nothing)
+                    Dim r As CrmResult = m_Store.RunSql(sql, Nothing)
                     WriteResults(w, r, &HFD)
                     w.Done(&HFD, 0, 0)
                 End If
@@ -218,15 +210,6 @@ Namespace CrmDatabase
             End Try
             Send(w)
         End Sub
-
-        ''' <summary>SET options (NOCOUNT, FMTONLY...) have no meaning here.</summary>
-        Private Shared Function StripSetStatements(sql As String) As String
-            Dim list As New List(Of String)
-            For Each s As String In CrmStore.SplitStatements(sql)
-                If Not Text.RegularExpressions.Regex.IsMatch(s, "^\s*SET\s+[A-Z_]+\s+(ON|OFF)\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase) Then list.Add(s)
-            Next
-            Return String.Join(";" & vbLf, list)
-        End Function
 
         ''' <summary>
         ''' What SqlBulkCopy sends before the rows: a metadata query for the destination table, then

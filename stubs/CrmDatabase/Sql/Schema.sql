@@ -169,7 +169,7 @@ CREATE TABLE tblOutlookListFolders (
 -- Contacts queued for an employee's Outlook (CRM to Outlook); Mode I/U/D.
 CREATE TABLE tblOutlookContactsSync (
   ID integer PRIMARY KEY,
-  ClientID bigint, restricted nvarchar(10), FolderStoreID nvarchar(255), EmpID bigint,
+  ClientID bigint, restricted nvarchar(10), FolderStoreID nvarchar(255), EmpID bigint, EntryID nvarchar(255), StoreID nvarchar(255),
   CustomerID nvarchar(50), LastModificationTime datetime, SelectedMailingAddress nvarchar(20),
   Title nvarchar(255), FirstName nvarchar(255), MiddleName nvarchar(255), LastName nvarchar(255),
   Nickname nvarchar(50), Spouse nvarchar(50), CompanyName nvarchar(255), JobTitle nvarchar(255),
