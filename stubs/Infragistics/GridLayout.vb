@@ -233,10 +233,9 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Default Public ReadOnly Property Item(key As String) As UltraGridColumn
             Get
-                For Each col As UltraGridColumn In m_Columns
-                    If String.Equals(col.Key, key, StringComparison.OrdinalIgnoreCase) Then Return col
-                Next
-                Throw New ArgumentException("No column with key '" & key & "'.")
+                Dim col As UltraGridColumn = FindKey(key)
+                If col Is Nothing Then Throw New ArgumentException("No column with key '" & key & "'.")
+                Return col
             End Get
         End Property
 
@@ -256,6 +255,13 @@ Namespace Infragistics.Win.UltraWinGrid
             m_Columns.Add(col)
         End Sub
 
+        Friend Function FindKey(key As String) As UltraGridColumn
+            For Each col As UltraGridColumn In m_Columns
+                If String.Equals(col.Key, key, StringComparison.OrdinalIgnoreCase) Then Return col
+            Next
+            Return Nothing
+        End Function
+
         Friend Function Find(view As DataGridViewColumn) As UltraGridColumn
             For Each col As UltraGridColumn In m_Columns
                 If col.View Is view Then Return col
@@ -272,22 +278,36 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
     End Class
 
-    ''' <summary>One column of the bound table, over one DataGridView column.</summary>
+    ''' <summary>One column of the bound table, over one DataGridView column. Its settings are kept, so
+    ''' binding a table with the same column again keeps them.</summary>
     Public Class UltraGridColumn
         Private ReadOnly m_Grid As UltraGrid
+        Private m_Hidden As Boolean
+        Private m_Width As Integer
+        Private m_Caption As String
+        Private m_Format As String
         Private m_Style As ColumnStyle
         Private m_ValueList As ValueList
         Private m_CellActivation As Activation
 
-        Friend Sub New(grid As UltraGrid, view As DataGridViewColumn)
+        Friend Sub New(grid As UltraGrid, key As String)
             m_Grid = grid
-            Me.View = view
-            Key = If(String.IsNullOrEmpty(view.DataPropertyName), view.Name, view.DataPropertyName)
+            Me.Key = key
             Header = New ColumnHeader(Me)
         End Sub
 
         ''' <summary>The DataGridView column that shows this one; a new style swaps it.</summary>
         Friend Property View As DataGridViewColumn
+
+        ''' <summary>Shows the column through a (new) DataGridView column, with the settings made so far.</summary>
+        Friend Sub Attach(view As DataGridViewColumn)
+            Me.View = view
+            view.Visible = Not m_Hidden
+            If m_Width > 0 Then view.Width = m_Width
+            If m_Caption IsNot Nothing Then view.HeaderText = m_Caption
+            If m_Format IsNot Nothing Then view.DefaultCellStyle.Format = m_Format
+            If m_Style <> ColumnStyle.Default Then m_Grid.ReplaceColumn(Me, MakeView())
+        End Sub
 
         Public ReadOnly Property Key As String
         Public ReadOnly Property Header As ColumnHeader
@@ -297,9 +317,10 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Public Property Hidden As Boolean
             Get
-                Return Not View.Visible
+                Return m_Hidden
             End Get
             Set(value As Boolean)
+                m_Hidden = value
                 View.Visible = Not value
             End Set
         End Property
@@ -309,6 +330,7 @@ Namespace Infragistics.Win.UltraWinGrid
                 Return View.Width
             End Get
             Set(value As Integer)
+                m_Width = value
                 View.Width = value
             End Set
         End Property
@@ -319,7 +341,18 @@ Namespace Infragistics.Win.UltraWinGrid
                 Return View.DefaultCellStyle.Format
             End Get
             Set(value As String)
+                m_Format = value
                 View.DefaultCellStyle.Format = value
+            End Set
+        End Property
+
+        Friend Property Caption As String
+            Get
+                Return View.HeaderText
+            End Get
+            Set(value As String)
+                m_Caption = value
+                View.HeaderText = value
             End Set
         End Property
 
@@ -415,10 +448,10 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Public Property Caption As String
             Get
-                Return m_Column.View.HeaderText
+                Return m_Column.Caption
             End Get
             Set(value As String)
-                m_Column.View.HeaderText = value
+                m_Column.Caption = value
             End Set
         End Property
     End Class

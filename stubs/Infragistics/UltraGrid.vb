@@ -90,14 +90,27 @@ Namespace Infragistics.Win.UltraWinGrid
                 If list IsNot Nothing Then AddColumns(list)
                 m_View.DataSource = list
                 m_Fresh = True
+                ' A column whose key was bound before keeps its settings.
+                Dim before As UltraGridBand = If(DisplayLayout.Bands.Count > 0, DisplayLayout.Bands(0), Nothing)
                 Dim band As UltraGridBand = Nothing
+                Dim views As New List(Of DataGridViewColumn)
+                For Each view As DataGridViewColumn In m_View.Columns
+                    views.Add(view)
+                Next
                 If list IsNot Nothing Then
                     band = New UltraGridBand
-                    For Each col As DataGridViewColumn In m_View.Columns
-                        band.Columns.Add(New UltraGridColumn(Me, col))
+                    For Each view As DataGridViewColumn In views
+                        Dim col As UltraGridColumn = If(before Is Nothing, Nothing, before.Columns.FindKey(view.DataPropertyName))
+                        If col Is Nothing Then col = New UltraGridColumn(Me, view.DataPropertyName)
+                        band.Columns.Add(col)
                     Next
                 End If
                 DisplayLayout.Bands.Reset(band)
+                If band IsNot Nothing Then
+                    For i As Integer = 0 To views.Count - 1
+                        band.Columns(i).Attach(views(i))
+                    Next
+                End If
                 ApplySettings()
                 m_View.ClearSelection()
                 m_View.CurrentCell = Nothing
