@@ -615,7 +615,8 @@ Partial Class AddinModule
 
                 m_objFolderWatcher = New System.IO.FileSystemWatcher()
                 MyDebug.HandleLogMsg("Event", "WatchFolderInit", "Got object")
-                m_objFolderWatcher.Path = FolderWatcherName
+                ' The watcher needs the platform's separators; the rest of the code joins with "\".
+                m_objFolderWatcher.Path = FolderWatcherName.Replace("\"c, Path.DirectorySeparatorChar)
                 MyDebug.HandleLogMsg("Event", "WatchFolderInit path", FolderWatcherName)
 
                 ' Watch for directory or file name changes.
@@ -627,6 +628,7 @@ Partial Class AddinModule
 
                 ' Add event handlers.
                 AddHandler m_objFolderWatcher.Renamed, AddressOf WatchFolderRename
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then AddHandler m_objFolderWatcher.Created, AddressOf WatchFolderCreated
                 MyDebug.HandleLogMsg("Event", "WatchFolderInit ", "events added")
                 ' Begin watching SharedMessage Folder
                 m_objFolderWatcher.EnableRaisingEvents = True
@@ -650,6 +652,17 @@ Partial Class AddinModule
             MyDebug.HandleError(ex, "WatchFolderChange")
             MyDebug.HandleLogMsg("ERROR", "WatchFolderChange", ex.Message & vbCrLf & ex.StackTrace)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Mono's polling watcher never raises Renamed: a file renamed into the folder comes as
+    ''' Created (its Name may be the full path). The names the CRM renames in go on as a rename.
+    ''' </summary>
+    Private Sub WatchFolderCreated(ByVal source As Object, ByVal e As System.IO.FileSystemEventArgs)
+        Dim sName As String = Path.GetFileName(e.FullPath)
+        If sName = "Configuration.xml" OrElse sName.EndsWith(".oft") OrElse sName.EndsWith(".msg") Then
+            WatchFolderRename(source, New System.IO.RenamedEventArgs(e.ChangeType, Path.GetDirectoryName(e.FullPath), sName, ""))
+        End If
     End Sub
 
     Public Sub WatchFolderRename(ByVal source As Object, ByVal e As System.IO.RenamedEventArgs)
