@@ -239,15 +239,9 @@ Namespace Infragistics.Win.UltraWinGrid
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(index As Integer) As UltraGridColumn
+        Friend ReadOnly Property At(index As Integer) As UltraGridColumn
             Get
                 Return m_Columns(index)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_Columns.Count
             End Get
         End Property
 

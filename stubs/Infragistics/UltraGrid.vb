@@ -108,7 +108,7 @@ Namespace Infragistics.Win.UltraWinGrid
                 DisplayLayout.Bands.Reset(band)
                 If band IsNot Nothing Then
                     For i As Integer = 0 To views.Count - 1
-                        band.Columns(i).Attach(views(i))
+                        band.Columns.At(i).Attach(views(i))
                     Next
                 End If
                 ApplySettings()

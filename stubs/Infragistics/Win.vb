@@ -102,7 +102,7 @@ Namespace Infragistics.Win
 
     ''' <summary>A list of values a drop-down column offers.</summary>
     Public Class ValueList
-        Public ReadOnly Property Key As String
+        Friend ReadOnly Property Key As String
         Public ReadOnly Property ValueListItems As New ValueListItemsCollection
 
         Public Sub New(key As String)
@@ -111,15 +111,11 @@ Namespace Infragistics.Win
     End Class
 
     Public Class ValueListItem
-        Public ReadOnly Property DataValue As Object
+        Friend ReadOnly Property DataValue As Object
 
         Public Sub New(dataValue As Object)
             Me.DataValue = dataValue
         End Sub
-
-        Public Overrides Function ToString() As String
-            Return If(DataValue Is Nothing, "", DataValue.ToString)
-        End Function
     End Class
 
     Public Class ValueListItemsCollection
