@@ -116,8 +116,6 @@ Namespace Infragistics.Win.UltraWinGrid
     ''' <summary>What may be done in the grid's cells and rows, and their look.</summary>
     Public Class UltraGridOverride
         Private ReadOnly m_Grid As UltraGrid
-        Private m_AllowAddNew As AllowAddNew
-        Private m_AllowDelete As DefaultableBoolean
         Private m_AllowUpdate As DefaultableBoolean
         Private m_CellClickAction As CellClickAction
         Private m_RowSelectors As DefaultableBoolean
@@ -126,26 +124,11 @@ Namespace Infragistics.Win.UltraWinGrid
             m_Grid = grid
         End Sub
 
-        ''' <summary>Rows can be added by hand only when not No.</summary>
-        Public Property AllowAddNew As AllowAddNew
-            Get
-                Return m_AllowAddNew
-            End Get
-            Set(value As AllowAddNew)
-                m_AllowAddNew = value
-                m_Grid.ApplySettings()
-            End Set
-        End Property
-
         ''' <summary>The Delete key removes the selected rows only when True.</summary>
         Public Property AllowDelete As DefaultableBoolean
-            Get
-                Return m_AllowDelete
-            End Get
-            Set(value As DefaultableBoolean)
-                m_AllowDelete = value
-            End Set
-        End Property
+
+        ''' <summary>No new-row line is ever shown; rows are added to the bound table by the code.</summary>
+        Public Property AllowAddNew As AllowAddNew
 
         ''' <summary>Cells can be edited unless False.</summary>
         Public Property AllowUpdate As DefaultableBoolean

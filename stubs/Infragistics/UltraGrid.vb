@@ -13,7 +13,11 @@ Namespace Infragistics.Win.UltraWinGrid
         Private WithEvents m_View As New DataGridView
         Private ReadOnly m_Caption As New Label
         Private m_DataSource As Object
-        Private m_Quiet As Integer          ' > 0 while the grid itself changes rows or values
+        Private m_Quiet As Integer              ' > 0 while the grid itself changes rows or values
+        Private m_Fresh As Boolean              ' True from a binding until a person or the code picks a row
+        Private m_Selection As String = ""      ' the active and selected rows last reported
+        Private m_LastDown As Point             ' where the mouse last went down
+        Private m_Refused As DataGridViewCell   ' the cell whose activation a handler cancelled
 
         Public Event InitializeLayout(sender As Object, e As InitializeLayoutEventArgs)
         Public Event AfterSelectChange(sender As Object, e As AfterSelectChangeEventArgs)
@@ -155,12 +159,9 @@ Namespace Infragistics.Win.UltraWinGrid
             End Try
         End Sub
 
-        Private m_Fresh As Boolean      ' True from a binding until a person or the code picks a row
-
-        ''' <summary>Puts the layout's edit, add and row-header settings onto the DataGridView.</summary>
+        ''' <summary>Puts the layout's edit and row-header settings onto the DataGridView.</summary>
         Friend Sub ApplySettings()
             Dim ov As UltraGridOverride = DisplayLayout.Override
-            m_View.AllowUserToAddRows = False
             m_View.RowHeadersVisible = ov.RowSelectors <> DefaultableBoolean.False
             If DisplayLayout.Bands.Count = 0 Then Return
             For Each col As UltraGridColumn In DisplayLayout.Bands(0).Columns
@@ -241,8 +242,6 @@ Namespace Infragistics.Win.UltraWinGrid
             RaiseEvent AfterSelectChange(Me, New AfterSelectChangeEventArgs)
         End Sub
 
-        Private m_Selection As String = ""
-
         Private Function SelectionKey() As String
             Dim key As String = If(m_View.CurrentRow Is Nothing, "-", m_View.CurrentRow.Index.ToString) & ":"
             For Each row As DataGridViewRow In m_View.SelectedRows
@@ -256,8 +255,6 @@ Namespace Infragistics.Win.UltraWinGrid
             m_LastDown = e.Location
             m_Fresh = False
         End Sub
-
-        Private m_LastDown As Point
 
         Private Sub m_View_DoubleClick(sender As Object, e As EventArgs) Handles m_View.DoubleClick
             Dim hit As DataGridView.HitTestInfo = m_View.HitTest(m_LastDown.X, m_LastDown.Y)
@@ -313,8 +310,6 @@ Namespace Infragistics.Win.UltraWinGrid
             RaiseEvent BeforeCellActivate(Me, args)
             m_Refused = If(args.Cancel, m_View.Rows(e.RowIndex).Cells(e.ColumnIndex), Nothing)
         End Sub
-
-        Private m_Refused As DataGridViewCell    ' the cell whose activation a handler cancelled
 
         Private Sub m_View_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs) Handles m_View.CellBeginEdit
             If m_Refused IsNot Nothing AndAlso m_Refused.RowIndex = e.RowIndex AndAlso m_Refused.ColumnIndex = e.ColumnIndex Then e.Cancel = True
