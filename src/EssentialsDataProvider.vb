@@ -315,7 +315,17 @@ Public Class EssentialsDataProvider
     End Function
 
     Public Function Email_IsSingleEmailOnAction(ByVal ActionIDParameter As SqlClient.SqlParameter) As Integer Implements IOutlookDataProvider.Email_IsSingleEmailOnAction
-
+        ' The number of emails on the action: the rows the cloud lists for it.
+        Dim result As Integer = 0
+        Try
+            If Not WCFClient Is Nothing Then
+                Dim ds As DataSet = WCFClient.ManageEmail_Load(New SqlParameterModel With {.ParameterName = "@ActionID", .ParameterValue = ActionIDParameter.Value}, Sender)
+                If ds.Tables.Count > 0 Then result = ds.Tables(0).Rows.Count
+            End If
+        Catch ex As Exception
+            HandleException("Error", "Email_IsSingleEmailOnAction", ex)
+        End Try
+        Return result
     End Function
 
     Public Function Email_MoveAttachments(ByVal EmailAttachIDParameter As Data.SqlClient.SqlParameter) As String Implements IOutlookDataProvider.Email_MoveAttachments
@@ -386,7 +396,7 @@ Public Class EssentialsDataProvider
         Dim i As Integer = 0
         ' An empty list still yields one empty element, so the IN clause is never empty. For
         ' example "a@x;b@y" with prefix CC gives @CC0 = "a@x" and @CC1 = "b@y".
-        For Each str In listofstrings.Split(";")
+        For Each str As String In listofstrings.Split(";")
             collection.AddWithValue("@" & prefix & i.ToString, str)
             i += 1
         Next
@@ -851,7 +861,6 @@ Public Class EssentialsDataProvider
                                     MessageBox.Show("Email exceeds allowable size and cannot be uploaded.",
                                                     "Ixrenia", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Select0 = "Delete From tblHandleEmailMoves where EmailID=@EmailID"
-                                    SqlParameters.AddWithValue("@EmailID", newEmailID)
                                     sql.ExecuteSQL(Select0, SqlParameters)
                                     Try
                                         My.Computer.FileSystem.DeleteFile(fileFullName)
