@@ -51,6 +51,7 @@ Public Class EmailHandler
     Public ThisEmailAddress As String = ""
     Public ThisEmailID As String = ""
     Private m_ClientID As Long = 0
+    Private m_ClientIDGiven As Long = 0
     Private m_EmailAddMessage As String = ""
     Public OverRideRouting As Boolean = False
     Private m_FromWho As String = ""
@@ -78,6 +79,7 @@ Public Class EmailHandler
         m_StoreID = StoreID
         m_InFolder = InFolder
         m_ClientID = ClientID
+        m_ClientIDGiven = ClientID
     End Sub
     ''' <summary>
     ''' This constructor leaves m_INorOUT, m_InFolder and m_StoreID empty.
@@ -110,11 +112,10 @@ Public Class EmailHandler
         End If
     End Sub
     ''' <summary>
-    ''' The file written depends on m_INorOUT from the constructor, not on which of the two dates
-    ''' was just set.
+    ''' The file written depends on m_INorOUT from the constructor, and so does the date set.
     ''' </summary>
     Public Sub ManualReadUpdateLastProcessed(ByVal rDateTime As DateTime, ByVal rEntryID As String)
-        m_ReceivedOn = rDateTime
+        If m_INorOUT = "IN" Then m_ReceivedOn = rDateTime Else m_SentOn = rDateTime
         m_EntryID = rEntryID
         WriteEmailToTSLastProcessed()
     End Sub
@@ -289,7 +290,7 @@ Public Class EmailHandler
                     Ecount = Ecount - LookFor - 1
                     ClientActionID = TheBody.Substring(LookFor, Ecount)
                     Dim Myregex As New Regex("^\d+$")
-                    If Myregex.IsMatch(S_ClientActionID) Then
+                    If Myregex.IsMatch(ClientActionID) Then
                         S_ClientActionID = ClientActionID
                     End If
                 End If
@@ -319,7 +320,7 @@ Public Class EmailHandler
                     If EmailText.Contains("{|") AndAlso EmailText.Contains("|}") Then
                         sCloudEmailID = EmailText.Substring(EmailText.IndexOf("{|") + 2, EmailText.IndexOf("|}") - EmailText.IndexOf("{|") - 2)
                         Dim Myregex As New Regex("^\d+$")
-                        If Myregex.IsMatch(CloudEmailID) Then
+                        If Myregex.IsMatch(sCloudEmailID) Then
                             CloudEmailID = sCloudEmailID
                         End If
                     End If
@@ -438,7 +439,7 @@ Public Class EmailHandler
                                     End If
                                 Next
                                 If phone <> "" Then
-                                    AddinModule.DataProvider.GetSqlParameterCollection.AddWithValue("Phone", phone)
+                                    params.AddWithValue("Phone", phone)
                                     ds2 = AddinModule.DataProvider.Email_RoutingRulesLookPhone(params)
                                     If ds2.Tables(0).Rows.Count > 0 Then
                                         MyDebug.HandleLogMsg("Routing", "RoutePhone", m_FromAddress)
@@ -482,6 +483,10 @@ Public Class EmailHandler
         Dim myRecipients As Outlook.Recipients = Nothing
         Dim myRecipients2 As Outlook.Recipients = Nothing
         Dim Body As String = ""
+        ' One instance may file many messages (queue replay, scans), so what the last message set
+        ' is cleared first.
+        m_ToAddress = "" : m_FromAddress = "" : m_CC = "" : m_BCC = "" : m_EmailID = 0 : m_PrivateDeleteFromTracker = -1
+        m_SentOn = New DateTime(1899, 12, 30) : m_ReceivedOn = New DateTime(1899, 12, 30) : m_ClientID = m_ClientIDGiven
 
         Try
             'Get the body taking plain text into account 
@@ -600,7 +605,7 @@ Public Class EmailHandler
                 If ReadReceiptRequested Then Item.ReadReceiptRequested = False
                 If Not AddinModule.Is64BitOutlook Then
                     Dim mapiAdd As New clsMAPI
-                    ReadReceiptRequested = mapiAdd.HandleEmail_ReadReceipt(Item, False)
+                    If mapiAdd.HandleEmail_ReadReceipt(Item, False) Then ReadReceiptRequested = True
                 End If
 
                 myRecipients = Item.Recipients
@@ -756,7 +761,7 @@ Public Class EmailHandler
                     ' nothing is stamped, written or saved.
                     SaveEmailPath = ds.Tables(0).Rows(0).Item(0).ToString
                     If SaveEmailPath <> "" Then
-                        SaveEmailPath = AddinModule.s_SaveClientDocPath & ds.Tables(0).Rows(0).Item(0).ToString
+                        SaveEmailPath = AddinModule.s_SaveClientDocPath & "\" & ds.Tables(0).Rows(0).Item(0).ToString.TrimStart("\"c)
                         MyDebug.HandleLogMsg("Message", "HandleThisEmail", "Save Eamil Attachments To: " & SaveEmailPath)
                         EmailID = ds.Tables(0).Rows(0).Item(2)
                         ClientActionID = ds.Tables(0).Rows(0).Item(3)
@@ -927,9 +932,11 @@ Public Class EmailHandler
                                 SaveEmailPath = ds.Tables(0).Rows(0).Item(0).ToString & "\" & ds.Tables(0).Rows(0).Item(1).ToString & "-" & AttachmentFileName(DisplayName)
                                 Dim EmailAttachmentID As String = ""
                                 MyDebug.HandleLogMsg("Message", "HandleThisEmail", "Attachment " & Ecount & " Of " & Item.Attachments.Count & " As " & SaveEmailPath)
+                                ' Parked: registered under its client path, saved as AttachmentTemp\<EmailAttachID>.
+                                Dim TempAttachPath As String = ""
                                 If MakeBlobFromPath Then
-                                    SaveEmailPath = AddinModule.s_FolderWatcherName & "\AttachmentTemp"
-                                    If Not My.Computer.FileSystem.DirectoryExists(SaveEmailPath) Then
+                                    TempAttachPath = AddinModule.s_FolderWatcherName & "\AttachmentTemp"
+                                    If Not My.Computer.FileSystem.DirectoryExists(TempAttachPath) Then
                                         Try
                                             My.Computer.FileSystem.CreateDirectory(AddinModule.s_FolderWatcherName & "\AttachmentTemp")
                                         Catch ex As Exception
@@ -937,12 +944,11 @@ Public Class EmailHandler
                                             SaveEmailPath = ""
                                         End Try
                                     End If
-                                    If SaveEmailPath <> Nothing Then SaveEmailPath = AddinModule.s_FolderWatcherName & "\AttachmentTemp\" & SaveAttachments(EmailID, SaveEmailPath)
                                 End If
 
                                 If SaveEmailPath <> "" Then
                                     Try
-                                        SaveEmailPath = Replace(AddinModule.s_SaveClientDocPath & SaveEmailPath, "\\", "\")
+                                        SaveEmailPath = Replace(AddinModule.s_SaveClientDocPath & "\" & SaveEmailPath, "\\", "\")
 
                                         For att As Integer = 1 To Item.Attachments.Count()
                                             If DisplayName <> "" Then
@@ -951,15 +957,17 @@ Public Class EmailHandler
                                                     If Not SaveEmailPath.EndsWith(DisplayName) Then
                                                         SaveEmailPath = SaveEmailPath & DisplayName
                                                     End If
-                                                    Item.Attachments.Item(att).SaveAsFile(SaveEmailPath)
+                                                    If TempAttachPath <> "" Then EmailAttachmentID = SaveAttachments(EmailID, SaveEmailPath)
+                                                    Item.Attachments.Item(att).SaveAsFile(If(TempAttachPath <> "", TempAttachPath & "\" & EmailAttachmentID, SaveEmailPath))
                                                     Exit For
                                                 ElseIf Item.Attachments.Item(att).FileName = DisplayName Then   'Embedded Photo or Eimbedded Inline Attachment
-                                                    Item.Attachments.Item(att).SaveAsFile(SaveEmailPath)
+                                                    If TempAttachPath <> "" Then EmailAttachmentID = SaveAttachments(EmailID, SaveEmailPath)
+                                                    Item.Attachments.Item(att).SaveAsFile(If(TempAttachPath <> "", TempAttachPath & "\" & EmailAttachmentID, SaveEmailPath))
                                                     Exit For
                                                 End If
                                             End If
                                         Next
-                                        EmailAttachmentID = SaveAttachments(EmailID, SaveEmailPath)
+                                        If TempAttachPath = "" Then EmailAttachmentID = SaveAttachments(EmailID, SaveEmailPath)
                                     Catch ex As Exception
                                         MyDebug.HandleLogMsg("ERROR", "HandleThisEmail", "ERROR could not create attachment path for EmailDetailID = " & EmailAttachmentID.ToString & vbCrLf & "Path = " & SaveEmailPath & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
                                         If IsNumeric(EmailAttachmentID) Then DeleteAttachments(EmailAttachmentID)
