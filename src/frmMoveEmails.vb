@@ -425,7 +425,9 @@ Public Class frmMoveEmails
 
             For I As Integer = 0 To (DV.Count - 1)
                 Try
-
+                    ' A failed look-up must not leave the previous row's mail in hand.
+                    MailItem = Nothing
+                    IsError = False
                     myNamespace = olApp.GetNamespace("MAPI")
                     Try
                         MailItem = myNamespace.GetItemFromID(DV(I)("EntryID").ToString, Missing.Value)
