@@ -205,7 +205,7 @@ Public Class IxreniaDataProvider
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_Load", ex.Message)
         Finally
             cn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
         End Try
 
@@ -237,7 +237,7 @@ Public Class IxreniaDataProvider
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_Load_NoData", ex.Message)
         Finally
             cn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
         End Try
 
@@ -281,7 +281,7 @@ Public Class IxreniaDataProvider
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_MoveToNewAction", ex.Message)
         Finally
             cn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
         End Try
 
@@ -323,7 +323,7 @@ Public Class IxreniaDataProvider
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_MoveConfirm", ex.Message)
         Finally
             cn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
         End Try
 
@@ -352,7 +352,7 @@ Public Class IxreniaDataProvider
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_MoveToExistingAction", ex.Message)
         Finally
             cn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
         End Try
     End Function
@@ -401,7 +401,7 @@ Public Class IxreniaDataProvider
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_RemoveFromAction", ex.Message)
         Finally
             cn.Close()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
             da.Dispose()
             ds.Dispose()
@@ -492,7 +492,7 @@ Public Class IxreniaDataProvider
             cn.Close()
             da.Dispose()
             ds.Dispose()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             cn.Dispose()
         End Try
     End Sub
@@ -613,7 +613,7 @@ Public Class IxreniaDataProvider
             SQL += "(FolderID = @FolderID)"
 
             If parameterCollection.Count = 4 Then
-                SQL += " And (OLConfigName = OLConfigName)"
+                SQL += " And (OLConfigName = @OLConfigName)"
             End If
 
             Dim Cmd As New SqlCommand(SQL, Cn)
@@ -693,7 +693,7 @@ Public Class IxreniaDataProvider
         Finally
             Cn.Close()
             Cn.Dispose()
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
         End Try
     End Sub
 
