@@ -546,7 +546,7 @@ Partial Public Class JXMail
                     Me.TSSStat.Text = "Processing " + CStr(CountEmails) + " of " + CStr(RowCount)
                     Me.TSProgressBar.Increment(1)
                     Me.StatusStrip1.Update()
-                    Dim NewAttachments As Microsoft.Office.Interop.Outlook.Attachments = objMerge.SendThisEmail(dr, m_MyDocument, olApp, m_conn, DirectCast(Me.UGFonts.DataSource, DataTable), OriginalEmailPath, OnlyOneEmail)
+                    objMerge.SendThisEmail(dr, m_MyDocument, olApp, m_conn, DirectCast(Me.UGFonts.DataSource, DataTable), OriginalEmailPath, OnlyOneEmail)
                 Catch ex As Exception
                     MyDebug.HandleLogMsg("ERROR", "RunMerge", ex.Message + vbNewLine + ex.StackTrace)
                 End Try

@@ -145,7 +145,7 @@ Partial Public Class JXMail
 #End Region
 
 #Region " Form Activated "
-    Private Sub JXMail_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub JXMail_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Dim ThisInspector As Outlook._Inspector = Nothing
 
         Try
@@ -272,7 +272,7 @@ Partial Public Class JXMail
         End Try
     End Function
 
-    Private Sub JXMail_ADXAfterFormShow()
+    Private Sub JXMail_ADXAfterFormShow() Handles Me.ADXAfterFormShow
         Dim AcctSend As Object = Nothing 'Outlook.Account
         Dim UserAccount As Object = Nothing 'Outlook.Account
         Dim UserAccountCol As Object = Nothing 'Outlook.Accounts
@@ -291,7 +291,7 @@ Partial Public Class JXMail
             End If
 
             'Find and select the default user configured address for the selected sender
-            If olApp.Version.StartsWith("15") Or olApp.Version.StartsWith("14") Or olApp.Version.StartsWith("12") Then
+            If olApp.Version.StartsWith("16") Or olApp.Version.StartsWith("15") Or olApp.Version.StartsWith("14") Or olApp.Version.StartsWith("12") Then
                 AcctSend = ThisItem
 
                 ConfigInfo = New EmailAccounts(olApp.Version)
@@ -301,7 +301,7 @@ Partial Public Class JXMail
                     UserAccountCol = SessionCol.accounts
                     For Each UserAccount In UserAccountCol
                         If UserAccount.DisplayName = ConfigInfo.DefaultAccount Then
-                            AcctSend.SendUsingAccount(UserAccount)
+                            AcctSend.SendUsingAccount = UserAccount
                             Exit For
                         End If
                     Next
@@ -441,7 +441,7 @@ Partial Public Class JXMail
             SQLCmd.Parameters.AddWithValue("@GUID", m_ThisGUID)
 
             SQLCmd.CommandType = CommandType.StoredProcedure
-            SQLCmd.ExecuteReader()
+            SQLCmd.ExecuteNonQuery()
 
             ' A new ID is written back into the grid cell, so the next save of this row updates it
             ' instead of inserting it again.
