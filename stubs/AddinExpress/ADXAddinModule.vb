@@ -9,7 +9,8 @@
 '   DisconnectFromHost()   unhooks the events, calls UninstallControls and disposes the module.
 '   RaiseKeyDown(keyValue) As Boolean   OnKeyDown for a key pressed in the explorer; True = handled.
 '   FindProgIdType(assembly, progId)   the class carrying ProgId(progId), or of that full name.
-' An exception thrown by an add-in handler of a framework event is caught and raised as OnError.
+' The framework raises its events on the UI thread (an Outlook event raised on another thread waits
+' for it there); an exception thrown by an add-in handler is caught and raised as OnError.
 Imports Microsoft.Win32
 Imports Olk = Microsoft.Office.Interop.Outlook
 
@@ -235,8 +236,14 @@ Namespace AddinExpress.MSO
             Return If(c Is Nothing, New List(Of IComponent), c.Components.Cast(Of IComponent)().ToList())
         End Function
 
-        ''' <summary>Runs an add-in handler; what it throws goes to OnError, as the framework does.</summary>
+        ''' <summary>Runs an add-in handler on the UI thread (Outlook raises its events on its main
+        ''' thread, whichever thread changed the item); what it throws goes to OnError.</summary>
         Friend Sub CallSafely(action As Action)
+            Dim window = m_Window
+            If window IsNot Nothing AndAlso Not window.IsDisposed AndAlso window.InvokeRequired Then
+                window.Invoke(New Action(Sub() CallSafely(action)))
+                Return
+            End If
             Try
                 action()
             Catch ex As Exception

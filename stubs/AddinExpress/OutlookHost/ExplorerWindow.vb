@@ -38,10 +38,7 @@ Namespace OutlookHost
             AddHandler m_Explorer.SelectionChange, AddressOf Explorer_SelectionChange
             AddHandler m_App.NewInspector, AddressOf App_NewInspector
             FillFolders()
-            If m_Addin Is Nothing Then
-                m_Status.Text = "No add-in loaded"
-            Else
-                m_Status.Text = "Add-in: " & m_Addin.GetType().FullName
+            If m_Addin IsNot Nothing Then
                 m_Addin.ConnectToHost(m_App, m_Profile)
                 For Each pane In m_Addin.TaskPanes
                     AddHandler pane.VisibleChanged, Sub() ShowTaskPanes()
@@ -183,11 +180,11 @@ Namespace OutlookHost
             AddHandler m_Items.ItemChange, AddressOf Items_Changed
             AddHandler m_Items.ItemRemove, AddressOf Items_Removed
             FillList()
+            m_FormArea.Visible = True
             For Each manager In FormsManagers()
                 manager.ShowForms(m_Explorer, False, folder.DefaultItemType, m_ModuleArea, m_FormArea)
             Next
             m_FormArea.Visible = m_FormArea.Controls.Cast(Of Control).Any(Function(c) c.Visible)
-            m_Status.Text = folder.Name & ": " & m_Items.Count & " item(s)"
         End Sub
 
         Private Sub Items_Changed(item As Object)
@@ -195,7 +192,7 @@ Namespace OutlookHost
         End Sub
 
         Private Sub Items_Removed()
-            If IsDisposed Then Return
+            If IsDisposed OrElse Not IsHandleCreated Then Return
             BeginInvoke(New Action(AddressOf FillList))
         End Sub
 
@@ -209,6 +206,7 @@ Namespace OutlookHost
                 row.Selected = selected.Contains(item)
             Next
             m_List.EndUpdate()
+            m_Status.Text = m_Explorer.CurrentFolder.Name & ": " & m_List.Items.Count & " item(s)" & If(m_Addin Is Nothing, "; no add-in loaded", "")
             ShowReading()
         End Sub
 
@@ -220,10 +218,16 @@ Namespace OutlookHost
             End Try
         End Function
 
-        Private Shared Function Who(item As Object) As String
-            If TypeOf item Is Olk._MailItem Then Return If(DirectCast(item, Olk._MailItem).Sent AndAlso Field(item, "ReceivedTime") <> "" AndAlso Field(item, "SenderName") <> "", Field(item, "SenderName"), Field(item, "To"))
+        Private Function Who(item As Object) As String
+            If TypeOf item Is Olk._MailItem Then Return If(OwnMailFolder(), Field(item, "To"), Field(item, "SenderName"))
             If TypeOf item Is Olk._AppointmentItem Then Return Field(item, "Location")
             Return Field(item, "FullName")
+        End Function
+
+        ''' <summary>Sent Items, Outbox and Drafts list whom a mail goes to; other folders, who sent it.</summary>
+        Private Function OwnMailFolder() As Boolean
+            Dim ns = m_App.Session
+            Return {Olk.OlDefaultFolders.olFolderSentMail, Olk.OlDefaultFolders.olFolderOutbox, Olk.OlDefaultFolders.olFolderDrafts}.Any(Function(k) ns.GetDefaultFolder(k) Is m_Explorer.CurrentFolder)
         End Function
 
         Private Shared Function DateOf(item As Object) As String

@@ -82,6 +82,7 @@ Namespace OutlookHost
 
         Protected Overrides Sub OnShown(e As EventArgs)
             MyBase.OnShown(e)
+            m_FormArea.Visible = True
             Dim type = If(TypeOf m_Item Is Olk._MailItem, Olk.OlItemType.olMailItem, If(TypeOf m_Item Is Olk._AppointmentItem, Olk.OlItemType.olAppointmentItem, Olk.OlItemType.olContactItem))
             For Each manager In m_Managers
                 manager.ShowForms(m_Inspector, True, type, m_FormArea, m_FormArea)
