@@ -125,18 +125,9 @@ Namespace Global.CloudService
 #End Region
 
 #Region "Clients, actions, templates, contacts"
-        ''' <summary>The CRM's client search, with the cloud's "Record Name" column.</summary>
+        ''' <summary>The CRM's client search (ID, Last Name, First Name, Record Name).</summary>
         Public Function SeachForClient(p As CloudParams, sender As SenderModel) As DataSet
-            Dim ds As DataSet = Proc("proc_EmailSearchForClient", Args("@LastName", p.Text("LastName"), "@EmpID", EmpOf(sender)))
-            If ds.Tables.Count > 0 AndAlso Not ds.Tables(0).Columns.Contains("Record Name") Then
-                Dim t As DataTable = ds.Tables(0)
-                t.Columns.Add("Record Name", GetType(String))
-                For Each row As DataRow In t.Rows
-                    row("Record Name") = Trim(row("First Name").ToString & " " & row("Last Name").ToString)
-                Next
-                t.AcceptChanges()
-            End If
-            Return ds
+            Return Proc("proc_EmailSearchForClient", Args("@LastName", p.Text("LastName"), "@EmpID", EmpOf(sender)))
         End Function
 
         Public Function ActionExists(p As CloudParams) As Boolean
@@ -144,11 +135,11 @@ Namespace Global.CloudService
             Return HasRows(Proc("proc_OLCalendarActionExists", Args("@ActionID", id)))
         End Function
 
-        ''' <summary>The add-in has imported the contacts up to @LastSyncTS: the CRM drops them from its queue.</summary>
+        ''' <summary>The add-in has imported the contacts up to @LastSyncTS (TableTS): they leave the user's queue.</summary>
         Public Sub UpdateLastTS(p As CloudParams, sender As SenderModel)
             Dim emp As Integer = EmpOf(sender)
             If TypeOf p("EmpID") Is Guid Then emp = GuidId(CType(p("EmpID"), Guid))
-            Proc("proc_OutlookContactsSyncDelete", Args("@TS", p.Number("LastSyncTS"), "@EmpID", emp))
+            Store.RunSql("Delete From tblOutlookContactsSync Where EmpID = @EmpID And TableTS <= @TS", Args("@TS", p.Number("LastSyncTS"), "@EmpID", emp))
         End Sub
 
         Public Function GetActionTemplates() As DataSet
@@ -162,13 +153,14 @@ Namespace Global.CloudService
             Return Wrap(t)
         End Function
 
-        ''' <summary>The CRM's appointment import; the template comes as the cloud's Guid text.</summary>
+        ''' <summary>The CRM's appointment import; a new action gets the chosen template (the cloud's Guid text).</summary>
         Public Function Calendar_Import(p As CloudParams, sender As SenderModel) As DataSet
-            Dim a As Dictionary(Of String, Object) = p.ToStore()
+            Dim ds As DataSet = Proc("proc_OLCalendarImport", p.ToStore())
             Dim template As Guid
-            If Guid.TryParse(p.Text("TemplateID"), template) Then a("@QuickTypeID") = GuidId(template)
-            a.Remove("@TemplateID")
-            Return Proc("proc_OLCalendarImport", a)
+            If p.Number("ActionID") <= 0 AndAlso HasRows(ds) AndAlso Guid.TryParse(p.Text("TemplateID"), template) Then
+                SetTemplate(ds.Tables(0).Rows(0)("ActionID"), template)
+            End If
+            Return ds
         End Function
 #End Region
 
@@ -188,13 +180,9 @@ Namespace Global.CloudService
         End Function
 
         Public Function ManageEmail_MoveToNewAction(p As CloudParams, sender As SenderModel, templateID As Guid) As DataSet
-            Dim a As Dictionary(Of String, Object) = p.ToStore()
-            If templateID <> Guid.Empty Then a("@QuickTypeID") = GuidId(templateID)
-            Dim ds As DataSet = Proc("proc_EmailMoveToNewAction", a)
-            Dim t As New DataTable("NewAction")
-            t.Columns.Add("ActionID", GetType(Long))
-            If HasRows(ds) Then t.Rows.Add(CLng(ds.Tables(0).Rows(0)("ActionID")))
-            Return Wrap(t)
+            Dim ds As DataSet = Proc("proc_EmailMoveToNewAction", p.ToStore())
+            If HasRows(ds) Then SetTemplate(ds.Tables(0).Rows(0)("ActionID"), templateID)
+            Return ds
         End Function
 
         Public Sub ManageEmail_MoveToExistingAction(p As CloudParams)
@@ -247,35 +235,31 @@ Namespace Global.CloudService
         ''' </summary>
         Public Function HandelEmailAction(p As CloudParams, sender As SenderModel, isPrep As Boolean, actionID As Integer, entryID As String, templateID As Guid) As DataSet
             Dim emp As Integer = EmpOf(sender)
-            Dim template As Object = If(templateID = Guid.Empty, CObj(DBNull.Value), GuidId(templateID))
+            Dim ds As DataSet
             If isPrep Then
-                Return Proc("proc_EmailPrepSent", Args("@Subject", "", "@EmpID", emp, "@PrivateEmailToMatch", p.Text("Email"), "@QuickTypeID", template))
+                ds = Proc("proc_EmailPrepSent", Args("@Subject", "", "@EmpID", emp, "@PrivateEmailToMatch", p.Text("Email")))
+                If HasRows(ds) Then SetTemplate(ds.Tables(0).Rows(0)(0), templateID)
+                Return ds
             End If
             Dim sent As Boolean = IsSentTemplate(emp, templateID)
-            Dim ds As DataSet = Proc("proc_Email", Args(
+            ds = Proc("proc_Email", Args(
                 "@ToAddress", If(sent, p.Text("Email"), ""), "@FromAddress", If(sent, "", p.Text("Email")),
                 "@SenderName", "", "@CC", "", "@Bcc", "", "@Subject", "", "@BodyText", "", "@BodyHTML", "",
                 "@InFolder", If(sent, "SentItems", "Inbox"), "@EntryID", entryID, "@ConversationIndex", "",
                 "@ClientActionID", actionID, "@EmpID", emp, "@PrivateMailDate", Date.Now,
                 "@SentOn", If(sent, CObj(Date.Now), DBNull.Value), "@ReceivedOn", If(sent, DBNull.Value, CObj(Date.Now)),
                 "@PrivateEmailAddToMatch", p.Text("Email"), "@PrivateInOrOut", If(sent, "OUT", "IN"),
-                "@PrivateUsersEmailHandling", "ON", "@PrivateDeleteFromTracker", 1,
-                "@ClientIDManual", p.Number("ClientID"), "@QuickTypeID", template))
-            If HasRows(ds) Then
-                Dim t As DataTable = ds.Tables(0)
-                If Not t.Columns.Contains("ClientID") Then
-                    t.Columns.Add("ClientID", GetType(Long))
-                    Dim c As DataTable = Sql("Select ClientID From tblClientActionsEmails Where EmailID = @EmailID", Args("@EmailID", t.Rows(0).Item(2)))
-                    If c.Rows.Count > 0 Then t.Rows(0)("ClientID") = c.Rows(0)(0)
-                End If
-                For Each col As String In {"PrivateDeleteFromTracker", "ActionDeleted"}
-                    If Not t.Columns.Contains(col) Then t.Columns.Add(col, GetType(Long)).DefaultValue = 0L
-                    If IsDBNull(t.Rows(0)(col)) Then t.Rows(0)(col) = If(col = "ActionDeleted", 0L, 1L)
-                Next
-                t.AcceptChanges()
-            End If
+                "@PrivateUsersEmailHandling", "ON", "@PrivateDeleteFromTracker", -1, "@ClientIDManual", p.Number("ClientID")))
+            If HasRows(ds) AndAlso CLng(ds.Tables(0).Rows(0)("ClientActionID")) <> actionID Then SetTemplate(ds.Tables(0).Rows(0)("ClientActionID"), templateID)
             Return ds
         End Function
+
+        ''' <summary>An action the service has just made gets the user's action template.</summary>
+        Private Sub SetTemplate(actionID As Object, templateID As Guid)
+            If templateID = Guid.Empty OrElse IsDBNull(actionID) Then Return
+            Store.RunSql("Update tblClientActions Set QuickTypeID = @QuickTypeID Where ClientActionID = @ClientActionID",
+                         Args("@QuickTypeID", GuidId(templateID), "@ClientActionID", actionID))
+        End Sub
 
         ''' <summary>The add-in sends the Sent option's template for sent mail; the same template for both means inbound.</summary>
         Private Function IsSentTemplate(emp As Integer, templateID As Guid) As Boolean
