@@ -21,6 +21,8 @@ Namespace Global.CloudService
         Public TcpPort As Integer = 8734
         Public CrmDatabase As String = "crm.db"
         Public UserName As String = "user"
+        ' Held only: under Mono the add-in's channel carries no user name or password the service
+        ' could read (DESIGN.md), so InitUser answers for this user whatever was typed.
         Public Password As String = "password"
         Public UIEmpID As Integer = 1
         Public MsgFolder As String = ""
@@ -101,6 +103,8 @@ Namespace Global.CloudService
             streamBinding.MaxReceivedMessageSize = Integer.MaxValue
             streamBinding.ReaderQuotas = Xml.XmlDictionaryReaderQuotas.Max
 
+            ' The upload address lies under the data address; Mono hands a request to the first
+            ' endpoint whose address prefixes it, so the upload endpoint is added first.
             s_DataHost = New ServiceHost(New AddinDataService(Data))
             s_DataHost.AddServiceEndpoint(GetType(PrivoRio.SRData.IOutlookAddinService), streamBinding, settings.DataEndpoint & "/uploadEmailMsg")
             s_DataHost.AddServiceEndpoint(GetType(PrivoRio.SRData.IOutlookAddinData), dataBinding, settings.DataEndpoint)
