@@ -89,7 +89,7 @@ Public Class HandleContacts
             sp.AddWithValue("@Path", "Scanning your Outlook Folders...Please Wait")
             DataProvider.Contacts_BuildFoldersProgress(sp)
             For Each p As SqlParameter In sp
-                If p.ParameterName = "DefaultItemType" Then
+                If p.ParameterName = "@DefaultItemType" Then
                     sp.Remove(p)
                     Exit For
                 End If
@@ -221,7 +221,7 @@ Public Class HandleContacts
 
                             End Try
                         End If
-                        Dim SqlParams As SqlParameterCollection = DataProvider.GetSqlParameterCollection()
+                        SqlParams = DataProvider.GetSqlParameterCollection()
                         SqlParams.AddWithValue("@EmpID", dr("EmpID"))
                         SqlParams.AddWithValue("@Path", dr("Path"))
                         SqlParams.AddWithValue("@StoreID", dr("StoreID"))
@@ -241,7 +241,7 @@ Public Class HandleContacts
                     Try
                         Dim JXClientsCount As Integer = 0
                         Dim NonJXClientsCount As Integer = 0
-                        Dim SqlParams As SqlParameterCollection = DataProvider.GetSqlParameterCollection()
+                        SqlParams = DataProvider.GetSqlParameterCollection()
                         SqlParams.AddWithValue("@EmpID", dr("EmpID"))
                         SqlParams.AddWithValue("@Path", dr("Path"))
                         SqlParams.AddWithValue("@StoreID", dr("StoreID"))
@@ -709,7 +709,7 @@ Public Class HandleContacts
     ''' its length. Comma-separated text is split, sorted, trimmed and joined with ", ", keeping
     ''' only entries while the result stays under 500 characters. "Red,Blue" gives "Blue, Red".
     ''' </summary>
-    Public Function BuildOLToJxClassifications(ByVal TheValue, ByVal TheLen As Integer)
+    Public Function BuildOLToJxClassifications(ByVal TheValue As Object, ByVal TheLen As Integer)
         Dim Junx As String
         Dim strJX As String
         Dim GotOLs As ArrayList
@@ -975,7 +975,7 @@ Public Class HandleContacts
     ''' Nothing becomes DBNull. For "string", the text is cut to TheLen characters, so "ABCDEFGH"
     ''' with 6 gives "ABCDEF". Other types pass through unchanged.
     ''' </summary>
-    Private Function FixNulls(ByVal TheValue, ByVal TheType As String, ByVal TheLen As Integer)
+    Private Function FixNulls(ByVal TheValue As Object, ByVal TheType As String, ByVal TheLen As Integer)
         'Handles D) and Nulls for Extract
         If TheValue Is Nothing Then
             FixNulls = DBNull.Value

@@ -524,7 +524,7 @@ Public Class Progress
     ''' Starts the queue phase. ScanFolder is passed as the worker argument and also chooses the
     ''' window title.
     ''' </summary>
-    Public Sub GooseQue(ByVal ScanFolder As Boolean)
+    Public Sub GooseQue(Optional ByVal ScanFolder As Boolean = False)
         If ScanFolder Then
             Me.Text = "Ixrenia Outlook Import"
         Else
