@@ -218,6 +218,7 @@ Partial Public Class AddinModule
     Public Shared s_CurrentFolderFullName As String = ""
     Public Shared s_Calendar_Action_ClientID As Long = 0
     Public Shared s_CanDeleteActions As Boolean = True
+    Public Shared True_Add_In As Boolean = False
 
     Public Shared MyDebug As New Debug
     Private objOutlookEvents As OutlookItemEventsInspector
