@@ -31,14 +31,14 @@ Public Class FormHelp
         Try
             Dim helpItemUrl As String = String.Empty
             ' Any provider other than "ixrenia" (any letter case) gets the same hosted page,
-            ' whatever FormName is.
+            ' whatever FormName is. Every help address starts at the HelpURL setting.
             If AddinModule.s_IOutlookDataProvider.GetProviderName.ToLower <> "ixrenia" Then
-                helpItemUrl = "http://help.vendor-online.example/Default.htm#CloudEmailCalendar.htm "
+                helpItemUrl = AddinModule.GetConfigValue("HelpURL") & "Default.htm#CloudEmailCalendar.htm"
                 Helpers.LaunchBrowser(helpItemUrl)
             Else
-                helpItemUrl = "http://www.vendor.example/help/default.aspx?FormName=" & System.Web.HttpUtility.UrlEncode(FormName)
+                helpItemUrl = AddinModule.GetConfigValue("HelpURL") & "default.aspx?FormName=" & System.Web.HttpUtility.UrlEncode(FormName)
                 If FormName = "Outlook.EmailHandlingVideo" Then
-                    helpItemUrl = "http://videos.vendor.example/VideosDN/Videos/Email%20Handling%20Set%20Up.wmv"
+                    helpItemUrl = AddinModule.GetConfigValue("HelpURL") & "Videos/Email%20Handling%20Set%20Up.wmv"
                 End If
                 If helpItemUrl <> "" Then
                     ' Case-insensitive, so every video topic opens in the browser, not only

@@ -168,6 +168,7 @@ Partial Public Class frmAdvanced
                         ' first match is exported.
                         oMail = DirectCast(oResults1.Item(1), Outlook._MailItem)
                         oMail.SaveAs(strTemporaryPath & curRow.Item("EmailID").ToString & ".msg", Outlook.OlSaveAsType.olMSG)
+                        m_DT.Rows.Add(New Object() {oMail.Subject, curRow.Item("ActionID"), curRow.Item("EmailID"), oMail.EntryID})
                         EmailCount += 1
 
                     End If
@@ -225,7 +226,7 @@ Partial Public Class frmAdvanced
         UltraGrid2.DataSource = m_DT
         UltraGrid2.DisplayLayout.CaptionVisible = Infragistics.Win.DefaultableBoolean.True
         UltraGrid2.Text = "Fixed " & m_DT.Rows.Count.ToString & " Emails.  Double Click To View The Email"
-        MsgBox("Fixed " & tSaveStartTime.ToString & " Emails")
+        MsgBox("Fixed " & m_DT.Rows.Count.ToString & " Emails")
 
     End Sub
 

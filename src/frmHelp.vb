@@ -19,7 +19,7 @@ Public Class frmHelp
 
     Private Sub Nav(FormName As String)
         ' FormName is appended as is; every caller here passes a fixed name.
-        URL = "http://help.example/help/default.aspx?FormName=" & FormName
+        URL = AddinModule.GetConfigValue("HelpURL") & "default.aspx?FormName=" & FormName
         WebBrowser1.Navigate(URL, False)
     End Sub
 
