@@ -923,7 +923,7 @@ Public Class HandleContacts
                 ' BuildOLToJxClassifications.
                 SQLCmd.Parameters.AddWithValue("@Classification", BuildOLToJxClassifications(Item.Categories, 500))
 
-                SQLCmd.ExecuteReader()
+                SQLCmd.ExecuteNonQuery()
                 ' A nonzero return value is taken as the new ClientID. It is stored only on
                 ' contacts that have no ID yet, together with restricted = "0". The contact is
                 ' then saved so both properties persist.

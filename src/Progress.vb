@@ -313,6 +313,7 @@ Public Class Progress
                 End If
             End If
         Next
+        HandleContacts.RunningFromImport = False
         ' LastEntryID is Shared. A contact from an earlier run also triggers this write.
         If LastEntryID <> "" Then    'we processed some contacts
             HandleContacts.WriteContactLMT(Format(Now(), "M/d/yyyy h:mm tt"), LastFolderID, LastEntryID)
