@@ -624,7 +624,7 @@ Partial Public Class JXMail
             ThisItem.CC = BCC
 
             Dim newFileStrm As New System.IO.FileStream(NewFile, IO.FileMode.OpenOrCreate, IO.FileAccess.Read)
-            Dim ImageByte(newFileStrm.Length) As Byte
+            Dim ImageByte(newFileStrm.Length - 1) As Byte
             newFileStrm.Read(ImageByte, 0, Convert.ToInt32(newFileStrm.Length))
             newFileStrm.Close()
             newFileStrm.Dispose()
