@@ -18,7 +18,7 @@ Namespace OutlookHost
         Private ReadOnly m_ModuleArea As New Panel With {.Dock = DockStyle.Fill}
         Private ReadOnly m_List As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True, .HideSelection = False}
         Private ReadOnly m_Reading As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both}
-        Private ReadOnly m_FormArea As New Panel With {.Dock = DockStyle.Right, .Width = 420, .Visible = False}
+        Private ReadOnly m_FormArea As New Panel With {.Dock = DockStyle.Right, .Width = 460, .Visible = False}
         Private ReadOnly m_PaneArea As New Panel With {.Dock = DockStyle.Right, .Width = 380, .Visible = False}
         Private ReadOnly m_Status As New ToolStripStatusLabel
         Private ReadOnly m_PaneMenu As New ToolStripMenuItem("&Task panes")
@@ -272,6 +272,11 @@ Namespace OutlookHost
 
         Private Sub NewItem(type As Olk.OlItemType)
             Dim item = m_App.CreateItem(type)
+            If type = Olk.OlItemType.olAppointmentItem Then
+                Dim start = Today.AddHours(Math.Ceiling(Now.TimeOfDay.TotalHours * 2) / 2)
+                item.Start = start
+                item.End = start.AddMinutes(30)
+            End If
             item.Display()
         End Sub
 

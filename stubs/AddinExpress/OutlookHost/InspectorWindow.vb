@@ -44,6 +44,8 @@ Namespace OutlookHost
             End If
             m_Body.Text = Value("Body")
             m_Body.ReadOnly = isMail AndAlso Not isUnsent
+            m_Fields.TabIndex = 0
+            m_Body.TabIndex = 1
             Controls.Add(m_Body)
             Controls.Add(m_FormArea)
             Controls.Add(m_Fields)
@@ -88,6 +90,8 @@ Namespace OutlookHost
                 manager.ShowForms(m_Inspector, True, type, m_FormArea, m_FormArea)
             Next
             m_FormArea.Visible = m_FormArea.Controls.Cast(Of Control).Any(Function(c) c.Visible)
+            Dim first = m_Boxes.Values.Cast(Of TextBox).FirstOrDefault(Function(b) Not b.ReadOnly)
+            If first IsNot Nothing Then ActiveControl = first
         End Sub
 
         Protected Overrides Sub OnActivated(e As EventArgs)

@@ -107,6 +107,8 @@ Namespace OutlookHost
 
         Private Function RunHost(opts As Dictionary(Of String, String), addinPath As String) As Integer
             Application.EnableVisualStyles()
+            Trace.Listeners.Add(New TextWriterTraceListener(Console.Error))
+            Trace.AutoFlush = True
             Dim store = If(opts.ContainsKey("store"), opts("store"), Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "OutlookHost", "Store"))
             Directory.CreateDirectory(store)
             Log("store: " & Path.GetFullPath(store))
