@@ -156,8 +156,9 @@ Public Class ucCalendarExplorer
                                 propvalue = propAccessor.GetAppointmentExtendedProperty(CType(olApptthisCall, Outlook.AppointmentItem), AddinModule.s_TokenName)
                             End If
 
-                            ' Values must follow the column order added above.
-                            ds.Rows.Add(olApptthisCall.EntryID, propvalue, "", olApptthisCall.Start, If(olApptthisCall.Subject Is Nothing, "", olApptthisCall.Subject), olApptthisCall.IsRecurring)
+                            ' Values must follow the column order added above. Only appointments
+                            ' linked to an action get a row.
+                            If propvalue > 0 Then ds.Rows.Add(olApptthisCall.EntryID, propvalue, "", olApptthisCall.Start, If(olApptthisCall.Subject Is Nothing, "", olApptthisCall.Subject), olApptthisCall.IsRecurring)
 
                         End If
                     Next
