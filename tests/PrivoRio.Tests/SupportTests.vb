@@ -17,6 +17,9 @@ Public Class SupportTests
     Private ReadOnly m_Watch As String
     Private ReadOnly m_App As Outlook.Application
     Private m_Module As ADXAddinModule
+    ' The add-in's settings as they were before this test, put back afterwards.
+    Private ReadOnly m_Saved As Object() = {AddinModule.s_FolderWatcherName, AddinModule.s_FolderLastTS, AddinModule.s_FolderCloudSaveName,
+                                            AddinModule.s_Debug, AddinModule.s_Log, AddinModule.s_IOutlookDataProvider}
 
     Public Sub New()
         m_Dir = Path.Combine(Path.GetTempPath(), "PrivoRioSupport" & Guid.NewGuid().ToString("N"))
@@ -34,7 +37,12 @@ Public Class SupportTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_Module IsNot Nothing Then m_Module.DisconnectFromHost()
-        AddinModule.s_IOutlookDataProvider = Nothing
+        AddinModule.s_FolderWatcherName = m_Saved(0)
+        AddinModule.s_FolderLastTS = m_Saved(1)
+        AddinModule.s_FolderCloudSaveName = m_Saved(2)
+        AddinModule.s_Debug = m_Saved(3)
+        AddinModule.s_Log = m_Saved(4)
+        AddinModule.s_IOutlookDataProvider = m_Saved(5)
         Directory.SetCurrentDirectory(Path.GetTempPath())
         Try
             Directory.Delete(m_Dir, True)
