@@ -2,7 +2,7 @@ Imports System.IO
 
 ''' <summary>
 ''' The add-in's log, reached as AddinModule.MyDebug (or unqualified through Imports PrivoRio.Debug).
-''' Each entry is a row of TimeStamp, MsgType, Location and Message in s_Log (debug.xml) in the
+''' Each entry is a row of TimeStamp, Event, From and Message in s_Log (debug.xml) in the
 ''' watched folder, the table frmAdvanced shows. Errors are always written, other messages only
 ''' while Debug is YES. Before the watched folder is known, entries go to Trace only.
 ''' </summary>
@@ -31,8 +31,8 @@ Public Class Debug
                     dt.ReadXml(sFile)
                 Else
                     dt.Columns.Add("TimeStamp", GetType(DateTime))
-                    dt.Columns.Add("MsgType", GetType(String))
-                    dt.Columns.Add("Location", GetType(String))
+                    dt.Columns.Add("Event", GetType(String))
+                    dt.Columns.Add("From", GetType(String))
                     dt.Columns.Add("Message", GetType(String))
                 End If
                 dt.Rows.Add(Date.Now, MsgType, Location, Msg)
