@@ -113,7 +113,7 @@ Public Class ADXOlfrmCalendarItem
                 End Try
             End If
 
-            If frm.ShowDialog(Me) = DialogResult.OK AndAlso frm.m_ActionID > 0 Then
+            If frm.ShowDialog() = DialogResult.OK AndAlso frm.m_ActionID > 0 Then
                 If AddinModule.DataProvider.GetProviderName = "Ixrenia" Then
                     oProps = oAppt.UserProperties
                     oProp = oProps.Item(AddinModule.s_TokenName)
