@@ -792,7 +792,8 @@ Partial Class AddinModule
                 bIsSessionOpenByUser = True
             End If
 
-            If bIsSessionOpenByUser Then
+            ' Under Mono a program's main module is the runtime, so the path is kept as configured.
+            If bIsSessionOpenByUser AndAlso Type.GetType("Mono.Runtime") Is Nothing Then
                 ' A match also refreshes s_IxreniaPath. Any failure returns False.
                 s_IxreniaPath = System.Diagnostics.Process.GetProcessById(handle).MainModule.FileName
             End If

@@ -84,11 +84,11 @@ Partial Public Class AddinModule
 					If DS.Tables(0).Rows(0).Item("Mode").ToString = "" Then
 						If DS.Tables(0).Rows(0).Item("UseOutlookDefaults") = True Then
 							If blnHTml = True Then
-								' InStr is 1-based and returns the position of "<", so adding 5
-								' gives the 0-based index just past ">". Example: InStr 10 inserts
-								' at index 15. This search is case-sensitive, unlike the
-								' upper-cased search further down.
-								olMailItem.HTMLBody = olMailItem.HTMLBody.Insert(InStr(olMailItem.HTMLBody.ToString(), "<BODY>") + 5, DS.Tables(0).Rows(0).Item("body").ToString)
+								' The body goes just past the ">" that closes the opening body tag,
+								' found in any case and with any attributes (Outlook writes
+								' <body lang=...>).
+								Dim strHtml As String = olMailItem.HTMLBody.ToString()
+								olMailItem.HTMLBody = strHtml.Insert(strHtml.IndexOf(">", Math.Max(0, strHtml.ToUpper.IndexOf("<BODY"))) + 1, DS.Tables(0).Rows(0).Item("body").ToString)
 							Else
 								olMailItem.Body += vbCrLf & DS.Tables(0).Rows(0).Item("BodyTextOnly").ToString
 							End If
@@ -153,9 +153,10 @@ Partial Public Class AddinModule
 					If CBool(DS.Tables(0).Rows(0).Item("SendAfterCreate").ToString) = True Then
 						olMailItem.Send()
 						olMailItem.Close(Outlook.OlInspectorClose.olDiscard)
+					Else
+						olMailItem.Display()
+						OutlookApp.ActiveInspector.Activate()
 					End If
-					olMailItem.Display()
-					OutlookApp.ActiveInspector.Activate()
 					HandleLogMsg("Message", "HandleIPCCommand", "Created Email With ClientActionID = " & DS.Tables(0).Rows(0).Item("ClientActionID").ToString)
 				Case "TextMsg"
 					olMailItem = olApp.CreateItem(Outlook.OlItemType.olMailItem)

@@ -4,7 +4,7 @@ Module Server
         Dim IPCChannelNamePath As String = "ipc://" + IPCChannel
         Try
             Dim ChannelExists As Boolean = False
-            For Each IPCChannelName As Ipc.IpcServerChannel In ChannelServices.RegisteredChannels
+            For Each IPCChannelName As Ipc.IpcServerChannel In ChannelServices.RegisteredChannels.OfType(Of Ipc.IpcServerChannel)()
                 Dim iChannelString As String = IPCChannelName.GetChannelUri()
                 If iChannelString = IPCChannelNamePath Then
                     ChannelExists = True
@@ -20,7 +20,8 @@ Module Server
                 props("portName") = IPCChannel
                 props("exclusiveAddressUse") = False
                 ChannelServices.RegisterChannel(New Ipc.IpcServerChannel(props, Nothing), False)
-                Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(ImplementationClass), "server.rem", Runtime.Remoting.WellKnownObjectMode.Singleton)
+                ' The service stays registered after KillServer; a second registration would throw.
+                If Not Runtime.Remoting.RemotingConfiguration.GetRegisteredWellKnownServiceTypes().Any(Function(w) w.ObjectUri = "server.rem") Then Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(ImplementationClass), "server.rem", Runtime.Remoting.WellKnownObjectMode.Singleton)
             End If
             If My.Computer.FileSystem.FileExists(AddinModule.s_FolderWatcherName & "IPCChannel") = False Then
                 My.Computer.FileSystem.WriteAllText(AddinModule.s_FolderWatcherName & "IPCChannel", IPCChannelNamePath, True)
@@ -38,7 +39,7 @@ Module Server
     End Sub
     Public Sub KillServer()
         Try
-            For Each c As Ipc.IpcServerChannel In ChannelServices.RegisteredChannels
+            For Each c As Ipc.IpcServerChannel In ChannelServices.RegisteredChannels.OfType(Of Ipc.IpcServerChannel)()
                 'Converts to String for comparison
                 If c.GetChannelUri() = "ipc://" & AddinModule.s_IPCChannelName Then
                     ChannelServices.UnregisterChannel(c)
