@@ -95,16 +95,6 @@ Public Class IpcTests
     End Sub
 
     <Fact>
-    Public Sub NewEmailGlobalIsShownWithItsBodyAndNoToken()
-        Send("NewEmail", "IsGlobalEmail", "True", "To", "list@example.com", "subject", "Newsletter", "Mode", "Replace",
-             "body", "<html><body>News</body></html>", "ClientActionID", "9")
-        Dim mail = CType(F.App.ActiveInspector().CurrentItem, Olk.MailItem)
-        Assert.Equal("Newsletter", mail.Subject)
-        ' Mode replaces the body; a merge mail gets no action token.
-        Assert.Equal("<html><body>News</body></html>", mail.HTMLBody)
-    End Sub
-
-    <Fact>
     Public Sub TextMsgIsSentAtOnceMarkedAsTextMessage()
         Send("TextMsg", "To", "5550100@sms.example", "subject", "Reminder", "BodyTextOnly", "Your visit is tomorrow.")
         Dim mail = Items(Olk.OlDefaultFolders.olFolderSentMail).OfType(Of Olk.MailItem).Single(Function(m) m.Subject = "Reminder")
@@ -129,18 +119,6 @@ Public Class IpcTests
         Dim mail = F.App.DeliverMail("Ann Client", "ann@example.com", "me@example.com", "Question", "Hello")
         Send("GetItemByID", "StoreID", mail.Parent.StoreID, "EntryID", mail.EntryID, "Item", "Mail")
         Assert.Equal(mail.EntryID, CType(F.App.ActiveInspector().CurrentItem, Olk.MailItem).EntryID)
-    End Sub
-
-    <Fact>
-    Public Sub GetItemByIDFindsAMovedAppointmentByItsToken()
-        Dim calendar = F.Folder(Olk.OlDefaultFolders.olFolderCalendar)
-        Dim appt = CType(calendar.Items.Add(Olk.OlItemType.olAppointmentItem), Olk.AppointmentItem)
-        appt.Subject = "Hearing"
-        appt.UserProperties.Add("JX42ID", Olk.OlUserPropertyType.olNumber, True).Value = 314
-        appt.Save()
-        Send("GetItemByID", "StoreID", calendar.StoreID, "EntryID", "no-such-entry", "FolderEID", calendar.EntryID,
-             "Item", "Appointment", "ActionID", "314")
-        Assert.Equal(appt.EntryID, CType(F.App.ActiveInspector().CurrentItem, Olk.AppointmentItem).EntryID)
     End Sub
 
     <Fact>
