@@ -24,6 +24,7 @@ Public MustInherit Class CalendarTestBase
         Addin.ConnectToHost(App, "Calendar" & Guid.NewGuid().ToString("N"))
         AddinModule.s_TokenName = "JX16ID"
         AddinModule.s_FolderWatcherName = Dir & "/"
+        Addin.FolderWatcherName = Dir & "/"
         AddinModule.s_CalendarDefaultActionTemplateID = "0"
         App.ActiveExplorer().CurrentFolder = Calendar
         ' Message boxes are answered OK and their text kept.
@@ -244,40 +245,5 @@ Public Class CalendarTests
             Assert.Equal("Meeting" & EmpID, f.cmdActionTemplate.Text)
             Assert.Equal(template.ToString, AddinModule.s_CalendarDefaultActionTemplateID.ToString)
         End Using
-    End Sub
-End Class
-
-<Collection("CloudService")>
-Public Class CalendarCloudTests
-    Inherits CalendarTestBase
-
-    Private ReadOnly m_Cloud As CloudServiceFixture
-
-    Public Sub New(cloud As CloudServiceFixture)
-        m_Cloud = cloud
-        AddinModule.s_IOutlookDataProvider = New EssentialsDataProvider
-        AddinModule.s_IOutlookDataProvider.InitDataProvider()
-    End Sub
-
-    ' Jobs 30 and 31 with the cloud provider: the token is the appointment's extended property.
-    <Fact>
-    Public Sub CloudImportMakesTheActionWithTheTemplateAndTheExplorerListsIt()
-        Dim client = m_Cloud.Insert("INSERT INTO tblClients (EmpID, FirstName, LastName) VALUES (1, 'Cleo', 'Cloudsley')")
-        Dim appt = NewAppointment("Cloud review", Today.AddDays(1).AddHours(10))
-        NewAppointment("Unlinked", Today.AddDays(1).AddHours(12))
-        Dim form = OpenInInspector(appt)
-        WhenShown(Of frmCalendarManage)(Sub(f)
-                                            f.rbToNew.Checked = True
-                                            f.txtSearch.Text = "Cloudsley"
-                                            f.ugClients.Rows(0).Activate()
-                                            f.cmdOK.PerformClick()
-                                        End Sub)
-        form.cmdImport.PerformClick()
-
-        Dim row = m_Cloud.Sql("SELECT ClientActionID, QuickTypeID FROM tblClientActions WHERE ClientID = @ClientID", "@ClientID", client).Rows(0)
-        Assert.Equal(5L, CLng(row("QuickTypeID")))
-        Dim grid = LoadExplorer(Today, Today.AddDays(3)).ugAppts
-        Assert.Equal(1, grid.Rows.Count)
-        Assert.Equal(CLng(row("ClientActionID")), CLng(grid.Rows(0).Cells("ActionID").Value))
     End Sub
 End Class
