@@ -1,3 +1,3 @@
--- spGetActionTemplates: the action templates, then their categories.
+-- spGetActionTemplates: the action templates, then their categories (templates without one are listed apart).
 SELECT QuickTypeCategory, QuickTypeID, QuickTypeName FROM tblQuickTypes ORDER BY QuickTypeCategory, QuickTypeName;
-SELECT DISTINCT QuickTypeCategory FROM tblQuickTypes ORDER BY QuickTypeCategory;
+SELECT DISTINCT QuickTypeCategory FROM tblQuickTypes WHERE QuickTypeCategory IS NOT NULL ORDER BY QuickTypeCategory;
