@@ -38,18 +38,35 @@ Public Class DuplexSyncProxy
     Private Shared Sub Send(ByVal CallForUpdates As Boolean)
         Try
             SyncLock s_Lock
-                If Not OpenChannel() Then Exit Sub
                 Dim local As New SQLCompact
-                Dim OfficeID As Guid = Guid.Parse(local.GetOptionValue("OfficeID", Guid.Empty.ToString))
-                Dim UserID As Guid = Guid.Parse(local.GetOptionValue("EmpIDGuid", Guid.Empty.ToString))
+                ' Saved at sign-in (SQLCompact.SaveSender); Guid.Empty while nobody has signed in.
+                Dim OfficeID As Guid = Guid.Empty
+                Dim UserID As Guid = Guid.Empty
+                Guid.TryParse(local.GetOptionValue("OfficeID", ""), OfficeID)
+                Guid.TryParse(local.GetOptionValue("EmpIDGuid", ""), UserID)
                 Dim AutoSync As Boolean = (AddinModule.s_ContactSyncOption = "ON")
                 Dim LastSyncTS As Integer = CInt(local.GetLastSyncTableTS)
                 Dim LastEmailSyncTS As Integer = CInt(local.GetLastEmalTableTS)
-                If CallForUpdates Then
-                    s_Channel.SubscriberCallForUpdates(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
-                Else
-                    s_Channel.Subscribe(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
-                End If
+                ' The channel work runs on a thread of its own: under Mono a call on the channel
+                ' leaves an ambient transaction on its thread, and the local cache's connections
+                ' opened later on that thread would enlist in it and keep the file locked.
+                Dim failure As Exception = Nothing
+                Dim worker As New Threading.Thread(Sub()
+                                                       Try
+                                                           If Not OpenChannel() Then Exit Sub
+                                                           If CallForUpdates Then
+                                                               s_Channel.SubscriberCallForUpdates(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
+                                                           Else
+                                                               s_Channel.Subscribe(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
+                                                           End If
+                                                       Catch ex As Exception
+                                                           failure = ex
+                                                       End Try
+                                                   End Sub)
+                worker.IsBackground = True
+                worker.Start()
+                worker.Join()
+                If failure IsNot Nothing Then Throw failure
                 AddinModule.MyDebug.HandleLogMsg("Message", "DuplexSyncProxy", IIf(CallForUpdates, "SubscriberCallForUpdates", "Subscribe") & " LastSyncTS=" & LastSyncTS & " LastEmailSyncTS=" & LastEmailSyncTS)
             End SyncLock
         Catch ex As Exception

@@ -50,25 +50,16 @@ Public Class ContactsTests
         Return If(found.Count = 0, Nothing, CType(found.Item(1), Outlook.ContactItem))
     End Function
 
-    ''' <summary>Runs the Progress form on a UI thread of its own until it closes itself.</summary>
+    ''' <summary>Runs the Progress form on the tests' UI thread until it closes itself.</summary>
     Private Sub RunProgress(start As Action(Of Progress))
-        Dim failure As Exception = Nothing
-        Dim ui As New Thread(Sub()
-                                 Try
-                                     Dim frm As New Progress
-                                     frm.SetInitSync("")
-                                     frm.SetFolder(Contacts)
-                                     frm.SetOlApp(App)
-                                     start(frm)
-                                     If Not frm.IsDisposed Then Application.Run(frm)
-                                 Catch ex As Exception
-                                     failure = ex
-                                 End Try
-                             End Sub)
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.Start()
-        Assert.True(ui.Join(TimeSpan.FromSeconds(60)), "the Progress form did not close")
-        If failure IsNot Nothing Then Throw failure
+        TestUiThread.RunForm(Function()
+                                 Dim frm As New Progress
+                                 frm.SetInitSync("")
+                                 frm.SetFolder(Contacts)
+                                 frm.SetOlApp(App)
+                                 start(frm)
+                                 Return frm
+                             End Function)
     End Sub
 
     <Fact>
@@ -163,3 +154,138 @@ Public Class ContactsTests
         Assert.Equal(0, Db.Sql("SELECT ClientID FROM tblClients WHERE LastName = 'Offline-Sync'").Rows.Count)
     End Sub
 End Class
+
+' The cloud's push (job 29): DuplexSyncProxy subscribes over net.tcp to the cloud service stand-in
+' (CloudService.exe, started on free loopback ports over a CRM data file of its own), the service
+' answers through EssentialsDuplex.UpdateData into the local cache, and the Progress form's cloud
+' import writes the pushed contact into the synced folder. It shares the add-in's settings with the
+' tests above, so it runs in their collection, one at a time.
+<Collection("CrmDatabase")>
+Public Class CloudContactsTests
+    Implements IDisposable
+    Private ReadOnly Folder As String
+    Private ReadOnly CrmFile As String
+    Private ReadOnly Service As Process
+
+    Public Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "cloudcontacts-" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(Folder)
+        CrmFile = Folder & "crm.db"
+        Dim crm As New CrmDatabase.CrmStore(CrmFile)
+        crm.RunSql("INSERT INTO tblClients (ClientID, EmpID, FirstName, LastName, Email1Address) VALUES (9301, 41, 'Cleo', 'Cloud-Sync', 'cleo@cloud.example'); " &
+                   "INSERT INTO tblOutlookContactsSync (ClientID, EmpID, Mode, FirstName, LastName, Email1Address, TableTS) VALUES (9301, 41, 'I', 'Cleo', 'Cloud-Sync', 'cleo@cloud.example', 3)", New Dictionary(Of String, Object))
+        Dim tcpPort = FreePort()
+        Dim exe = Path.Combine(RepoRoot(), "stubs", "CloudService", "bin", "Debug", "net48", "CloudService.exe")
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ --db """ & CrmFile & """ --httpport " & FreePort() & " --tcpport " & tcpPort & " --empid 41")
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        Service = Process.Start(psi)
+        Dim line = Service.StandardOutput.ReadLine()
+        Assert.StartsWith("CloudService ready", line)
+        AddinModule.s_WCFDuplexEndpoint = line.Split(","c)(2)
+        AddinModule.s_FolderWatcherName = Folder
+        AddinModule.s_ContactSyncOption = "ON"
+        If AddinExpress.MSO.ADXAddinModule.CurrentInstance Is Nothing Then Dim host As New AddinModule
+        CType(AddinExpress.MSO.ADXAddinModule.CurrentInstance, AddinModule).EssentialsSDFConnection = ""
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    Private Shared Function RepoRoot() As String
+        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
+            d = d.Parent
+        End While
+        Return d.FullName
+    End Function
+
+    <Fact>
+    Public Sub TheCloudsPushReachesTheLocalCacheAndTheSyncedFolder()
+        DuplexSyncProxy.SendSubscribtion()
+        Assert.True(DuplexSyncProxy.ChannelIsOpen())
+        Dim cache As New SQLCompact
+        Dim rows As DataTable = Nothing
+        For i = 1 To 100
+            rows = cache.GetDataSet("Select * from tblOutlookContactsSync Where Processed=0", Nothing).Tables(0)
+            If rows.Rows.Count > 0 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(1, rows.Rows.Count)
+        Assert.Equal(9301, CInt(rows.Rows(0)("ClientID")))
+        Assert.Equal("Cloud-Sync", rows.Rows(0)("LastName"))
+
+        Dim app As New Outlook.Application(Folder & "store")
+        Dim contacts = app.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
+        AddinModule.s_IOutlookDataProvider = New EssentialsDataProvider
+        TestUiThread.RunForm(Function()
+                                 Dim frm As New Progress
+                                 frm.SetFolder(contacts)
+                                 frm.SetOlApp(app)
+                                 frm.SetMode("Essentials")
+                                 frm.GooseImportEssentails()
+                                 frm.Show()
+                                 Return frm
+                             End Function)
+        Dim found = contacts.Items.Restrict("[ID] = '9301'")
+        Assert.Equal(1, found.Count)
+        Assert.Equal("Cleo", CType(found.Item(1), Outlook.ContactItem).FirstName)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DuplexSyncProxy.ForceAbort()
+        If Not Service.HasExited Then Service.Kill()
+        Service.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' One UI thread for the forms of these tests, pumping messages for the whole test run. Mono's
+''' WinForms posts every BackgroundWorker's completion through one control made on the first thread
+''' that used a form, so a form run on a later thread never hears that its worker finished.
+''' </summary>
+Friend Module TestUiThread
+    Private s_Control As Control
+
+    Private Function UiControl() As Control
+        SyncLock GetType(TestUiThread)
+            If s_Control Is Nothing Then
+                Dim ready As New ManualResetEvent(False)
+                Dim ui As New Thread(Sub()
+                                         s_Control = New Control
+                                         s_Control.CreateControl()
+                                         ready.Set()
+                                         Application.Run()
+                                     End Sub)
+                ui.SetApartmentState(ApartmentState.STA)
+                ui.IsBackground = True
+                ui.Start()
+                ready.WaitOne()
+            End If
+            Return s_Control
+        End SyncLock
+    End Function
+
+    ''' <summary>Makes and starts a form on the UI thread and waits (a minute at most) until it closes.</summary>
+    Public Sub RunForm(start As Func(Of Form))
+        Dim closed As New ManualResetEvent(False)
+        Dim failure As Exception = Nothing
+        UiControl().Invoke(New Action(Sub()
+                                          Try
+                                              Dim frm = start()
+                                              AddHandler frm.FormClosed, Sub() closed.Set()
+                                              If frm.IsDisposed Then closed.Set()
+                                          Catch ex As Exception
+                                              failure = ex
+                                              closed.Set()
+                                          End Try
+                                      End Sub))
+        Assert.True(closed.WaitOne(TimeSpan.FromSeconds(60)), "the form did not close")
+        If failure IsNot Nothing Then Throw failure
+    End Sub
+End Module
