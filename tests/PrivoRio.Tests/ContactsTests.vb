@@ -182,6 +182,8 @@ Public Class CloudContactsTests
         Service = Process.Start(psi)
         Dim line = Service.StandardOutput.ReadLine()
         Assert.StartsWith("CloudService ready", line)
+        ' an address stamp taken, so the new client's address gets one above the cache's starting stamp (1)
+        crm.RunSql("INSERT INTO tblCloudEmailAddresses (ClientID, EmailAddress, IsDeleted, TableTS) VALUES (0, 'old@cloud.example', 1, 1)", New Dictionary(Of String, Object))
         AddinModule.s_WCFDuplexEndpoint = line.Split(","c)(2)
         AddinModule.s_FolderWatcherName = Folder
         AddinModule.s_ContactSyncOption = "ON"
@@ -219,6 +221,7 @@ Public Class CloudContactsTests
         Assert.Equal(1, rows.Rows.Count)
         Assert.Equal(9301, CInt(rows.Rows(0)("ClientID")))
         Assert.Equal("Cloud-Sync", rows.Rows(0)("LastName"))
+        Assert.Equal("cleo@cloud.example", cache.GetDataSet("Select EmailAddress from tblEmailAddressLookup Where ClientID = 9301", Nothing).Tables(0).Rows(0)(0))
 
         Dim app As New Outlook.Application(Folder & "store")
         Dim contacts = app.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
