@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports Olk = Microsoft.Office.Interop.Outlook
 Imports PrivoRio
 
 ''' <summary>
@@ -19,9 +20,19 @@ Public Class MailTests
     Private ReadOnly m_Ann As Long
     Private ReadOnly m_AnnAddress As String
     Private ReadOnly m_Phone As String
+    Private ReadOnly m_CurrentDirectory As String = Directory.GetCurrentDirectory()
+
+    ' The add-in's Shared settings these tests set, given back afterwards (a later test may start the add-in).
+    Private Shared ReadOnly s_Settings As String() = {"s_ConnectionString", "s_EmpID", "s_EmailHandling", "s_TokenName", "s_TokenText",
+        "s_TokenLookFor", "s_TokenPlainText", "s_FolderWatcherName", "s_FolderLastTS", "s_SaveClientDocPath",
+        "s_SaveEmailMessageStorePath", "s_CanDeleteActions", "s_IOutlookDataProvider"}
+    Private ReadOnly m_Settings As New Dictionary(Of String, Object)
 
     Public Sub New(db As CrmDatabaseFixture)
         m_Db = db
+        For Each name In s_Settings
+            m_Settings(name) = GetType(AddinModule).GetField(name).GetValue(Nothing)
+        Next
         m_Dir = Path.Combine(Path.GetTempPath(), "PrivoRioMail" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(m_Dir)
         m_EmpID = db.Insert("insert into tblEmployees (FirstName, LastName, EmailAddress) values ('Eve', 'Lee', 'eve@firm.example')")
@@ -35,7 +46,7 @@ Public Class MailTests
         Dim adx As New AddinExpress.MSO.ADXAddinModule()
         AddinModule.s_ConnectionString = db.ConnectionString
         AddinModule.s_EmpID = m_EmpID
-        AddinModule.s_EmailHandling = "ALL"
+        AddinModule.s_EmailHandling = "ON"
         AddinModule.s_TokenName = "JX42ID"
         AddinModule.s_TokenText = "<br><hr><font face=""Arial"" size=""1"" color=""#CCCCCC"">(JX42ID: [xxx])</font>"
         AddinModule.s_TokenLookFor = "(JX42ID: ["
@@ -50,7 +61,10 @@ Public Class MailTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.SetCurrentDirectory(Path.GetTempPath())
+        For Each setting In m_Settings
+            GetType(AddinModule).GetField(setting.Key).SetValue(Nothing, setting.Value)
+        Next
+        Directory.SetCurrentDirectory(m_CurrentDirectory)
         Try
             Directory.Delete(m_Dir, True)
         Catch ex As IOException
@@ -316,4 +330,54 @@ Public Class MailTests
         Assert.Equal(stamp, CDate(line.Split(","c)(0)))
     End Sub
 #End Region
+End Class
+
+''' <summary>
+''' The mail jobs from the add-in's start (AddinFixture): Configuration.xml from the CRM, then Outlook's
+''' own events (NewMailEx, ItemSend) set off the filing, with the SQL Server provider.
+''' </summary>
+<Collection("CrmDatabase")>
+Public Class MailFromStartTests
+    Private ReadOnly Db As CrmDatabaseFixture
+
+    Public Sub New(db As CrmDatabaseFixture)
+        Me.Db = db
+        AddinFixture.ClearWatchedFolder()
+    End Sub
+
+    <Fact>
+    Public Sub NewMailAndSentMailAreFiledByTheRunningAddin()
+        Dim empID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
+        Dim address = "kim" & empID & "@client.example"
+        Dim kim = Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Kim', 'Park', @Address)", "@EmpID", empID, "@Address", address)
+        Using f As New AddinFixture
+            f.Start()
+            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "ON",
+                                            "SupportID", "42", "IPCChannelName", "privorio-mail-" & empID, "IxreniaPath", "/nowhere/crm.exe",
+                                            "ClientDocPath", Path.Combine(f.StoreFolder, "docs"))
+            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
+            ' Handling switched on: Timer1's two ticks read what came while Outlook was closed and end the start.
+            f.Addin.Timer1.Interval = 50
+            Assert.True(f.PumpUntil(Function() AddinModule.s_InitIsComplete AndAlso Not f.Addin.Timer1.Enabled), "the start did not complete")
+            Dim filed = Function(entryID As String) Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", entryID)
+
+            ' Job 7: a mail arrives; NewMailEx arms the batch timer, the worker files it.
+            Dim received = f.App.DeliverMail("Kim Park", address, "eve@firm.example", "Papers", "Attached.")
+            f.Addin.TimerOutlookNewEmailEvent.Interval = 50
+            Assert.True(f.PumpUntil(Function() filed(received.EntryID).Rows.Count = 1), "the new mail was not filed")
+            Assert.Equal(kim, CLng(filed(received.EntryID).Rows(0)("ClientID")))
+
+            ' Jobs 6 and 8: a mail sent to the client gets its token on ItemSend and is filed from Sent Items.
+            Dim mail = CType(f.App.CreateItem(Olk.OlItemType.olMailItem), Olk.MailItem)
+            mail.Recipients.Add(address)
+            mail.Subject = "Reply"
+            mail.HTMLBody = "<html><body>Thanks.</body></html>"
+            mail.Send()
+            Assert.Contains("(JX42ID: [", mail.HTMLBody)
+            f.Addin.SentItemsTimer.Interval = 50
+            f.Addin.TimerOutlookSentItemsEvent.Interval = 50
+            Assert.True(f.PumpUntil(Function() filed(mail.EntryID).Rows.Count = 1), "the sent mail was not filed")
+            Assert.Equal("SentItems", filed(mail.EntryID).Rows(0)("InFolder"))
+        End Using
+    End Sub
 End Class
