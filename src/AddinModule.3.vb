@@ -655,11 +655,13 @@ Partial Class AddinModule
     End Sub
 
     ''' <summary>
-    ''' Mono's polling watcher never raises Renamed: a file renamed into the folder comes as
-    ''' Created (its Name may be the full path). The names the CRM renames in go on as a rename.
+    ''' Under Mono, File.Move (and so RenameFile) links the new name and drops the old one, so a file
+    ''' renamed into the folder comes as Created. The names renamed into the watched folder itself go
+    ''' on as a rename; files written in its subfolders (templates, merge copies) are not renames.
     ''' </summary>
     Private Sub WatchFolderCreated(ByVal source As Object, ByVal e As System.IO.FileSystemEventArgs)
         Dim sName As String = Path.GetFileName(e.FullPath)
+        If Path.GetFullPath(Path.GetDirectoryName(e.FullPath)).TrimEnd(Path.DirectorySeparatorChar) <> Path.GetFullPath(m_objFolderWatcher.Path).TrimEnd(Path.DirectorySeparatorChar) Then Exit Sub
         If sName = "Configuration.xml" OrElse sName.EndsWith(".oft") OrElse sName.EndsWith(".msg") Then
             WatchFolderRename(source, New System.IO.RenamedEventArgs(e.ChangeType, Path.GetDirectoryName(e.FullPath), sName, ""))
         End If
