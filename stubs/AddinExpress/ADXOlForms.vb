@@ -135,6 +135,9 @@ Namespace AddinExpress.OL
             MyBase.Show()
             BringToFront()
             RaiseEvent ADXAfterFormShow()
+            ' An embedded form is not a top-level window, so WinForms never activates it: the
+            ' host activates it as it shows it, as Outlook does for the form in the active window.
+            OnActivated(EventArgs.Empty)
         End Sub
 
         Friend Sub RaiseSelectionChange()

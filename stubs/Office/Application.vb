@@ -441,11 +441,12 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property WindowState As OlWindowState = OlWindowState.olNormalWindow
 
-        ''' <summary>HTML mail is edited in the HTML editor, anything else in the Word editor.</summary>
+        ''' <summary>HTML mail is edited in the HTML editor, plain-text mail in the text editor, anything else in the RTF editor.</summary>
         Public ReadOnly Property EditorType As OlEditorType
             Get
                 Dim m = TryCast(m_Item, _MailItem)
                 If m IsNot Nothing AndAlso m.BodyFormat = OlBodyFormat.olFormatHTML Then Return OlEditorType.olEditorHTML
+                If m IsNot Nothing AndAlso m.BodyFormat = OlBodyFormat.olFormatPlain Then Return OlEditorType.olEditorText
                 Return OlEditorType.olEditorRTF
             End Get
         End Property
