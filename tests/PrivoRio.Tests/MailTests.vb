@@ -5,9 +5,8 @@ Imports PrivoRio
 
 ''' <summary>
 ''' Filing mail (jobs 6 to 17) through EmailHandler and the mail forms, with the SQL Server provider
-''' against the CRM database stand-in (CrmDatabaseFixture) and the Outlook stand-in over a store in a
-''' temporary folder. Each test works as its own employee with its own client, so the shared database
-''' holds no rows that another test counts.
+''' against a CRM database stand-in of its own (CrmDatabaseFixture, so no other test's rows move)
+''' and the Outlook stand-in over a store in a temporary folder.
 ''' </summary>
 <Collection("CrmDatabase")>
 Public Class MailTests
@@ -28,7 +27,8 @@ Public Class MailTests
         "s_SaveEmailMessageStorePath", "s_CanDeleteActions", "s_IOutlookDataProvider"}
     Private ReadOnly m_Settings As New Dictionary(Of String, Object)
 
-    Public Sub New(db As CrmDatabaseFixture)
+    Public Sub New()
+        Dim db As New CrmDatabaseFixture
         m_Db = db
         For Each name In s_Settings
             m_Settings(name) = GetType(AddinModule).GetField(name).GetValue(Nothing)
@@ -65,6 +65,7 @@ Public Class MailTests
             GetType(AddinModule).GetField(setting.Key).SetValue(Nothing, setting.Value)
         Next
         Directory.SetCurrentDirectory(m_CurrentDirectory)
+        m_Db.Dispose()
         Try
             Directory.Delete(m_Dir, True)
         Catch ex As IOException
@@ -338,11 +339,16 @@ End Class
 ''' </summary>
 <Collection("CrmDatabase")>
 Public Class MailFromStartTests
-    Private ReadOnly Db As CrmDatabaseFixture
+    Implements IDisposable
 
-    Public Sub New(db As CrmDatabaseFixture)
-        Me.Db = db
+    Private ReadOnly Db As New CrmDatabaseFixture
+
+    Public Sub New()
         AddinFixture.ClearWatchedFolder()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Db.Dispose()
     End Sub
 
     <Fact>
