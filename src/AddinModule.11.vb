@@ -425,6 +425,8 @@ Partial Public Class AddinModule
                         objSentItemsEvent = New OutlookItemsEventsSentItems(Me)
                     End If
 
+                    nspMAPI = OutlookApp.GetNamespace("MAPI")
+                    _MAPIfolder = nspMAPI.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
                     objSentItemsEvent.ConnectTo(_MAPIfolder, True)
 
                 Catch ex As Exception
