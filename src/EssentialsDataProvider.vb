@@ -91,7 +91,7 @@ Public Class EssentialsDataProvider
         AddinModule.s_WCFEndpoint = ""
 
         'Close any open dialogs
-        For Each frm As Form In Application.OpenForms
+        For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList
             If frm.Name = "EssentialsOptions" Then
                 frm.Close()
             End If

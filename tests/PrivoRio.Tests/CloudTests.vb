@@ -1,0 +1,289 @@
+' The cloud provider's jobs (issue 11): sign-in, options, upload of the saved .msg files, retry of
+' missed mail, recovery of mail whose .msg the cloud never got. Each test goes through the add-in's
+' own code (its dialogs, its window messages, EssentialsDataProvider and SQLCompact) against the
+' cloud service stand-in, which CloudServiceFixture runs in the test process.
+Imports System.Windows.Forms
+Imports CloudService
+Imports PrivoRio
+
+''' <summary>
+''' The cloud service stand-in on the address the tests' app.config gives the add-in's WCF client,
+''' over a new CRM file holding employee 1 and an action template; and the add-in module connected
+''' to an Outlook stand-in store, with the cloud provider and its folders in a temporary directory.
+''' </summary>
+Public Class CloudServiceFixture
+    Implements IDisposable
+
+    Public ReadOnly Root As String
+    Public ReadOnly Settings As CloudSettings
+    Public ReadOnly App As Microsoft.Office.Interop.Outlook.Application
+    Public ReadOnly Addin As AddinModule
+    Private ReadOnly m_Settings As New Dictionary(Of Reflection.FieldInfo, Object)
+
+    Public Sub New()
+        ' The add-in's shared settings as the other test classes left them, put back in Dispose.
+        For Each f In GetType(AddinModule).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If f.Name.StartsWith("s_") AndAlso Not f.IsInitOnly AndAlso Not f.IsLiteral Then m_Settings(f) = f.GetValue(Nothing)
+        Next
+        Root = Path.Combine(Path.GetTempPath(), "cloud-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(Root, "InQue"))
+        Settings = New CloudSettings With {.HttpPort = 48733, .TcpPort = 48734, .CrmDatabase = Path.Combine(Root, "crm.db"), .MsgFolder = Path.Combine(Root, "cloud")}
+        ' Opening the hosts under Mono leaves an ambient transaction on the opening thread, which the
+        ' cache database's connections would join: they are opened on a thread of their own.
+        Dim host As New Threading.Thread(Sub() CloudServer.Start(Settings))
+        host.Start()
+        host.Join()
+        Sql("Insert Into tblEmployees (EmpID, FirstName, LastName, EmailAddress) Values (1, 'Pat', 'Lee', 'pat@firm.test')")
+        Sql("Insert Into tblQuickTypes (QuickTypeID, QuickTypeName) Values (5, 'Correspondence')")
+        App = New Microsoft.Office.Interop.Outlook.Application(Path.Combine(Root, "store"), "Pat Lee", "pat@firm.test")
+        Addin = New AddinModule
+        Addin.ConnectToHost(App, "Cloud" & Guid.NewGuid().ToString("N"))
+        ' The add-in's settings file selects the SQL Server provider: the cloud provider and its
+        ' folders are set here as AddinModule.DataProvider and FolderWatcherName set them for it.
+        Addin.FolderWatcherName = Path.Combine(Root, "InQue") & "/"
+        AddinModule.s_CommonFolder = Path.Combine(Root, "InQue")
+        AddinModule.s_FolderCloudSaveName = Root & "/"
+        AddinModule.s_IOutlookDataProvider = New EssentialsDataProvider
+        AddinModule.s_IOutlookDataProvider.InitDataProvider()
+    End Sub
+
+    ''' <summary>Runs SQL on the CRM file behind the service; its last result set, or Nothing.</summary>
+    Public Function Sql(text As String, ParamArray nameValues As Object()) As DataTable
+        Dim values As New Dictionary(Of String, Object)
+        For i As Integer = 0 To nameValues.Length - 2 Step 2
+            values(CStr(nameValues(i))) = nameValues(i + 1)
+        Next
+        Dim ds As DataSet = CloudServer.Data.Store.RunSql(text, values).DataSet
+        If ds.Tables.Count = 0 Then Return Nothing
+        Return ds.Tables(ds.Tables.Count - 1)
+    End Function
+
+    Public Function Insert(text As String, ParamArray nameValues As Object()) As Long
+        Return CLng(Sql(text & "; SELECT last_insert_rowid() AS ID", nameValues).Rows(0)(0))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Addin.DisconnectFromHost()
+        Catch
+        End Try
+        CloudServer.Stop()
+        For Each kv In m_Settings
+            kv.Key.SetValue(Nothing, kv.Value)
+        Next
+    End Sub
+End Class
+
+<CollectionDefinition("CloudService")>
+Public Class CloudServiceCollection
+    Implements ICollectionFixture(Of CloudServiceFixture)
+End Class
+
+<Collection("CloudService")>
+Public Class CloudTests
+    Private ReadOnly m_Cloud As CloudServiceFixture
+
+    Public Sub New(cloud As CloudServiceFixture)
+        m_Cloud = cloud
+    End Sub
+
+    Private ReadOnly Property Provider As EssentialsDataProvider
+        Get
+            Return DirectCast(AddinModule.DataProvider, EssentialsDataProvider)
+        End Get
+    End Property
+
+    ''' <summary>Lets the add-in's posted window messages, timers and workers run until done.</summary>
+    Private Shared Function Pump(done As Func(Of Boolean), seconds As Integer) As Boolean
+        Dim until As Date = Date.Now.AddSeconds(seconds)
+        Do Until done() OrElse Date.Now > until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return done()
+    End Function
+
+    ''' <summary>Signs in through the dialog as a person does: both fields, then the OK button. A
+    ''' message box the add-in shows meanwhile is closed and fails the test with its text.</summary>
+    Private Function SignIn(user As String, password As String) As frmAuthorize
+        Dim boxes As New List(Of String)
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList
+                                       Dim text = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                       boxes.Add(If(text Is Nothing, box.Text, CStr(text.GetValue(box))))
+                                       box.Close()
+                                   Next
+                               End Sub
+            t.Start()
+            Dim f As New frmAuthorize
+            f.Show()
+            f.txtUserName.Text = user
+            f.txtPassword.Text = password
+            f.cmdOK.PerformClick()
+            Application.DoEvents()
+            Assert.True(boxes.Count = 0, String.Join(vbCrLf, boxes))
+            Return f
+        End Using
+    End Function
+
+    Private Shared Function Local(text As String, ParamArray nameValues As Object()) As DataTable
+        Dim pars = AddinModule.DataProvider.GetSqlParameterCollection
+        For i As Integer = 0 To nameValues.Length - 2 Step 2
+            pars.AddWithValue(CStr(nameValues(i)), nameValues(i + 1))
+        Next
+        Return New SQLCompact().GetDataSet(text, pars).Tables(0)
+    End Function
+
+    Private Shared Sub LocalExecute(text As String, ParamArray nameValues As Object())
+        Dim pars = AddinModule.DataProvider.GetSqlParameterCollection
+        For i As Integer = 0 To nameValues.Length - 2 Step 2
+            pars.AddWithValue(CStr(nameValues(i)), nameValues(i + 1))
+        Next
+        Call New SQLCompact().ExecuteSQL(text, pars)
+    End Sub
+
+    <Fact>
+    Public Sub SignInKeepsTheUserForTheNextStartAndFindsTheCompanyEndpoints()
+        Dim f = SignIn("user", "password")
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        Assert.True(Provider.IsAuthorized)
+        Assert.Equal("1", New SQLCompact().GetOptionValue("EmpID", ""))
+
+        ' Next start: a new provider reads the stored, encrypted sign-in and asks the service where
+        ' the company's endpoints are.
+        AddinModule.s_WCFEndpoint = ""
+        Dim restarted As New EssentialsDataProvider
+        restarted.InitDataProvider()
+        Assert.True(restarted.IsAuthorized)
+        Assert.Equal(m_Cloud.Settings.UrlBase, AddinModule.s_UrlBase)
+        Assert.Equal(m_Cloud.Settings.DataEndpoint, AddinModule.s_WCFEndpoint)
+        Assert.Equal(m_Cloud.Settings.DuplexEndpoint, AddinModule.s_WCFDuplexEndpoint)
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyFieldIsShownAndTheDialogStays()
+        Dim f = SignIn("user", "")
+        Try
+            Assert.Equal(DialogResult.None, f.DialogResult)
+            Assert.True(f.Visible)
+            Assert.Contains("password", f.lblMessage.Text)
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OptionsGoToTheCacheTheCloudAndConfigurationXml()
+        SignIn("user", "password")
+        Dim template As String = CloudData.IdGuid(5).ToString()
+        Dim o As New EssentialsOptions
+        o.Show()
+        o.chkEmailHandling.Checked = True
+        o.cboInbox.SelectedValue = template
+        o.cmdOK.PerformClick()
+        Assert.Equal(DialogResult.OK, o.DialogResult)
+
+        Dim local As New SQLCompact
+        Assert.Equal("ON", local.GetOptionValue("EmailHandling", ""))
+        Assert.Equal(template, local.GetOptionValue("EmailHandlingInbox", ""))
+        Assert.Equal(Guid.Empty.ToString, local.GetOptionValue("EmailHandlingSent", ""))
+        Dim config As New DataSet
+        config.ReadXml(Path.Combine(AddinModule.s_CommonFolder, "Configuration.xml"))
+        Assert.Equal(template, config.Tables("Configuration").Select("VaribleName = 'EmailHandlingInbox'")(0)("Value"))
+        Assert.Equal(template, m_Cloud.Sql("Select OptionValue From tblCloudOptions Where EmpID = 1 And OptionName = 'EmailHandlingInbox'").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub TheUploadLoopSendsASavedMsgAndDeletesIt()
+        SignIn("user", "password")
+        Dim emailID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (7, 3, 1, 'Inbox', 'Upload me')")
+        LocalExecute("Insert Into tblHandleEmailMoves (EmailID, ActionID, ClientID, EmpID, ReceivedOn, InFolder, Senderemailaddress) Values (@EmailID, 7, 3, 1, @ReceivedOn, 'Inbox', 'client@firm.test')",
+                     "@EmailID", emailID, "@ReceivedOn", Date.Now)
+        Dim msg As String = AddinModule.s_FolderCloudSaveName & emailID & ".msg"
+        Dim content As Byte() = Text.Encoding.UTF8.GetBytes("the saved mail " & emailID)
+        File.WriteAllBytes(msg, content)
+
+        m_Cloud.Addin.SendMessage(ConstantsIPC.WmSendUploadLoop, IntPtr.Zero, IntPtr.Zero)
+        Assert.True(Pump(Function() Not File.Exists(msg), 30), "the uploaded .msg is still in the local folder")
+
+        Assert.Equal(content, File.ReadAllBytes(Path.Combine(m_Cloud.Settings.MsgFolder, emailID & ".msg")))
+        Assert.False(IsDBNull(m_Cloud.Sql("Select EmailBlob From tblClientActionsEmails Where EmailID = @ID", "@ID", emailID).Rows(0)(0)))
+        Assert.False(IsDBNull(Local("Select userState From tblHandleEmailMoves Where EmailID = @EmailID", "@EmailID", emailID).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub AMsgWithNoPendingRowIsDeletedWithoutUpload()
+        SignIn("user", "password")
+        Dim msg As String = AddinModule.s_FolderCloudSaveName & "987654.msg"
+        File.WriteAllText(msg, "orphan")
+        AddinModule.DataProvider.Email_Stream("987654.msg", msg)
+        Assert.False(File.Exists(msg))
+        Assert.False(File.Exists(Path.Combine(m_Cloud.Settings.MsgFolder, "987654.msg")))
+    End Sub
+
+    <Fact>
+    Public Sub MissedMailIsFiledAgainAfterTheUploadLoop()
+        SignIn("user", "password")
+        AddinModule.s_EmailHandling = "ON"
+        AddinModule.s_EmailHandlingInbox = Guid.Empty.ToString
+        AddinModule.s_EmailHandlingSent = Guid.Empty.ToString
+        m_Cloud.Sql("Insert Into tblClients (EmpID, FirstName, LastName, Email1Address) Values (1, 'Ann', 'Retry', 'ann.retry@client.test')")
+        Dim mail = m_Cloud.App.DeliverMail("Ann Retry", "ann.retry@client.test", "pat@firm.test", "Missed once", "Please file me.")
+        LocalExecute("Insert Into tblRehandleEmail (EntryID, IsInboxItem, EmailAddress) Values (@EntryID, 1, 'ann.retry@client.test')", "@EntryID", mail.EntryID)
+
+        m_Cloud.Addin.SendMessage(ConstantsIPC.WmSendUploadLoop, IntPtr.Zero, IntPtr.Zero)
+        Assert.True(Pump(Function() Local("Select EntryID From tblRehandleEmail").Rows.Count = 0, 30), "the retry row is still there")
+
+        Dim filed = m_Cloud.Sql("Select EmailID, ClientActionID From tblClientActionsEmails Where EntryID = @EntryID", "@EntryID", mail.EntryID)
+        Assert.Equal(1, filed.Rows.Count)
+        Assert.Equal(1, Local("Select EmailID From tblHandleEmailMoves Where EntryID = @EntryID", "@EntryID", mail.EntryID).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub FixNullEmailsSavesTheMsgTheCloudLacksAndQueuesItsUpload()
+        SignIn("user", "password")
+        AddinModule.s_EmpID = 1
+        Dim mail = m_Cloud.App.DeliverMail("Bo Null", "bo@client.test", "pat@firm.test", "Never uploaded", "Body")
+        Dim emailID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, EntryID, Subject) Values (21, 4, 1, 'Inbox', @EntryID, 'Never uploaded')", "@EntryID", mail.EntryID)
+        Dim lostID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, EntryID, Subject) Values (22, 4, 1, 'Inbox', 'no-such-entry', 'Gone')")
+
+        m_Cloud.Addin.SendMessage(ConstantsIPC.WmSendFixNullEmails, IntPtr.Zero, IntPtr.Zero)
+        Assert.True(Pump(Function() Local("Select ActionID From tblHandleEmailMoves Where EmailID = @EmailID", "@EmailID", emailID).Rows.Count = 1, 30), "no pending upload row")
+
+        Assert.True(File.Exists(AddinModule.s_FolderCloudSaveName & emailID & ".msg") OrElse
+                    File.Exists(Path.Combine(m_Cloud.Settings.MsgFolder, emailID & ".msg")))
+        ' The item Outlook no longer has is reported, so the cloud stops asking for it.
+        Assert.True(IsDBNull(m_Cloud.Sql("Select EntryID From tblClientActionsEmails Where EmailID = @ID", "@ID", lostID).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ARefusedSessionClearsTheSignInAndAsksAgain()
+        SignIn("user", "password")
+        Dim shown As String = Nothing
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.OfType(Of frmAuthorize).ToList
+                                       shown = f.lblMessage.Text
+                                       f.Close()
+                                   Next
+                               End Sub
+            t.Start()
+            Provider.HandleException("Error", "CloudTests", New Exception("call failed", New Exception("Incorrect Username or Password")))
+            Assert.False(Provider.IsAuthorized)
+            Assert.False(Provider.TestDBConnection(False))
+            Assert.Equal("", New SQLCompact().GetSender())
+            Assert.True(Pump(Function() shown IsNot Nothing, 10), "the sign-in dialog was not shown again")
+        End Using
+        Assert.Contains("sign in again", shown)
+    End Sub
+
+    <Fact>
+    Public Sub TheCloudCountsTheMailOnAnAction()
+        SignIn("user", "password")
+        m_Cloud.Sql("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (31, 5, 1, 'Inbox', 'one')")
+        m_Cloud.Sql("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (31, 5, 1, 'Inbox', 'two')")
+        Dim p As New Data.SqlClient.SqlParameter("@OrigActionID", 31L)
+        Assert.Equal(2, AddinModule.DataProvider.Email_IsSingleEmailOnAction(p))
+    End Sub
+End Class
