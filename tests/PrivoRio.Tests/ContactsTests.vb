@@ -9,6 +9,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 ' CRM's queued rows into the folder, as HandleIPCCommand "SyncContacts" starts it.
 <Collection("CrmDatabase")>
 Public Class ContactsTests
+    Implements IDisposable
     Private Const EmpID As Long = 31
     Private ReadOnly Db As CrmDatabaseFixture
     Private ReadOnly Folder As String
@@ -19,6 +20,10 @@ Public Class ContactsTests
     Private Shared Function MakeHost() As AddinModule
         Return New AddinModule
     End Function
+
+    ' the add-in's settings these tests change, given back afterwards
+    Private ReadOnly m_Saved As Object() = {AddinModule.s_IOutlookDataProvider, AddinModule.s_ConnectionString, AddinModule.s_EmpID,
+                                             AddinModule.s_FolderWatcherName, AddinModule.s_ContactFolderID}
 
     Public Sub New(db As CrmDatabaseFixture)
         Me.Db = db
@@ -60,6 +65,14 @@ Public Class ContactsTests
                                  start(frm)
                                  Return frm
                              End Function)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        AddinModule.s_IOutlookDataProvider = m_Saved(0)
+        AddinModule.s_ConnectionString = m_Saved(1)
+        AddinModule.s_EmpID = m_Saved(2)
+        AddinModule.s_FolderWatcherName = m_Saved(3)
+        AddinModule.s_ContactFolderID = m_Saved(4)
     End Sub
 
     <Fact>
@@ -106,6 +119,7 @@ Public Class ContactsTests
                         Assert.Equal(3, CInt(frm.CheckDbForContacts()))
                         frm.SetMode("Default")
                         frm.Show()
+                        TestUiThread.PostCompletionsHere()
                         frm.GooseImport()
                     End Sub)
 
@@ -166,6 +180,8 @@ Public Class CloudContactsTests
     Private ReadOnly Folder As String
     Private ReadOnly CrmFile As String
     Private ReadOnly Service As Process
+    Private ReadOnly m_Saved As Object() = {AddinModule.s_IOutlookDataProvider, AddinModule.s_WCFDuplexEndpoint, AddinModule.s_FolderWatcherName,
+                                             AddinModule.s_ContactSyncOption, Nothing}
 
     Public Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "cloudcontacts-" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
@@ -188,6 +204,7 @@ Public Class CloudContactsTests
         AddinModule.s_FolderWatcherName = Folder
         AddinModule.s_ContactSyncOption = "ON"
         If AddinExpress.MSO.ADXAddinModule.CurrentInstance Is Nothing Then Dim host As New AddinModule
+        m_Saved(4) = CType(AddinExpress.MSO.ADXAddinModule.CurrentInstance, AddinModule).EssentialsSDFConnection
         CType(AddinExpress.MSO.ADXAddinModule.CurrentInstance, AddinModule).EssentialsSDFConnection = ""
     End Sub
 
@@ -231,6 +248,7 @@ Public Class CloudContactsTests
                                  frm.SetFolder(contacts)
                                  frm.SetOlApp(app)
                                  frm.SetMode("Essentials")
+                                 TestUiThread.PostCompletionsHere()
                                  frm.GooseImportEssentails()
                                  frm.Show()
                                  Return frm
@@ -244,16 +262,32 @@ Public Class CloudContactsTests
         DuplexSyncProxy.ForceAbort()
         If Not Service.HasExited Then Service.Kill()
         Service.Dispose()
+        AddinModule.s_IOutlookDataProvider = m_Saved(0)
+        AddinModule.s_WCFDuplexEndpoint = m_Saved(1)
+        AddinModule.s_FolderWatcherName = m_Saved(2)
+        AddinModule.s_ContactSyncOption = m_Saved(3)
+        CType(AddinExpress.MSO.ADXAddinModule.CurrentInstance, AddinModule).EssentialsSDFConnection = m_Saved(4)
     End Sub
 End Class
 
 ''' <summary>
 ''' One UI thread for the forms of these tests, pumping messages for the whole test run. Mono's
 ''' WinForms posts every BackgroundWorker's completion through one control made on the first thread
-''' that used a form, so a form run on a later thread never hears that its worker finished.
+''' that used a form (in this process, maybe another test's thread), and reinstalls that context
+''' whenever a form is made, so a test sets this thread's own context just before starting a worker.
 ''' </summary>
 Friend Module TestUiThread
     Private s_Control As Control
+
+    Private Class UiContext
+        Inherits SynchronizationContext
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            s_Control.BeginInvoke(d, state)
+        End Sub
+        Public Overrides Sub Send(d As SendOrPostCallback, state As Object)
+            s_Control.Invoke(d, state)
+        End Sub
+    End Class
 
     Private Function UiControl() As Control
         SyncLock GetType(TestUiThread)
@@ -273,6 +307,11 @@ Friend Module TestUiThread
             Return s_Control
         End SyncLock
     End Function
+
+    ''' <summary>On the UI thread: BackgroundWorkers started from now on report back to it.</summary>
+    Public Sub PostCompletionsHere()
+        SynchronizationContext.SetSynchronizationContext(New UiContext)
+    End Sub
 
     ''' <summary>Makes and starts a form on the UI thread and waits (a minute at most) until it closes.</summary>
     Public Sub RunForm(start As Func(Of Form))
