@@ -117,13 +117,15 @@ Public Class AddinFixture
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each t In m_Timers
-            t.Dispose()
-        Next
         For Each insp In App.Inspectors.ToList()
             insp.Close(Olk.OlInspectorClose.olDiscard)
         Next
+        ' Quit warns about mail not yet filed.
+        AnswerMessageBoxes(DialogResult.OK)
         App.RaiseQuit()
+        For Each t In m_Timers
+            t.Dispose()
+        Next
         Addin.DisconnectFromHost()
         Application.DoEvents()
         Try
