@@ -1,7 +1,7 @@
 ' The cloud provider's jobs (issue 11): sign-in, options, upload of the saved .msg files, retry of
 ' missed mail, recovery of mail whose .msg the cloud never got. Each test goes through the add-in's
 ' own code (its dialogs, its window messages, EssentialsDataProvider and SQLCompact) against the
-' cloud service stand-in, which CloudServiceFixture runs in the test process.
+' cloud service stand-in, which CloudServiceFixture starts as its own program.
 Imports System.Windows.Forms
 Imports CloudService
 Imports PrivoRio
@@ -19,6 +19,8 @@ Public Class CloudServiceFixture
     Public ReadOnly App As Microsoft.Office.Interop.Outlook.Application
     Public ReadOnly Addin As AddinModule
     Private ReadOnly m_Settings As New Dictionary(Of Reflection.FieldInfo, Object)
+    Private ReadOnly m_Service As Process
+    Private ReadOnly m_Store As CrmDatabase.CrmStore
 
     Public Sub New()
         ' The add-in's shared settings as the other test classes left them, put back in Dispose.
@@ -28,11 +30,14 @@ Public Class CloudServiceFixture
         Root = Path.Combine(Path.GetTempPath(), "cloud-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(Root, "InQue"))
         Settings = New CloudSettings With {.HttpPort = 48733, .TcpPort = 48734, .CrmDatabase = Path.Combine(Root, "crm.db"), .MsgFolder = Path.Combine(Root, "cloud")}
-        ' Opening the hosts under Mono leaves an ambient transaction on the opening thread, which the
-        ' cache database's connections would join: they are opened on a thread of their own.
-        Dim host As New Threading.Thread(Sub() CloudServer.Start(Settings))
-        host.Start()
-        host.Join()
+        ' The service runs as its own program, as it does beside the add-in.
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CloudService.exe") & """ --httpport " & Settings.HttpPort &
+                                        " --tcpport " & Settings.TcpPort & " --db """ & Settings.CrmDatabase & """ --msgfolder """ & Settings.MsgFolder & """")
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        m_Service = Process.Start(psi)
+        Assert.StartsWith("CloudService ready", m_Service.StandardOutput.ReadLine())
+        m_Store = New CrmDatabase.CrmStore(Settings.CrmDatabase)
         Sql("Insert Into tblEmployees (EmpID, FirstName, LastName, EmailAddress) Values (1, 'Pat', 'Lee', 'pat@firm.test')")
         Sql("Insert Into tblQuickTypes (QuickTypeID, QuickTypeName) Values (5, 'Correspondence')")
         App = New Microsoft.Office.Interop.Outlook.Application(Path.Combine(Root, "store"), "Pat Lee", "pat@firm.test")
@@ -53,7 +58,7 @@ Public Class CloudServiceFixture
         For i As Integer = 0 To nameValues.Length - 2 Step 2
             values(CStr(nameValues(i))) = nameValues(i + 1)
         Next
-        Dim ds As DataSet = CloudServer.Data.Store.RunSql(text, values).DataSet
+        Dim ds As DataSet = m_Store.RunSql(text, values).DataSet
         If ds.Tables.Count = 0 Then Return Nothing
         Return ds.Tables(ds.Tables.Count - 1)
     End Function
@@ -67,7 +72,8 @@ Public Class CloudServiceFixture
             Addin.DisconnectFromHost()
         Catch
         End Try
-        CloudServer.Stop()
+        m_Service.Kill()
+        m_Service.WaitForExit()
         For Each kv In m_Settings
             kv.Key.SetValue(Nothing, kv.Value)
         Next
