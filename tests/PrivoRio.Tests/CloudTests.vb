@@ -38,6 +38,7 @@ Public Class CloudServiceFixture
         m_Service = Process.Start(psi)
         Assert.StartsWith("CloudService ready", m_Service.StandardOutput.ReadLine())
         m_Store = New CrmDatabase.CrmStore(Settings.CrmDatabase)
+        System.Net.ServicePointManager.DefaultConnectionLimit = 50
         Sql("Insert Into tblEmployees (EmpID, FirstName, LastName, EmailAddress) Values (1, 'Pat', 'Lee', 'pat@firm.test')")
         Sql("Insert Into tblQuickTypes (QuickTypeID, QuickTypeName) Values (5, 'Correspondence')")
         App = New Microsoft.Office.Interop.Outlook.Application(Path.Combine(Root, "store"), "Pat Lee", "pat@firm.test")
