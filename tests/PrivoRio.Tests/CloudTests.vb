@@ -150,6 +150,14 @@ Public Class CloudTests
         Call New SQLCompact().ExecuteSQL(text, pars)
     End Sub
 
+    ''' <summary>The action templates as the add-in reads them at start: the ones sign-in cached from
+    ''' the cloud, which tells inbound from sent mail by the template sent with it.</summary>
+    Private Shared Sub UseTheCloudsTemplates()
+        Dim cache As New SQLCompact
+        AddinModule.s_EmailHandlingInbox = cache.GetOptionValue("EmailHandlingInbox", Guid.Empty.ToString)
+        AddinModule.s_EmailHandlingSent = cache.GetOptionValue("EmailHandlingSent", Guid.Empty.ToString)
+    End Sub
+
     <Fact>
     Public Sub SignInKeepsTheUserForTheNextStartAndFindsTheCompanyEndpoints()
         Dim f = SignIn("user", "password")
@@ -292,5 +300,65 @@ Public Class CloudTests
         m_Cloud.Sql("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (31, 5, 1, 'Inbox', 'two')")
         Dim p As New Data.SqlClient.SqlParameter("@OrigActionID", 31L)
         Assert.Equal(2, AddinModule.DataProvider.Email_IsSingleEmailOnAction(p))
+    End Sub
+
+    <Fact>
+    Public Sub TheProviderFindsAStoredClientAndFilesAMailInTheCrm()
+        SignIn("user", "password")
+        UseTheCloudsTemplates()
+        Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName, Email1Address) Values (1, 'Dee', 'Searchable', 'dee@client.test')")
+        ' As frmManual and frmClientSearch ask: the typed text with "%" and the user's EmpID.
+        Dim search = AddinModule.DataProvider.GetSqlParameterCollection
+        search.AddWithValue("LastName", "Searcha%")
+        search.AddWithValue("@EmpID", 1L)
+        Dim found = Provider.SeachForClient(search).Tables(0)
+        Assert.Equal(clientID, CLng(found.Select("ID = " & clientID).Single()("ID")))
+        Assert.Equal("Searchable, Dee", found.Select("ID = " & clientID).Single()("Record Name"))
+
+        ' As EmailHandler.SaveEmail files an incoming mail for the cloud provider.
+        Dim entryID As String = "entry-" & Guid.NewGuid().ToString("N")
+        Dim pars = AddinModule.DataProvider.GetSqlParameterCollection
+        pars.AddWithValue("@ClientActionID", 0L)
+        pars.AddWithValue("@EmpID", 1L)
+        pars.AddWithValue("@EntryID", entryID)
+        pars.AddWithValue("@CheckForDuplicates", False)
+        pars.AddWithValue("@ClientIDManual", 0L)
+        Dim moves = AddinModule.DataProvider.GetSqlParameterCollection
+        moves.AddWithValue("@EmpID", 1L)
+        moves.AddWithValue("@InFolder", "Inbox")
+        moves.AddWithValue("@SentOn", DBNull.Value)
+        moves.AddWithValue("@ReceivedOn", Date.Now)
+        moves.AddWithValue("@PrivateEmailAddToMatch", "dee@client.test")
+        Provider.Senderemailaddress = "dee@client.test"
+        Dim saved = Provider.Email_Save(pars, moves).Tables(0).Rows(0)
+
+        Dim filed = m_Cloud.Sql("Select EmailID, ClientActionID, ClientID From tblClientActionsEmails Where EntryID = @EntryID", "@EntryID", entryID)
+        Assert.Equal(1, filed.Rows.Count)
+        Assert.Equal(clientID, CLng(filed.Rows(0)("ClientID")))
+        Assert.Equal(CLng(saved("EmailID")), CLng(filed.Rows(0)("EmailID")))
+        Assert.Equal(CLng(saved("ClientActionID")), CLng(filed.Rows(0)("ClientActionID")))
+        Assert.Equal(clientID, CLng(m_Cloud.Sql("Select ClientID From tblClientActions Where ClientActionID = @ID", "@ID", saved("ClientActionID")).Rows(0)(0)))
+        Assert.Equal(1, Local("Select EmailID From tblHandleEmailMoves Where EntryID = @EntryID", "@EntryID", entryID).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TheWorkersEmailHandlerFilesIncomingMailWithItsClientAndToken()
+        SignIn("user", "password")
+        AddinModule.s_EmpID = 1
+        AddinModule.s_EmailHandling = "ON"
+        UseTheCloudsTemplates()
+        Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName, Email1Address) Values (1, 'Cy', 'Cloud', 'cy.cloud@client.test')")
+        Dim mail = m_Cloud.App.DeliverMail("Cy Cloud", "cy.cloud@client.test", "pat@firm.test", "Cloud answer", "Filed?")
+
+        ' As the add-in's worker files a mail (handleRetryEmails).
+        Dim handler As New EmailHandler(AddinModule.s_StoreIDInbox, "IN", "Inbox", 0)
+        handler.HandleThisEmail(mail, "EVENT", True)
+
+        Dim filed = m_Cloud.Sql("Select EmailID, ClientActionID, ClientID, InFolder From tblClientActionsEmails Where EntryID = @EntryID", "@EntryID", mail.EntryID)
+        Assert.Equal(1, filed.Rows.Count)
+        Assert.Equal(clientID, CLng(filed.Rows(0)("ClientID")))
+        Assert.Equal("Inbox", filed.Rows(0)("InFolder"))
+        Assert.Equal(CLng(filed.Rows(0)("ClientActionID")), CLng(mail.UserProperties.Item(AddinModule.s_TokenName).Value))
+        Assert.Equal(CLng(filed.Rows(0)("EmailID")), CLng(mail.UserProperties.Item(AddinModule.s_JXEmailIDName).Value))
     End Sub
 End Class
