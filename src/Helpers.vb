@@ -1,6 +1,20 @@
 Imports System.IO
 
 Module Helpers
+    ''' <summary>
+    ''' Runs a cloud (WCF) call with no synchronization context on this thread: Mono's WCF client hands
+    ''' part of a call to the thread's context, which a UI thread blocked in that call cannot run.
+    ''' </summary>
+    Public Sub WithoutSyncContext(ByVal cloudCall As Action)
+        Dim uiContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Try
+            cloudCall()
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(uiContext)
+        End Try
+    End Sub
+
     Public Function GetBytes(ByVal str As String) As Byte()
         ' Each char takes two bytes in memory order, so "AB" gives 4 bytes. An empty string gives
         ' an empty array.

@@ -56,16 +56,8 @@ Public Class frmAuthorize
             lblMessage.Text = ""
             Me.Cursor = Cursors.WaitCursor
             Dim provider As EssentialsDataProvider = TryCast(AddinModule.DataProvider, EssentialsDataProvider)
-            ' Mono's WCF client hands part of a call to the thread's synchronization context, which
-            ' this blocked UI thread cannot run: the sign-in call is made without it.
-            Dim uiContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
-            Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
             Dim signedIn As Boolean
-            Try
-                signedIn = Not provider Is Nothing AndAlso provider.InitUser(txtUserName.Text.Trim, txtPassword.Text)
-            Finally
-                Threading.SynchronizationContext.SetSynchronizationContext(uiContext)
-            End Try
+            Helpers.WithoutSyncContext(Sub() signedIn = Not provider Is Nothing AndAlso provider.InitUser(txtUserName.Text.Trim, txtPassword.Text))
             If signedIn Then
                 AddinModule.MyDebug.HandleLogMsg("Message", "frmAuthorize", "Signed in as " & txtUserName.Text.Trim)
                 Me.DialogResult = DialogResult.OK
