@@ -1615,10 +1615,10 @@ Public Class EssentialsDataProvider
                 ' Nothing" check and the call after it use two different channels.
                 If WCFEndpoint <> "" Then
                     Dim myEndpointAddress As New EndpointAddress(String.Format("{0}", WCFEndpoint))
-                    m_WCFClient = factory.CreateChannel(myEndpointAddress)
+                    m_WCFClient = Helpers.WithoutSyncContext(factory.CreateChannel(myEndpointAddress))
                     Return m_WCFClient
                 Else
-                    Return factory.CreateChannel
+                    Return Helpers.WithoutSyncContext(factory.CreateChannel)
                 End If
             Else
                 Return m_WCFClient

@@ -59,8 +59,7 @@ Public Class EssentialsOptions
             templates.Rows.Add(Guid.Empty.ToString, "(no template)")
             Dim provider As EssentialsDataProvider = TryCast(AddinModule.DataProvider, EssentialsDataProvider)
             If Not provider Is Nothing Then
-                Dim ds As DataSet = Nothing
-                Helpers.WithoutSyncContext(Sub() ds = provider.GetActionTemplates())
+                Dim ds As DataSet = provider.GetActionTemplates()
                 If ds.Tables.Count > 0 Then
                     For Each row As DataRow In ds.Tables(0).Rows
                         templates.Rows.Add(row.Item("templateID").ToString, row.Item("templateName").ToString)
@@ -118,7 +117,7 @@ Public Class EssentialsOptions
                 sql.SaveOption("FolderStoreID", folder.StoreID)
             End If
 
-            Helpers.WithoutSyncContext(Sub() AddinModule.DataProvider.OptionsToCloud())
+            AddinModule.DataProvider.OptionsToCloud()
             AddinModule.DataProvider.OptionsToFile()
             Me.DialogResult = DialogResult.OK
             Me.Close()

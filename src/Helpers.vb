@@ -15,6 +15,32 @@ Module Helpers
         End Try
     End Sub
 
+    ''' <summary>A cloud channel whose every call is made through WithoutSyncContext.</summary>
+    Public Function WithoutSyncContext(Of T)(ByVal channel As T) As T
+        Return CType(New WithoutSyncContextProxy(GetType(T), channel).GetTransparentProxy(), T)
+    End Function
+
+    Private Class WithoutSyncContextProxy
+        Inherits Runtime.Remoting.Proxies.RealProxy
+        Private ReadOnly m_Channel As Object
+
+        Public Sub New(ByVal channelType As Type, ByVal channel As Object)
+            MyBase.New(channelType)
+            m_Channel = channel
+        End Sub
+
+        Public Overrides Function Invoke(ByVal msg As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
+            Dim callMessage As Runtime.Remoting.Messaging.IMethodCallMessage = CType(msg, Runtime.Remoting.Messaging.IMethodCallMessage)
+            Dim result As Object = Nothing
+            Try
+                WithoutSyncContext(Sub() result = callMessage.MethodBase.Invoke(m_Channel, callMessage.Args))
+                Return New Runtime.Remoting.Messaging.ReturnMessage(result, Nothing, 0, callMessage.LogicalCallContext, callMessage)
+            Catch ex As Reflection.TargetInvocationException
+                Return New Runtime.Remoting.Messaging.ReturnMessage(ex.InnerException, callMessage)
+            End Try
+        End Function
+    End Class
+
     Public Function GetBytes(ByVal str As String) As Byte()
         ' Each char takes two bytes in memory order, so "AB" gives 4 bytes. An empty string gives
         ' an empty array.

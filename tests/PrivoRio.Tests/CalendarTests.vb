@@ -162,7 +162,7 @@ Public Class CalendarTests
     End Sub
 
     ''' <summary>A person's click on the row's View button: the grid's cell content click.</summary>
-    Private Shared Sub ClickViewButton(grid As Infragistics.Win.UltraWinGrid.UltraGrid, row As Integer)
+    Friend Shared Sub ClickViewButton(grid As Infragistics.Win.UltraWinGrid.UltraGrid, row As Integer)
         grid.Rows(row).Activate()
         Dim view = grid.Controls.OfType(Of DataGridView)().First()
         Dim click = GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)

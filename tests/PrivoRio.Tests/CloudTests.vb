@@ -1,7 +1,7 @@
 ' The cloud provider's jobs (issue 11): sign-in, options, upload of the saved .msg files, retry of
-' missed mail, recovery of mail whose .msg the cloud never got. Each test goes through the add-in's
-' own code (its dialogs, its window messages, EssentialsDataProvider and SQLCompact) against the
-' cloud service stand-in, which CloudServiceFixture starts as its own program.
+' missed mail, recovery of mail whose .msg the cloud never got, the calendar (issue 16). Each test
+' goes through the add-in's own code (its dialogs, its window messages, EssentialsDataProvider and
+' SQLCompact) against the cloud service stand-in, which CloudServiceFixture starts as its own program.
 Imports System.Windows.Forms
 Imports CloudService
 Imports PrivoRio
@@ -360,5 +360,87 @@ Public Class CloudTests
         Assert.Equal("Inbox", filed.Rows(0)("InFolder"))
         Assert.Equal(CLng(filed.Rows(0)("ClientActionID")), CLng(mail.UserProperties.Item(AddinModule.s_TokenName).Value))
         Assert.Equal(CLng(filed.Rows(0)("EmailID")), CLng(mail.UserProperties.Item(AddinModule.s_JXEmailIDName).Value))
+    End Sub
+
+    ' Issue 16 with the cloud provider: the import through the add-in's inspector form.
+    <Fact>
+    Public Sub AnAppointmentImportedThroughTheInspectorFormBecomesACloudActionWithItsToken()
+        SignIn("user", "password")
+        AddinModule.s_EmpID = 1
+        AddinModule.s_CalendarDefaultActionTemplateID = "0"
+        Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName) Values (1, 'Al', 'Appointed')")
+        Dim calendar = m_Cloud.App.Session.GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderCalendar)
+        Dim appt As Microsoft.Office.Interop.Outlook.AppointmentItem = calendar.Items.Add(Microsoft.Office.Interop.Outlook.OlItemType.olAppointmentItem)
+        appt.Subject = "Cloud planning"
+        appt.Start = Today.AddDays(2).AddHours(14)
+        appt.Save()
+
+        ' The inspector's forms as the host shows them; frmCalendarManage driven in its own loop.
+        Dim boxes As New List(Of String)
+        Using host As New Form, area As New Panel With {.Dock = DockStyle.Fill}, t As New Timer With {.Interval = 50}
+            host.Controls.Add(area)
+            host.Show()
+            m_Cloud.Addin.AdxOlFormsManager1.ShowForms(appt.GetInspector, True, Microsoft.Office.Interop.Outlook.OlItemType.olAppointmentItem, area, area)
+            Dim form = CType(m_Cloud.Addin.AdxOlFormsCollectionItem4.FormInstances(0), ADXOlfrmCalendarItem)
+            AddHandler t.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList
+                                       Dim text = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                       boxes.Add(If(text Is Nothing, box.Text, CStr(text.GetValue(box))))
+                                       box.DialogResult = DialogResult.OK
+                                   Next
+                                   Dim f = Application.OpenForms.OfType(Of frmCalendarManage).FirstOrDefault()
+                                   If f IsNot Nothing AndAlso f.Visible AndAlso Not f.rbToNew.Checked Then
+                                       f.rbToNew.Checked = True
+                                       f.txtSearch.Text = "Appointed"
+                                       f.ugClients.Rows(0).Activate()
+                                       f.cmdOK.PerformClick()
+                                   End If
+                               End Sub
+            t.Start()
+            form.cmdImport.PerformClick()
+            t.Stop()
+            Assert.True(boxes.Count = 0, String.Join(vbCrLf, boxes))
+
+            Dim actions = m_Cloud.Sql("Select ClientActionID From tblClientActions Where ClientID = @ClientID", "@ClientID", clientID)
+            Assert.Equal(1, actions.Rows.Count)
+            Dim action = CLng(actions.Rows(0)(0))
+            Assert.Equal(1, m_Cloud.Sql("Select * From tblClientActionsOutlookCalendar Where ClientActionID = @ID And EntryId = @EntryID", "@ID", action, "@EntryID", appt.EntryID).Rows.Count)
+            Assert.Equal(action, AddinModule.DataProvider.Calendar_GetExtendedProperty(appt, AddinModule.s_TokenName))
+            Assert.Equal("Linked to action " & action, form.lblStatus.Text)
+
+            ' The calendar explorer form lists it (in the calendar, then the folder is put back) and opens it.
+            Dim previous = m_Cloud.App.ActiveExplorer().CurrentFolder
+            Dim browserDir As String = Nothing
+            m_Cloud.App.ActiveExplorer().CurrentFolder = calendar
+            Try
+                Using explorer As New ADXOlfrmCalendarExplorer
+                    explorer.Show()
+                    explorer.dtStart.Value = Today
+                    explorer.dtEnd.Value = Today.AddDays(5)
+                    explorer.LoadGrid(Nothing)
+                    Dim rows = explorer.ugAppts.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).ToList()
+                    Dim index = rows.FindIndex(Function(r) r.Cells("Subject").Text = "Cloud planning")
+                    Assert.Equal(action, CLng(rows(index).Cells("ActionID").Value))
+
+                    ' Its View button opens the action's page in the default browser: the CRM
+                    ' program stand-in, which records its arguments (the add-in lower-cases the path).
+                    browserDir = Path.Combine(Path.GetTempPath(), "browser-" & Guid.NewGuid().ToString("N"))
+                    Directory.CreateDirectory(browserDir)
+                    File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CrmProgram.exe"), Path.Combine(browserDir, "crmprogram.exe"))
+                    Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("HTTP\shell\open\command").SetValue("", Path.Combine(browserDir, "crmprogram.exe") & " %1")
+                    Dim log = Path.Combine(browserDir, "args.log")
+                    Environment.SetEnvironmentVariable("PRIVORIO_CRM_LOG", log)
+                    CalendarTests.ClickViewButton(explorer.ugAppts, index)
+                    Assert.True(Pump(Function() File.Exists(log), 20))
+                    Assert.EndsWith("Outlook/ViewActionRequest?ActionUID=" & action, File.ReadAllText(log).Trim())
+                End Using
+            Finally
+                m_Cloud.App.ActiveExplorer().CurrentFolder = previous
+                If browserDir IsNot Nothing Then
+                    Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("HTTP", False)
+                    Directory.Delete(browserDir, True)
+                End If
+            End Try
+        End Using
     End Sub
 End Class
