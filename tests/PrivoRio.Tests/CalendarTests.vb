@@ -161,6 +161,28 @@ Public Class CalendarTests
         Assert.Equal("ActionID" & action, File.ReadAllLines(CrmLog).Last().Trim())
     End Sub
 
+    ' Job 30, the task pane the module registers by ControlProgID, made as the host makes it.
+    <Fact>
+    Public Sub TaskPaneRefreshListsTheLinkedAppointmentsAndViewOpensTheAction()
+        Dim action = NewAction("")
+        NewAppointment("pane linked", Today.AddDays(1).AddHours(10), action)
+        NewAppointment("pane not linked", Today.AddDays(1).AddHours(11))
+        Dim pane = CType(Addin.AdxTaskPane1.GetControl(GetType(AddinModule).Assembly), ucCalendarExplorer)
+        Dim host As New Form
+        host.Controls.Add(pane)
+        host.Show()
+        pane.Init()
+        pane.cmdRefresh.PerformClick()
+        Assert.Equal("pane linked", pane.ugAppts.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Single().Cells("Subject").Text)
+
+        ClickViewButton(pane.ugAppts, 0)
+        Dim watch = Stopwatch.StartNew()
+        While Not (File.Exists(CrmLog) AndAlso File.ReadAllText(CrmLog).Contains("ActionID")) AndAlso watch.ElapsedMilliseconds < 20000
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.Equal("ActionID" & action, File.ReadAllLines(CrmLog).Last().Trim())
+    End Sub
+
     ''' <summary>A person's click on the row's View button: the grid's cell content click.</summary>
     Friend Shared Sub ClickViewButton(grid As Infragistics.Win.UltraWinGrid.UltraGrid, row As Integer)
         grid.Rows(row).Activate()
