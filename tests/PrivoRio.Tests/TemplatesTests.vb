@@ -22,6 +22,9 @@ Public Class TemplatesTests
     ''' (an HTML mail saved as id.oft) for the given recipients (ID, To), and shows the inspector's forms.</summary>
     Private Function OpenTemplate(f As AddinFixture, id As Long, ParamArray recipients As String()) As JXMail
         f.Start()
+        ' The settings are Shared: cleared, so that the wait below sees this start's Configuration.xml
+        ' handled before the template is dropped.
+        AddinModule.s_ConnectionString = ""
         AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", "1", "EmailHandling", "OFF",
                                         "SupportID", "77", "IPCChannelName", "privorio-tpl-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Assert.True(f.PumpUntil(Function() AddinModule.s_ConnectionString = Db.ConnectionString), "Configuration.xml was not loaded")
