@@ -1442,7 +1442,7 @@ Public Class EssentialsDataProvider
             Dim ChannF As New ServiceModel.ChannelFactory(Of IOutlookAddinData)("BasicHttpBinding_IOutlookAddinData")
             ChannF.Credentials.UserName.UserName = username.ToString
             ChannF.Credentials.UserName.Password = password.ToString
-            Dim client As IOutlookAddinData = ChannF.CreateChannel
+            Dim client As IOutlookAddinData = Helpers.WithoutSyncContext(ChannF.CreateChannel)
 
             ' The flag is cleared before the call, so a sign-in after an auth error is not
             ' reported as failed by TestDBConnection.
@@ -1521,7 +1521,7 @@ Public Class EssentialsDataProvider
                 Dim ChannelFactory As New ServiceModel.ChannelFactory(Of IOutlookAddinData)("BasicHttpBinding_IOutlookAddinData")
                 ChannelFactory.Credentials.UserName.UserName = SenderCreds.UserName
                 ChannelFactory.Credentials.UserName.Password = SenderCreds.UserNamePassword
-                Dim clientM As IOutlookAddinData = ChannelFactory.CreateChannel
+                Dim clientM As IOutlookAddinData = Helpers.WithoutSyncContext(ChannelFactory.CreateChannel)
                 Try
                     result = clientM.GetCompanyEndpointUri
                 Catch ex As Exception
@@ -1586,10 +1586,10 @@ Public Class EssentialsDataProvider
                     factoryStream.Credentials.UserName.Password = SenderCreds.UserNamePassword
                     If WCFEndpoint <> "" Then
                         Dim myEndpointAddress As New EndpointAddress(String.Format("{0}/uploadEmailMsg", WCFEndpoint))
-                        m_WCFSteamClient = factoryStream.CreateChannel(myEndpointAddress)
+                        m_WCFSteamClient = Helpers.WithoutSyncContext(factoryStream.CreateChannel(myEndpointAddress))
                         Return m_WCFSteamClient
                     Else
-                        Return factoryStream.CreateChannel
+                        Return Helpers.WithoutSyncContext(factoryStream.CreateChannel)
                     End If
                 Else
                     Return m_WCFSteamClient

@@ -2,20 +2,10 @@ Imports System.IO
 
 Module Helpers
     ''' <summary>
-    ''' Runs a cloud (WCF) call with no synchronization context on this thread: Mono's WCF client hands
-    ''' part of a call to the thread's context, which a UI thread blocked in that call cannot run.
+    ''' A cloud (WCF) channel whose every call is made with no synchronization context on the calling
+    ''' thread: Mono's WCF client hands part of a call to the thread's context, which a UI thread
+    ''' blocked in that call cannot run.
     ''' </summary>
-    Public Sub WithoutSyncContext(ByVal cloudCall As Action)
-        Dim uiContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
-        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
-        Try
-            cloudCall()
-        Finally
-            Threading.SynchronizationContext.SetSynchronizationContext(uiContext)
-        End Try
-    End Sub
-
-    ''' <summary>A cloud channel whose every call is made through WithoutSyncContext.</summary>
     Public Function WithoutSyncContext(Of T)(ByVal channel As T) As T
         Return CType(New WithoutSyncContextProxy(GetType(T), channel).GetTransparentProxy(), T)
     End Function
@@ -31,12 +21,15 @@ Module Helpers
 
         Public Overrides Function Invoke(ByVal msg As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
             Dim callMessage As Runtime.Remoting.Messaging.IMethodCallMessage = CType(msg, Runtime.Remoting.Messaging.IMethodCallMessage)
-            Dim result As Object = Nothing
+            Dim uiContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+            Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
             Try
-                WithoutSyncContext(Sub() result = callMessage.MethodBase.Invoke(m_Channel, callMessage.Args))
+                Dim result As Object = callMessage.MethodBase.Invoke(m_Channel, callMessage.Args)
                 Return New Runtime.Remoting.Messaging.ReturnMessage(result, Nothing, 0, callMessage.LogicalCallContext, callMessage)
             Catch ex As Reflection.TargetInvocationException
                 Return New Runtime.Remoting.Messaging.ReturnMessage(ex.InnerException, callMessage)
+            Finally
+                Threading.SynchronizationContext.SetSynchronizationContext(uiContext)
             End Try
         End Function
     End Class

@@ -56,9 +56,7 @@ Public Class frmAuthorize
             lblMessage.Text = ""
             Me.Cursor = Cursors.WaitCursor
             Dim provider As EssentialsDataProvider = TryCast(AddinModule.DataProvider, EssentialsDataProvider)
-            Dim signedIn As Boolean
-            Helpers.WithoutSyncContext(Sub() signedIn = Not provider Is Nothing AndAlso provider.InitUser(txtUserName.Text.Trim, txtPassword.Text))
-            If signedIn Then
+            If Not provider Is Nothing AndAlso provider.InitUser(txtUserName.Text.Trim, txtPassword.Text) Then
                 AddinModule.MyDebug.HandleLogMsg("Message", "frmAuthorize", "Signed in as " & txtUserName.Text.Trim)
                 Me.DialogResult = DialogResult.OK
                 Me.Close()
