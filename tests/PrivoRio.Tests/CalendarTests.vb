@@ -154,11 +154,7 @@ Public Class CalendarTests
         Assert.Equal(action, CLng(form.ugAppts.Rows(0).Cells("ActionID").Value))
 
         ClickViewButton(form.ugAppts, 0)
-        Dim watch = Stopwatch.StartNew()
-        While Not (File.Exists(CrmLog) AndAlso File.ReadAllText(CrmLog).Contains("ActionID")) AndAlso watch.ElapsedMilliseconds < 20000
-            Threading.Thread.Sleep(100)
-        End While
-        Assert.Equal("ActionID" & action, File.ReadAllLines(CrmLog).Last().Trim())
+        AssertTheCrmProgramOpened(action)
     End Sub
 
     ' Job 30, the task pane the module registers by ControlProgID, made as the host makes it.
@@ -176,6 +172,11 @@ Public Class CalendarTests
         Assert.Equal("pane linked", pane.ugAppts.Rows.Cast(Of Infragistics.Win.UltraWinGrid.UltraGridRow).Single().Cells("Subject").Text)
 
         ClickViewButton(pane.ugAppts, 0)
+        AssertTheCrmProgramOpened(action)
+    End Sub
+
+    ''' <summary>Waits for the CRM program stand-in to be started and checks it was asked for the action.</summary>
+    Private Sub AssertTheCrmProgramOpened(action As Long)
         Dim watch = Stopwatch.StartNew()
         While Not (File.Exists(CrmLog) AndAlso File.ReadAllText(CrmLog).Contains("ActionID")) AndAlso watch.ElapsedMilliseconds < 20000
             Threading.Thread.Sleep(100)

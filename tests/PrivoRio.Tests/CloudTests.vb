@@ -55,17 +55,11 @@ Public Class CloudServiceFixture
 
     ''' <summary>Runs SQL on the CRM file behind the service; its last result set, or Nothing.</summary>
     Public Function Sql(text As String, ParamArray nameValues As Object()) As DataTable
-        Dim values As New Dictionary(Of String, Object)
-        For i As Integer = 0 To nameValues.Length - 2 Step 2
-            values(CStr(nameValues(i))) = nameValues(i + 1)
-        Next
-        Dim ds As DataSet = m_Store.RunSql(text, values).DataSet
-        If ds.Tables.Count = 0 Then Return Nothing
-        Return ds.Tables(ds.Tables.Count - 1)
+        Return CrmDatabaseFixture.Sql(m_Store, text, nameValues)
     End Function
 
     Public Function Insert(text As String, ParamArray nameValues As Object()) As Long
-        Return CLng(Sql(text & "; SELECT last_insert_rowid() AS ID", nameValues).Rows(0)(0))
+        Return CrmDatabaseFixture.Insert(m_Store, text, nameValues)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

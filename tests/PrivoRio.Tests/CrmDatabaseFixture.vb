@@ -23,18 +23,27 @@ Public Class CrmDatabaseFixture
     ''' <summary>Runs SQL straight on the database (to store rows or read them back) and returns its
     ''' last result set, or Nothing when it has none. Values are given as "@Name", value pairs.</summary>
     Public Function Sql(text As String, ParamArray nameValues As Object()) As DataTable
-        Dim values As New Dictionary(Of String, Object)
-        For i As Integer = 0 To nameValues.Length - 2 Step 2
-            values(CStr(nameValues(i))) = nameValues(i + 1)
-        Next
-        Dim r = Store.RunSql(text, values)
-        If r.DataSet.Tables.Count = 0 Then Return Nothing
-        Return r.DataSet.Tables(r.DataSet.Tables.Count - 1)
+        Return Sql(Store, text, nameValues)
     End Function
 
     ''' <summary>Runs an INSERT and returns the new row's ID.</summary>
     Public Function Insert(text As String, ParamArray nameValues As Object()) As Long
-        Return CLng(Sql(text & "; SELECT last_insert_rowid() AS ID", nameValues).Rows(0)(0))
+        Return Insert(Store, text, nameValues)
+    End Function
+
+    ''' <summary>Sql on the given CRM file (the cloud service stand-in's too).</summary>
+    Friend Shared Function Sql(crm As CrmStore, text As String, nameValues As Object()) As DataTable
+        Dim values As New Dictionary(Of String, Object)
+        For i As Integer = 0 To nameValues.Length - 2 Step 2
+            values(CStr(nameValues(i))) = nameValues(i + 1)
+        Next
+        Dim r = crm.RunSql(text, values)
+        If r.DataSet.Tables.Count = 0 Then Return Nothing
+        Return r.DataSet.Tables(r.DataSet.Tables.Count - 1)
+    End Function
+
+    Friend Shared Function Insert(crm As CrmStore, text As String, nameValues As Object()) As Long
+        Return CLng(Sql(crm, text & "; SELECT last_insert_rowid() AS ID", nameValues).Rows(0)(0))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
