@@ -10,6 +10,7 @@
 '       SyncObject's SyncStart/SyncEnd (SyncObject is Session.SyncObjects(1)).
 '   DeliverMail(senderName, senderAddress, toAddress, subject, body[, htmlBody, attachmentPaths])
 '       files a received mail in the Inbox and raises NewMailEx with its EntryID; returns the MailItem.
+'       A sender that is a stored Exchange user (Store.vb) arrives with that user's Exchange address.
 '   DeliverItem(mail)  the same for a MailItem the host filled itself.
 '   Explorer.SetCurrentFolder(folder)   raises Explorer.FolderSwitch.
 '   Explorer.SetSelection(items)        raises Explorer.SelectionChange.
@@ -132,7 +133,8 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Function DeliverMail(senderName As String, senderAddress As String, toAddress As String, subject As String, body As String, Optional htmlBody As String = Nothing, Optional attachmentPaths As IEnumerable(Of String) = Nothing) As MailItem
             Dim mail = CType(Store.NewItem(OlItemType.olMailItem, Nothing), MailItem)
             mail.SetProp("SenderName", senderName)
-            mail.SetProp("SenderEmailAddress", senderAddress)
+            Dim user = Store.ExchangeEntry(senderAddress)
+            mail.SetProp("SenderEmailAddress", If(user Is Nothing, senderAddress, user.Address))
             mail.Recipients.Add(toAddress).Type = OlMailRecipientType.olTo
             mail.Subject = subject
             If htmlBody IsNot Nothing Then mail.HTMLBody = htmlBody Else mail.Body = body

@@ -129,14 +129,14 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property SenderEmailType As String
             Get
-                Return If(GetProp("SenderEmailAddress") Is Nothing, "", "SMTP")
+                Return If(GetProp("SenderEmailAddress") Is Nothing, "", Sender.Type)
             End Get
         End Property
 
         Public ReadOnly Property Sender As AddressEntry
             Get
                 If GetProp("SenderEmailAddress") Is Nothing Then Return Nothing
-                Return New AddressEntry(SenderName, SenderEmailAddress)
+                Return If(Store.ExchangeEntry(SenderEmailAddress), New AddressEntry(SenderName, SenderEmailAddress))
             End Get
         End Property
 

@@ -200,7 +200,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property AddressEntry As AddressEntry
             Get
-                Return New AddressEntry(Name, If(Address, Name))
+                Dim user = If(Store Is Nothing, Nothing, Store.ExchangeEntry(If(Address, Name)))
+                Return If(user, New AddressEntry(Name, If(Address, Name)))
             End Get
         End Property
 
@@ -219,6 +220,13 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Sub New(name As String, address As String)
             Me.Name = name
             Me.Address = address
+        End Sub
+
+        ''' <summary>An Exchange user's entry: its address is the Exchange one, PR_SMTP_ADDRESS the SMTP one.</summary>
+        Friend Sub New(name As String, exchangeAddress As String, smtpAddress As String)
+            Me.New(name, exchangeAddress)
+            Type = "EX"
+            Props("tag:39FE") = smtpAddress
         End Sub
 
         Public ReadOnly Property [Class] As Integer
@@ -240,7 +248,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        ''' <summary>PR_SMTP_ADDRESS is the address itself for an SMTP entry.</summary>
+        ''' <summary>PR_SMTP_ADDRESS is the address itself for an SMTP entry, the user's SMTP address for an Exchange one.</summary>
         Public ReadOnly Property PropertyAccessor As PropertyAccessor
             Get
                 Return New PropertyAccessor(AddressOf MapiGet, Sub(k, v) Props(k) = v)
@@ -293,7 +301,10 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
     End Class
 
-    ''' <summary>One address list, "Contacts": the contacts of the Contacts folder that have an e-mail address.</summary>
+    ''' <summary>
+    ''' "Contacts": the contacts of the Contacts folder that have an e-mail address; and, when the
+    ''' store keeps Exchange users, "Global Address List": those users.
+    ''' </summary>
     Public Class AddressLists
         Implements IEnumerable
         Private ReadOnly m_Lists As New List(Of AddressList)
@@ -301,6 +312,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Sub New(store As Store)
             Dim entries = store.DefaultFolder(OlDefaultFolders.olFolderContacts).Items.List.OfType(Of _ContactItem)().
                 Where(Function(c) c.Email1Address <> "").Select(Function(c) New AddressEntry(c.FullName, c.Email1Address)).ToList()
+            If store.ExchangeUsers.Count > 0 Then m_Lists.Add(New AddressList("Global Address List", store.ExchangeEntries()))
             m_Lists.Add(New AddressList("Contacts", entries))
         End Sub
 

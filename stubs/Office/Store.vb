@@ -1,6 +1,8 @@
 ' Stands in for Outlook's mail store (the data file behind the object model): folders and items kept
 ' in memory and written to <store folder>\store.xml after every change, so a restart reads them back.
 ' Item files written by SaveAs and read by CreateItemFromTemplate use the same XML form for one item.
+' It also keeps the Exchange users of the Global Address List, one element each under <Store>:
+'   <ExchangeUser Name="Bob Jones" Address="/o=Firm/ou=Admin/cn=Recipients/cn=bob" SmtpAddress="bob@firm.example" />
 Imports System.Globalization
 Imports System.Xml.Linq
 
@@ -15,6 +17,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Root As MAPIFolder
         Friend TopFolders As Folders
         Friend ReadOnly ItemsByID As New Dictionary(Of String, StoreItem)(StringComparer.OrdinalIgnoreCase)
+        Friend ReadOnly ExchangeUsers As New List(Of XElement)
         Friend ReadOnly Gate As New Object
         Private m_Loading As Boolean
 
@@ -79,6 +82,16 @@ Namespace Microsoft.Office.Interop.Outlook
             Return Nothing
         End Function
 
+        ''' <summary>The Global Address List: a new entry for each stored Exchange user (each read in Outlook gives one).</summary>
+        Friend Function ExchangeEntries() As List(Of AddressEntry)
+            Return ExchangeUsers.Select(Function(u) New AddressEntry(u.@Name, u.@Address, u.@SmtpAddress)).ToList()
+        End Function
+
+        ''' <summary>The entry of the stored Exchange user with this Exchange or SMTP address, or Nothing.</summary>
+        Friend Function ExchangeEntry(address As String) As AddressEntry
+            Return ExchangeEntries().FirstOrDefault(Function(e) String.Equals(e.Address, address, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(CStr(e.Props("tag:39FE")), address, StringComparison.OrdinalIgnoreCase))
+        End Function
+
         Friend Function FindItem(entryID As String) As StoreItem
             SyncLock Gate
                 Dim item As StoreItem = Nothing
@@ -104,7 +117,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Sub Persist()
             If m_Loading Then Return
             SyncLock Gate
-                Dim x = New XElement("Store", New XAttribute("StoreID", StoreID), New XAttribute("UserName", UserName), New XAttribute("UserAddress", UserAddress), SaveFolder(Root))
+                Dim x = New XElement("Store", New XAttribute("StoreID", StoreID), New XAttribute("UserName", UserName), New XAttribute("UserAddress", UserAddress), ExchangeUsers, SaveFolder(Root))
                 Dim tmp = FilePath & ".tmp"
                 x.Save(tmp)
                 If File.Exists(FilePath) Then File.Delete(FilePath)
@@ -128,6 +141,7 @@ Namespace Microsoft.Office.Interop.Outlook
             StoreID = x.@StoreID
             UserName = x.@UserName
             UserAddress = x.@UserAddress
+            ExchangeUsers.AddRange(x.Elements("ExchangeUser"))
             Root = LoadFolder(x.Element("Folder"), Nothing)
         End Sub
 
