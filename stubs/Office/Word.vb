@@ -1,6 +1,6 @@
 ' Stands in for the Word editor of an Outlook inspector (Microsoft.Office.Interop.Word): the document,
-' its selection (InsertAfter, Collapse, GoTo) and the custom spelling dictionaries. The selection acts
-' on the item's body through the inspector's caret.
+' its selection (InsertAfter, Collapse, GoTo), CheckSpelling and the custom spelling dictionaries. The
+' selection acts on the item's body through the inspector's caret.
 Namespace Microsoft.Office.Interop.Word
 
     Public Enum WdGoToItem
@@ -31,6 +31,10 @@ Namespace Microsoft.Office.Interop.Word
         Public Sub [GoTo](Optional What As Object = Nothing, Optional Which As Object = Nothing)
             Editor.SelStart = -1
             Editor.SelEnd = -1
+        End Sub
+
+        ''' <summary>Word's own spelling check: there is no speller here, so the document is left as it is.</summary>
+        Public Sub CheckSpelling()
         End Sub
     End Class
 
