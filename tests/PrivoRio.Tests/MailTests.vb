@@ -273,6 +273,23 @@ Public Class MailTests
         Assert.Equal(entry.Address, New EmailHandler().SMTPAddress(entry))
         Assert.Equal(1, CInt(Scalar("select count(*) from tblOutlookSMTPLookup where ExchangeAddress = '/o=Firm/ou=Admin/cn=Recipients/cn=zed" & m_EmpID & "'")))
     End Sub
+
+    ' Job 17: a mail from an Exchange user of the Global Address List (added to store.xml, then
+    ' Outlook started) is filed to the client with the user's SMTP address, which is then cached.
+    <Fact>
+    Public Sub ExchangeUserOfTheAddressListIsFiledBySmtpAddressAndCached()
+        Dim exchange = "/o=Firm/ou=Admin/cn=Recipients/cn=ann" & m_EmpID
+        Dim xml = File.ReadAllText(Path.Combine(m_Dir, "store", "store.xml"))
+        Dim user = "<ExchangeUser Name=""Ann Smith"" Address=""" & exchange & """ SmtpAddress=""" & m_AnnAddress & """ />"
+        Directory.CreateDirectory(Path.Combine(m_Dir, "gal"))
+        File.WriteAllText(Path.Combine(m_Dir, "gal", "store.xml"), xml.Insert(xml.IndexOf("<Folder "), user))
+        Dim mail = New Outlook.Application(Path.Combine(m_Dir, "gal")).DeliverMail("Ann Smith", m_AnnAddress, "eve@firm.example", "From the firm", "Hello")
+        FileIncoming(mail)
+        Dim row = FiledRow(mail.EntryID)
+        Assert.Equal(m_AnnAddress, row("FromAddress"))
+        Assert.Equal(m_Ann, CLng(row("ClientID")))
+        Assert.Equal(m_AnnAddress, Scalar("select SMTPAddress from tblOutlookSMTPLookup where ExchangeAddress = '" & exchange & "'"))
+    End Sub
 #End Region
 
 #Region "Rules and error paths"
