@@ -274,7 +274,16 @@ Public Class EssentialsDataProvider
     End Function
 
     Sub Calendar_ImportUpdateNote(ByVal Note As String, ByVal ActionID As Long) Implements IOutlookDataProvider.Calendar_ImportUpdateNote
-
+        Try
+            Dim sqlParameterCollection = GetSqlParameterCollection()
+            sqlParameterCollection.AddWithValue("@Note", Note)
+            sqlParameterCollection.AddWithValue("@ClientActionID", ActionID)
+            If Not WCFClient Is Nothing Then
+                WCFClient.Calendar_ImportUpdateNote(FillParameterModel(sqlParameterCollection), Sender)
+            End If
+        Catch ex As Exception
+            HandleException("Error", "Calendar_ImportUpdateNote", ex)
+        End Try
     End Sub
 
     Sub Calendar_RecreateDeletedAppt(ByVal parameterCollection As SqlClient.SqlParameterCollection) Implements IOutlookDataProvider.Calendar_RecreateDeletedAppt

@@ -64,7 +64,7 @@ Namespace Global.CloudService
         End Function
 
         Public Sub Calendar_ImportUpdateNote(parameterCollection() As SqlParameterModel, senderModel As SenderModel) Implements IOutlookAddinData.Calendar_ImportUpdateNote
-            Throw NotUsed("Calendar_ImportUpdateNote")
+            m_Data.Calendar_ImportUpdateNote(New CloudParams(parameterCollection))
         End Sub
 
         Public Function Calendar_GetItemInfo(parameterCollection() As SqlParameterModel, senderModel As SenderModel) As DataSet Implements IOutlookAddinData.Calendar_GetItemInfo

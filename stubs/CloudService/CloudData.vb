@@ -162,6 +162,11 @@ Namespace Global.CloudService
             End If
             Return ds
         End Function
+
+        ''' <summary>The action's note becomes @Note, with the SQL the SQL Server provider runs.</summary>
+        Public Sub Calendar_ImportUpdateNote(p As CloudParams)
+            Store.RunSql("Update tblClientActions set Note = @Note Where ClientActionID = @ClientActionID", p.ToStore())
+        End Sub
 #End Region
 
 #Region "Managing the mail of an action"

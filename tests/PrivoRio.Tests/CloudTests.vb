@@ -296,6 +296,17 @@ Public Class CloudTests
         Assert.Equal(2, AddinModule.DataProvider.Email_IsSingleEmailOnAction(p))
     End Sub
 
+    ' Job 31 with the cloud provider: frmCalendarManage's note for an existing action reaches the CRM.
+    <Fact>
+    Public Sub TheImportsNoteForAnExistingActionReachesTheCrm()
+        SignIn("user", "password")
+        Dim action As Long = m_Cloud.Insert("Insert Into tblClientActions (ClientID, EmpID, Subject, Note) Values (5, 1, 'Review', 'Call back')")
+        Dim note = "Call back" & vbNewLine & vbNewLine & "Appointment made in Outlook"
+        AddinModule.DataProvider.Calendar_ImportUpdateNote(note, action)
+        ' Mono's WCF text encoding writes CR unescaped, so the service reads each CRLF as LF.
+        Assert.Equal(note.Replace(vbCr, ""), CStr(m_Cloud.Sql("Select Note From tblClientActions Where ClientActionID = @ID", "@ID", action).Rows(0)(0)).Replace(vbCr, ""))
+    End Sub
+
     <Fact>
     Public Sub TheProviderFindsAStoredClientAndFilesAMailInTheCrm()
         SignIn("user", "password")
