@@ -20,8 +20,7 @@ Public Class HandleContacts
     Private m_DT As DataTable = Nothing
     Private m_Path As String
     ''' <summary>
-    ''' Path of the current top-level subfolder. RecursiveFolders resets m_Path to it after a folder
-    ''' with no children.
+    ''' Path of the current top-level subfolder.
     ''' </summary>
     Private m_hPath As String
     ''' <summary>
@@ -351,13 +350,13 @@ Public Class HandleContacts
         End Try
     End Sub
     ''' <summary>
-    ''' Adds a row to m_DT for every folder below fld, depth first. m_Path grows by one level per
-    ''' folder and goes back to the top-level path (m_hPath) only after a folder with no children.
-    ''' With Inbox &gt; A (leaf) and Inbox &gt; C, the rows are "Mailbox\Inbox\A" and then
-    ''' "Mailbox\Inbox\C".
+    ''' Adds a row to m_DT for every folder below fld, depth first. m_Path holds fld's path on entry;
+    ''' each subfolder's path is fld's path plus its name. With Inbox &gt; A (leaf) and
+    ''' Inbox &gt; C &gt; B, the rows are "Mailbox\Inbox\A", "Mailbox\Inbox\C" and "Mailbox\Inbox\C\B".
     ''' </summary>
     Private Sub RecursiveFolders(ByVal fld As Outlook.MAPIFolder)
         Dim subFolders As Outlook.Folders = Nothing
+        Dim fldPath As String = m_Path
 
         Dim fldCount As Integer = 0
         Try
@@ -371,7 +370,7 @@ Public Class HandleContacts
                     ' m_fld22 and m_fld2 are class fields shared by every recursion level. Only
                     ' the last folder they hold is released, in BuildFolderTable's Finally.
                     m_fld22 = subFolders.Item(ii)
-                    m_Path &= "\" & m_fld22.Name
+                    m_Path = fldPath & "\" & m_fld22.Name
                     MyDebug.HandleLogMsg("Message", "RecursiveFolders Folder ", m_Path)
                     Dim DR As DataRow = m_DT.Rows.Add()
 
@@ -383,9 +382,6 @@ Public Class HandleContacts
                     DR.Item("DefaultItemType") = m_fld22.DefaultItemType
                     DR.EndEdit()
                     m_fld2 = m_fld22
-                    If m_fld2.Folders.Count = 0 Then
-                        m_Path = m_hPath
-                    End If
                     RecursiveFolders(m_fld2)
 
 

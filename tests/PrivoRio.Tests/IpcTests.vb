@@ -156,11 +156,18 @@ Public Class IpcTests
 
     <Fact>
     Public Sub BuildFolderTableFillsTheCrmAndTellsTheCrmProgram()
-        Send("BuildFolderTable")
         Dim inbox = F.Folder(Olk.OlDefaultFolders.olFolderInbox)
+        inbox.Folders.Add("A")
+        Dim clients = inbox.Folders.Add("Clients")
+        Dim bob = clients.Folders.Add("Bob")
+        Dim carl = clients.Folders.Add("Carl")
+        Send("BuildFolderTable")
         Dim rows = Db.Sql("SELECT Path, StoreID, FolderID FROM tblOutlookListFolders WHERE EmpID = @EmpID", "@EmpID", EmpID).Rows.Cast(Of DataRow).ToList()
         Dim row = rows.Single(Function(r) CStr(r("FolderID")) = inbox.EntryID)
         Assert.EndsWith("\Inbox", CStr(row("Path")))
+        ' Each folder's path is its parent's path and its name, also after a sibling with no subfolders.
+        Assert.Equal(row("Path") & "\Clients\Bob", rows.Single(Function(r) CStr(r("FolderID")) = bob.EntryID)("Path"))
+        Assert.Equal(row("Path") & "\Clients\Carl", rows.Single(Function(r) CStr(r("FolderID")) = carl.EntryID)("Path"))
         Assert.Equal(inbox.StoreID, row("StoreID"))
         Assert.Contains(rows, Function(r) CStr(r("FolderID")) = F.Folder(Olk.OlDefaultFolders.olFolderCalendar).EntryID)
         Assert.Contains("OutlookFoldersDone", CrmArguments("OutlookFoldersDone"))
