@@ -321,10 +321,11 @@ Partial Public Class AddinModule
                                 emailHandler.HandleThisEmail(CType(HAMItem, Outlook.MailItem), "BUTTON", False)
                             End If
                         End If
+                    Else
+                        ' Only a row whose email was not found is cleared, so it is not searched
+                        ' again; a found one keeps its row for the upload of its .msg.
+                        passthrough.ClearNullUserState(row.Item("EmailID"), row.Item("ActionID"))
                     End If
-                    ' Runs for every row with a folder, whether or not a match was found, so
-                    ' unmatched emails are not searched again.
-                    passthrough.ClearNullUserState(row.Item("EmailID"), row.Item("ActionID"))
                 End If
 
             Next

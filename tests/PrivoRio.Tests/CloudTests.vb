@@ -266,6 +266,22 @@ Public Class CloudTests
         Assert.True(IsDBNull(m_Cloud.Sql("Select EntryID From tblClientActionsEmails Where EmailID = @ID", "@ID", lostID).Rows(0)(0)))
     End Sub
 
+    ' Job 14: the scan finds the Inbox mail of a pending row whose .msg was lost, saves it again and it is uploaded.
+    <Fact>
+    Public Sub TheScanSavesAFoundMailsLostMsgForItsUpload()
+        SignIn("user", "password")
+        Dim emailID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (23, 4, 1, 'Inbox', 'Msg lost')")
+        Dim mail = m_Cloud.App.DeliverMail("Lu Lost", "lu@client.test", "pat@firm.test", "Msg lost", "Body")
+        mail.UserProperties.Add(AddinModule.s_JXEmailIDName, Microsoft.Office.Interop.Outlook.OlUserPropertyType.olNumber, True).Value = emailID
+        mail.Save()
+        LocalExecute("Insert Into tblHandleEmailMoves (EmailID, ActionID, ClientID, EmpID, ReceivedOn, InFolder, Senderemailaddress) Values (@EmailID, 23, 4, 1, @ReceivedOn, 'Inbox', 'lu@client.test')",
+                     "@EmailID", emailID, "@ReceivedOn", Date.Now)
+
+        ' FixNullEmails ends with the scan, which arms the upload.
+        m_Cloud.Addin.SendMessage(ConstantsIPC.WmSendFixNullEmails, IntPtr.Zero, IntPtr.Zero)
+        Assert.True(Pump(Function() Not IsDBNull(m_Cloud.Sql("Select EmailBlob From tblClientActionsEmails Where EmailID = @ID", "@ID", emailID).Rows(0)(0)), 30), "the found mail was not uploaded")
+    End Sub
+
     <Fact>
     Public Sub ARefusedSessionClearsTheSignInAndAsksAgain()
         SignIn("user", "password")
