@@ -61,9 +61,11 @@ Public Class ADXOlForm1
         lnkAction.LinkArea = If(Linked, New LinkArea(0, lnkAction.Text.Length), New LinkArea(0, 0))
     End Sub
 
+    ''' <summary>
+    ''' Sets the total only; nothing is shown until HandleProgress reports a count.
+    ''' </summary>
     Public Sub SetProgress(ByVal Total As Long, ByVal Text As String)
         ImportCountTotoal = Total
-        HandleProgress(0, Text)
     End Sub
 
     Public Sub HandleProgress(ByVal Current As Long, ByVal Text As String)

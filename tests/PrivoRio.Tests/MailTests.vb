@@ -386,4 +386,26 @@ Public Class MailFromStartTests
             Assert.Equal("SentItems", filed(mail.EntryID).Rows(0)("InFolder"))
         End Using
     End Sub
+
+    ' Job 9: one selected mail filed by hand with the pane's File button leaves no progress text.
+    <Fact>
+    Public Sub OneMailFiledByHandLeavesNoProgressText()
+        Dim empID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
+        Dim address = "lou" & empID & "@client.example"
+        Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Lou', 'Hand', @Address)", "@EmpID", empID, "@Address", address)
+        Using f As New AddinFixture
+            f.Start()
+            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "OFF",
+                                            "SupportID", "42", "IPCChannelName", "privorio-hand-" & empID, "IxreniaPath", "/nowhere/crm.exe")
+            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
+            f.Addin.AdxOlFormsManager1.ShowForms(f.App.ActiveExplorer(), False, Olk.OlItemType.olMailItem, New Windows.Forms.Panel, New Windows.Forms.Panel)
+            Dim pane = CType(f.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1)
+            Dim mail = f.App.DeliverMail("Lou Hand", address, "eve@firm.example", "By hand", "File me.")
+            f.App.ActiveExplorer().SetSelection({mail})
+
+            pane.cmdFile.PerformClick()
+            Assert.True(f.PumpUntil(Function() Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", mail.EntryID).Rows.Count = 1), "the mail was not filed")
+            Assert.Equal("", pane.lblProgress.Text)
+        End Using
+    End Sub
 End Class
