@@ -3,8 +3,8 @@
 -- Text compares without case, as in SQL Server Compact. INTEGER PRIMARY KEY columns number themselves.
 
 CREATE TABLE tblVersion (version nvarchar(50) COLLATE NOCASE);
--- The add-in's assembly version (src builds as 1.0.0.0); AutoUpdateDB_deleteIfNoVersiontable looks it up.
-INSERT INTO tblVersion (version) VALUES ('1.0.0.0');
+-- The add-in's assembly version (Version in PrivoRio.vbproj); AutoUpdateDB_deleteIfNoVersiontable looks it up.
+INSERT INTO tblVersion (version) VALUES ('4.0.66.0');
 
 CREATE TABLE tblOptions (OptionName nvarchar(100) COLLATE NOCASE, OptionValue nvarchar(4000) COLLATE NOCASE);
 -- SaveOption only updates, so every option the add-in saves has its row here.

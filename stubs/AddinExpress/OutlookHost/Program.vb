@@ -44,7 +44,8 @@ Namespace OutlookHost
                     .ConfigurationFile = addin & ".config"}
                 Dim domain = AppDomain.CreateDomain("PrivoRio add-in", Nothing, setup)
                 domain.SetData("OutlookHost.Dir", AppDomain.CurrentDomain.BaseDirectory)
-                Return domain.ExecuteAssembly(Assembly.GetExecutingAssembly().Location, args.Concat({InDomainFlag, "--addin", addin}).ToArray())
+                Dim runner = DirectCast(domain.CreateInstanceFromAndUnwrap(Assembly.GetExecutingAssembly().Location, GetType(AddinDomain).FullName), AddinDomain)
+                Return runner.Run(args.Concat({InDomainFlag, "--addin", addin}).ToArray())
             End If
             Return RunHost(opts, opts("addin"))
         End Function
@@ -107,6 +108,13 @@ Namespace OutlookHost
 
         Private Function RunHost(opts As Dictionary(Of String, String), addinPath As String) As Integer
             Application.EnableVisualStyles()
+            ' As Outlook does, an error thrown in a window's event handler (an add-in form's button) is
+            ' shown, and the host goes on.
+            Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
+            AddHandler Application.ThreadException, Sub(s, e)
+                                                        Log("unhandled error: " & e.Exception.ToString())
+                                                        MessageBox.Show(e.Exception.Message, "Outlook (host)", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                                    End Sub
             Trace.Listeners.Add(New TextWriterTraceListener(Console.Error))
             Trace.AutoFlush = True
             Dim store = If(opts.ContainsKey("store"), opts("store"), Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "OutlookHost", "Store"))
@@ -139,5 +147,17 @@ Namespace OutlookHost
         End Function
 
     End Module
+
+    ''' <summary>Runs the host in the add-in's domain by a call, not as that domain's program, so the
+    ''' domain has no entry assembly, as an add-in has under Outlook (My.Application.Info answers
+    ''' for PrivoRio.dll).</summary>
+    Public Class AddinDomain
+        Inherits MarshalByRefObject
+
+        Public Function Run(args As String()) As Integer
+            Return Main(args)
+        End Function
+
+    End Class
 
 End Namespace
