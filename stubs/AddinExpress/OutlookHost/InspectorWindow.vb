@@ -1,6 +1,8 @@
-' Stands in for Outlook's inspector window: one mail or appointment with its fields, Send (an unsent
-' mail), Save and Close, and the add-in's inspector forms beside it. The window follows its Inspector:
-' it comes up on Activate and goes when the Inspector closes (after Send, or when the add-in closes it).
+' Stands in for Outlook's inspector window: one mail, appointment or contact with its fields, Send (an
+' unsent mail), Save and Close, and the add-in's inspector forms beside it. The window shows the item as
+' it is now (what the add-in puts into it too) and writes back only what the person changed. It follows
+' its Inspector: it comes up on Activate and goes when the Inspector closes (after Send, or when the
+' add-in closes it).
 Imports AddinExpress.OL
 
 Namespace OutlookHost
@@ -16,6 +18,9 @@ Namespace OutlookHost
         Private ReadOnly m_Body As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ScrollBars = ScrollBars.Both, .AcceptsReturn = True}
         Private ReadOnly m_FormArea As New Panel With {.Dock = DockStyle.Right, .Width = 460, .Visible = False}
         Private ReadOnly m_Boxes As New Dictionary(Of String, Control)(StringComparer.OrdinalIgnoreCase)
+        ''' <summary>The item's value each box last showed: a box whose text differs was changed by the person.</summary>
+        Private ReadOnly m_Shown As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly m_Refresh As New Timer With {.Interval = 500}
         Private m_Closed As Boolean
 
         Public Sub New(app As Olk.Application, inspector As Olk.Inspector, managers As List(Of ADXOlFormsManager))
@@ -36,14 +41,23 @@ Namespace OutlookHost
                 AddField("To", "To", Not isUnsent)
                 AddField("Cc", "CC", Not isUnsent)
                 AddField("Subject", "Subject", Not isUnsent)
+            ElseIf TypeOf m_Item Is Olk._ContactItem Then
+                For Each prop In {"FirstName", "LastName", "CompanyName", "Email1Address", "Email2Address", "Email3Address",
+                                  "BusinessTelephoneNumber", "HomeTelephoneNumber", "MobileTelephoneNumber", "BusinessAddressStreet",
+                                  "BusinessAddressCity", "BusinessAddressState", "BusinessAddressPostalCode", "BusinessAddressCountry"}
+                    AddField(prop, prop, False)
+                Next
             Else
                 AddField("Subject", "Subject", False)
                 AddField("Location", "Location", False)
                 AddField("Start", "Start", False)
                 AddField("End", "End", False)
             End If
-            m_Body.Text = Value("Body")
+            m_Boxes("Body") = m_Body
             m_Body.ReadOnly = isMail AndAlso Not isUnsent
+            ShowItem()
+            AddHandler m_Refresh.Tick, Sub() ShowItem()
+            m_Refresh.Start()
             m_Fields.TabIndex = 0
             m_Body.TabIndex = 1
             Controls.Add(m_Body)
@@ -55,7 +69,7 @@ Namespace OutlookHost
         End Sub
 
         Private Sub AddField(label As String, prop As String, readOnlyField As Boolean)
-            Dim box As New TextBox With {.Text = Value(prop), .ReadOnly = readOnlyField, .Width = 420, .Anchor = AnchorStyles.Left Or AnchorStyles.Right}
+            Dim box As New TextBox With {.ReadOnly = readOnlyField, .Width = 420, .Anchor = AnchorStyles.Left Or AnchorStyles.Right}
             m_Fields.Controls.Add(New Label With {.Text = label, .AutoSize = True, .Anchor = AnchorStyles.Left})
             m_Fields.Controls.Add(box)
             m_Boxes(prop) = box
@@ -69,17 +83,26 @@ Namespace OutlookHost
             End Try
         End Function
 
+        ''' <summary>Shows the item's values as they are now in the boxes the person has not changed.</summary>
+        Private Sub ShowItem()
+            For Each pair In m_Boxes
+                If m_Shown.ContainsKey(pair.Key) AndAlso pair.Value.Text <> m_Shown(pair.Key) Then Continue For
+                m_Shown(pair.Key) = Value(pair.Key)
+                If pair.Value.Text <> m_Shown(pair.Key) Then pair.Value.Text = m_Shown(pair.Key)
+            Next
+        End Sub
+
         ''' <summary>Writes what the person changed back to the item.</summary>
         Private Sub ApplyEdits()
             For Each pair In m_Boxes.Where(Function(p) Not DirectCast(p.Value, TextBox).ReadOnly)
-                If pair.Value.Text = Value(pair.Key) Then Continue For
+                If pair.Value.Text = m_Shown(pair.Key) Then Continue For
                 If pair.Key = "Start" OrElse pair.Key = "End" Then
                     CallByName(m_Item, pair.Key, CallType.Let, CDate(pair.Value.Text))
                 Else
                     CallByName(m_Item, pair.Key, CallType.Let, pair.Value.Text)
                 End If
+                m_Shown(pair.Key) = pair.Value.Text
             Next
-            If Not m_Body.ReadOnly AndAlso m_Body.Text <> Value("Body") Then CallByName(m_Item, "Body", CallType.Let, m_Body.Text)
         End Sub
 
         Protected Overrides Sub OnShown(e As EventArgs)
@@ -124,6 +147,7 @@ Namespace OutlookHost
         End Sub
 
         Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+            m_Refresh.Stop()
             If Not m_Closed Then
                 m_Closed = True
                 m_Inspector.Close(Olk.OlInspectorClose.olDiscard)
