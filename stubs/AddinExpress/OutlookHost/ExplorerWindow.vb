@@ -56,6 +56,7 @@ Namespace OutlookHost
             file.DropDownItems.Add("&Deliver mail file to Inbox...", Nothing, Sub() DeliverMailFile())
             file.DropDownItems.Add("New &mail", Nothing, Sub() NewItem(Olk.OlItemType.olMailItem))
             file.DropDownItems.Add("New &appointment", Nothing, Sub() NewItem(Olk.OlItemType.olAppointmentItem))
+            file.DropDownItems.Add("New &contact", Nothing, Sub() NewItem(Olk.OlItemType.olContactItem))
             file.DropDownItems.Add("&Refresh", Nothing, Sub() FillFolders())
             file.DropDownItems.Add("&Quit", Nothing, Sub() Close())
             Dim item As New ToolStripMenuItem("&Item")
@@ -308,12 +309,15 @@ Namespace OutlookHost
                     tree.Nodes.Add(FolderNode(f))
                 Next
                 tree.ExpandAll()
+                ' Mono's TreeView forgets its selected node when the dialog closes: it is kept as it is chosen.
+                Dim picked As Olk.MAPIFolder = Nothing
+                AddHandler tree.AfterSelect, Sub(s, e) picked = DirectCast(e.Node.Tag, Olk.MAPIFolder)
                 Dim ok As New Button With {.Text = "Move", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
                 dlg.Controls.Add(tree)
                 dlg.Controls.Add(ok)
                 dlg.AcceptButton = ok
-                If dlg.ShowDialog(Me) <> DialogResult.OK OrElse tree.SelectedNode Is Nothing Then Return Nothing
-                Return DirectCast(tree.SelectedNode.Tag, Olk.MAPIFolder)
+                If dlg.ShowDialog(Me) <> DialogResult.OK Then Return Nothing
+                Return picked
             End Using
         End Function
 
@@ -335,9 +339,11 @@ Namespace OutlookHost
                 Try
                     Dim box As New GroupBox With {.Text = pane.Title, .Dock = DockStyle.Fill}
                     Dim control = pane.GetControl(m_Addin.GetType().Assembly)
-                    control.Dock = DockStyle.Fill
                     box.Controls.Add(control)
                     m_PaneArea.Controls.Add(box)
+                    ' The pane is as wide as its control (Mono's larger font scales it up), as a task pane fits its control.
+                    m_PaneArea.Width = Math.Max(m_PaneArea.Width, control.Width + box.Width - box.DisplayRectangle.Width)
+                    control.Dock = DockStyle.Fill
                 Catch ex As Exception
                     Program.Log("task pane " & pane.ControlProgID & " not shown: " & ex.Message)
                 End Try
