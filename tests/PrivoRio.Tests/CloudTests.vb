@@ -356,6 +356,38 @@ Public Class CloudTests
         Assert.Equal(CLng(filed.Rows(0)("EmailID")), CLng(mail.UserProperties.Item(AddinModule.s_JXEmailIDName).Value))
     End Sub
 
+    ' Jobs 7 and 12 with the cloud provider (issue 21): a rule saved in the editor is archived when the
+    ' rules list closes, comes back from the cloud at the next sign-in and routes the sender's next
+    ' mail. Both steps need the add-in's own version to be at least 4.0.66.0.
+    <Fact>
+    Public Sub ARoutingRuleSavedBeforeTheNextSignInRoutesTheSendersMail()
+        SignIn("user", "password")
+        AddinModule.s_EmpID = 1
+        AddinModule.s_EmailHandling = "ON"
+        UseTheCloudsTemplates()
+        Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName) Values (1, 'Rue', 'Routed')")
+        Dim rule = AddinModule.DataProvider.GetSqlParameterCollection ' as frmJxRoutes.AddNewRoute
+        rule.AddWithValue("@EmpID", 1L)
+        rule.AddWithValue("@RouteID", 0)
+        rule.AddWithValue("@RouteToClientID", clientID)
+        rule.AddWithValue("@RouteType", "RouteByAddress")
+        rule.AddWithValue("@EmailAddress", "ray@outside.test")
+        rule.AddWithValue("@SearchWords", "")
+        rule.AddWithValue("@LastWordBeforePhone", "")
+        rule.AddWithValue("@Command", "insert")
+        Provider.Email_RoutingRulesIDU(rule)
+        Provider.Email_RoutingingRulesArchive()
+        LocalExecute("Delete From tblOutlookEmailRouter")
+
+        SignIn("user", "password")
+        Dim mail = m_Cloud.App.DeliverMail("Ray Outside", "ray@outside.test", "pat@firm.test", "Routed", "Which client?")
+        Call New EmailHandler(AddinModule.s_StoreIDInbox, "IN", "Inbox", 0).HandleThisEmail(mail, "EVENT", True)
+
+        Dim filed = m_Cloud.Sql("Select ClientID From tblClientActionsEmails Where EntryID = @EntryID", "@EntryID", mail.EntryID)
+        Assert.Equal(1, filed.Rows.Count)
+        Assert.Equal(clientID, CLng(filed.Rows(0)(0)))
+    End Sub
+
     ' Issue 16 with the cloud provider: the import through the add-in's inspector form.
     <Fact>
     Public Sub AnAppointmentImportedThroughTheInspectorFormBecomesACloudActionWithItsToken()
