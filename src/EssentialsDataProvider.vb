@@ -342,7 +342,13 @@ Public Class EssentialsDataProvider
     End Function
 
     Sub Email_MoveToNewAction(ByVal parameterCollection As SqlClient.SqlParameterCollection) Implements IOutlookDataProvider.Email_MoveToNewAction
-
+        Try
+            If Not WCFClient Is Nothing Then
+                WCFClient.Email_MoveToNewAction(FillParameterModel(parameterCollection), Sender)
+            End If
+        Catch ex As Exception
+            HandleException("Error", "Email_MoveToNewAction", ex)
+        End Try
     End Sub
 
     Public Function Email_PrepSent(ByVal parameterCollection As SqlClient.SqlParameterCollection) As Data.DataSet Implements IOutlookDataProvider.Email_PrepSent

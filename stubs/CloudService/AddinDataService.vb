@@ -157,7 +157,7 @@ Namespace Global.CloudService
         End Function
 
         Public Sub Email_MoveToNewAction(parameterCollection() As SqlParameterModel, senderModel As SenderModel) Implements IOutlookAddinData.Email_MoveToNewAction
-            Throw NotUsed("Email_MoveToNewAction")
+            m_Data.Email_MoveToNewAction(New CloudParams(parameterCollection))
         End Sub
 
         Public Sub Email_DeleteAttachments(EmailAttachIDParameter As SqlParameterModel, senderModel As SenderModel) Implements IOutlookAddinData.Email_DeleteAttachments

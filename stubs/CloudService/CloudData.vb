@@ -190,6 +190,11 @@ Namespace Global.CloudService
             Return ds
         End Function
 
+        ''' <summary>A mail filed again without its token: its old record is moved to the new one (@OrigEmailID, @NewEmailID).</summary>
+        Public Sub Email_MoveToNewAction(p As CloudParams)
+            Proc("proc_EmailHandleMoveToNewAction", p.ToStore())
+        End Sub
+
         Public Sub ManageEmail_MoveToExistingAction(p As CloudParams)
             Proc("proc_EmailMoveToExistingAction", p.ToStore())
         End Sub

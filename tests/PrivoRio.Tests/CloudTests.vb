@@ -383,6 +383,49 @@ Public Class CloudTests
         Assert.Equal(CLng(filed.Rows(0)("EmailID")), CLng(mail.UserProperties.Item(AddinModule.s_JXEmailIDName).Value))
     End Sub
 
+    ' Job 10 with the cloud provider: the mail moved off an action holding two is filed on a new action
+    ' of its client, and the service moves its old record there (Email_MoveToNewAction).
+    <Fact>
+    Public Sub AMailMovedToANewActionLeavesTheOtherOnItsAction()
+        SignIn("user", "password")
+        ' The options dialog writes the signed-in user's options to Configuration.xml, from which the
+        ' add-in takes its SupportID and so its token.
+        Dim o As New EssentialsOptions
+        o.Show()
+        o.cmdOK.PerformClick()
+        Assert.True(Pump(Function() AddinModule.s_TokenName = "JX1ID", 30), "Configuration.xml was not loaded")
+        AddinModule.s_EmpID = 1
+        AddinModule.s_EmailHandling = "ON"
+        UseTheCloudsTemplates()
+        Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName, Email1Address) Values (1, 'Mo', 'Moved', 'mo.moved@client.test')")
+        Dim first = m_Cloud.App.DeliverMail("Mo Moved", "mo.moved@client.test", "pat@firm.test", "First", "One")
+        Call New EmailHandler(AddinModule.s_StoreIDInbox, "IN", "Inbox", 0).HandleThisEmail(first, "EVENT", True)
+        Dim action = CLng(first.UserProperties.Item(AddinModule.s_TokenName).Value)
+        ' The second mail carries the first one's action, as filed by hand on it.
+        Dim second = m_Cloud.App.DeliverMail("Mo Moved", "mo.moved@client.test", "pat@firm.test", "Second", "Two")
+        second.UserProperties.Add(AddinModule.s_TokenName, Microsoft.Office.Interop.Outlook.OlUserPropertyType.olNumber, True).Value = action
+        Call New EmailHandler(AddinModule.s_StoreIDInbox, "IN", "Inbox", 0).HandleThisEmail(second, "BUTTON", True)
+        Dim filed = Function(mail As Microsoft.Office.Interop.Outlook.MailItem) m_Cloud.Sql("Select ClientActionID, ClientID From tblClientActionsEmails Where EntryID = @EntryID", "@EntryID", mail.EntryID)
+        Assert.Equal(action, CLng(filed(second).Rows(0)("ClientActionID")))
+
+        If m_Cloud.Addin.AdxOlFormsCollectionItem3.FormInstanceCount = 0 Then
+            m_Cloud.Addin.AdxOlFormsManager1.ShowForms(m_Cloud.App.ActiveExplorer(), False, Microsoft.Office.Interop.Outlook.OlItemType.olMailItem, New Panel, New Panel)
+        End If
+        m_Cloud.App.ActiveExplorer().SetSelection({second})
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList
+                                       box.DialogResult = DialogResult.Yes
+                                   Next
+                               End Sub
+            t.Start()
+            CType(m_Cloud.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1).cmdNewAction.PerformClick()
+            Assert.True(Pump(Function() filed(second).Rows.Count = 1 AndAlso CLng(filed(second).Rows(0)("ClientActionID")) <> action, 30), "the mail was not moved")
+        End Using
+        Assert.Equal(clientID, CLng(filed(second).Rows(0)("ClientID")))
+        Assert.Equal(action, CLng(filed(first).Rows(0)("ClientActionID")))
+    End Sub
+
     ' Jobs 7 and 12 with the cloud provider (issue 21): a rule saved in the editor is archived when the
     ' rules list closes, comes back from the cloud at the next sign-in and routes the sender's next
     ' mail. Both steps need the add-in's own version to be at least 4.0.66.0.

@@ -425,4 +425,47 @@ Public Class MailFromStartTests
             Assert.Equal("", pane.lblProgress.Text)
         End Using
     End Sub
+
+    ' Job 10: the pane's New Action button takes the selected mail off an action holding two mails to a
+    ' new action of the same client; the other mail stays, and a scan does not file the moved mail again.
+    <Fact>
+    Public Sub MoveToNewActionTakesTheMailOffItsSharedAction()
+        Dim empID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
+        Dim address = "max" & empID & "@client.example"
+        Dim max = Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Max', 'Moved', @Address)", "@EmpID", empID, "@Address", address)
+        Using f As New AddinFixture
+            f.Start()
+            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "OFF",
+                                            "SupportID", "42", "IPCChannelName", "privorio-move-" & empID, "IxreniaPath", "/nowhere/crm.exe")
+            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
+            f.Addin.AdxOlFormsManager1.ShowForms(f.App.ActiveExplorer(), False, Olk.OlItemType.olMailItem, New Windows.Forms.Panel, New Windows.Forms.Panel)
+            Dim pane = CType(f.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1)
+            Dim filed = Function(mail As Olk.MailItem) Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", mail.EntryID)
+            Dim fileByHand = Sub(mail As Olk.MailItem)
+                                 f.App.ActiveExplorer().SetSelection({mail})
+                                 pane.cmdFile.PerformClick()
+                                 Assert.True(f.PumpUntil(Function() filed(mail).Rows.Count = 1), "the mail was not filed")
+                             End Sub
+            Dim first = f.App.DeliverMail("Max Moved", address, "eve@firm.example", "First", "One.")
+            fileByHand(first)
+            Dim action = CLng(filed(first).Rows(0)("ClientActionID"))
+            Dim second = f.App.DeliverMail("Max Moved", address, "eve@firm.example", "Second", "Two. (JX42ID: [" & action & "])")
+            fileByHand(second)
+            Assert.Equal(action, CLng(filed(second).Rows(0)("ClientActionID")))
+
+            f.AnswerMessageBoxes(Windows.Forms.DialogResult.Yes)
+            f.App.ActiveExplorer().SetSelection({second})
+            pane.cmdNewAction.PerformClick()
+            Assert.True(f.PumpUntil(Function() filed(second).Rows.Count = 1 AndAlso CLng(filed(second).Rows(0)("ClientActionID")) <> action), "the mail was not moved")
+            Dim moved = filed(second).Rows(0)
+            Assert.Equal(max, CLng(moved("ClientID")))
+            Assert.Equal(action, CLng(filed(first).Rows(0)("ClientActionID")))
+
+            Dim scan As New EmailHandler(f.Folder(Olk.OlDefaultFolders.olFolderInbox).StoreID, "IN", "Inbox", 0)
+            scan.HandleThisEmail(second, "EVENT", True)
+            Dim again = filed(second)
+            Assert.Equal(1, again.Rows.Count)
+            Assert.Equal(moved("EmailID"), again.Rows(0)("EmailID"))
+        End Using
+    End Sub
 End Class

@@ -16,10 +16,11 @@ SELECT ClientID AS [@ClientID] FROM tblClients
 WHERE @TokenAction IS NULL AND @ClientID IS NULL AND coalesce(Deleted, 0) = 0 AND coalesce(@PrivateEmailAddToMatch, '') <> ''
   AND lower(@PrivateEmailAddToMatch) IN (lower(Email1Address), lower(Email2Address), lower(Email3Address))
 ORDER BY ClientID DESC;
--- the same mail filed before on this action is not filed twice
-SELECT EmailID AS [@EmailID], ClientActionID AS [@TokenAction] FROM tblClientActionsEmails
+-- the same mail filed before on its token's action is not filed twice; without a token (a mail moved
+-- to a new action) it gets a new action
+SELECT EmailID AS [@EmailID] FROM tblClientActionsEmails
 WHERE EntryID = @EntryID AND coalesce(@EntryID, '') <> '' AND EmpID = @EmpID AND InFolder = @InFolder
-  AND (ClientActionID = @TokenAction OR (@TokenAction IS NULL AND ClientID = @ClientID));
+  AND ClientActionID = @TokenAction;
 INSERT INTO tblClientActions (ClientID, EmpID, Subject, DateReq)
 SELECT @ClientID, @EmpID, @Subject, @PrivateMailDate WHERE @TokenAction IS NULL AND @ClientID IS NOT NULL;
 SELECT coalesce(@TokenAction, CASE WHEN @ClientID IS NOT NULL THEN last_insert_rowid() END) AS [@ActionID];
