@@ -9,6 +9,7 @@
 ' (employee 7 = 00000007-0000-0000-0000-000000000000), for users, the office (1), clients and
 ' action templates (tblQuickTypes.QuickTypeID; Guid.Empty = no template).
 Imports CrmDatabase
+Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports PrivoRio.SRData
 Imports PrivoRio.SRDuplex
 
@@ -17,6 +18,7 @@ Namespace Global.CloudService
     Public Class CloudData
         Private ReadOnly m_Settings As CloudSettings
         Private ReadOnly m_Lock As New Object
+        Private m_Outlook As Outlook.Application
         Public ReadOnly Store As CrmStore
 
         Public Sub New(settings As CloudSettings)
@@ -326,17 +328,31 @@ Namespace Global.CloudService
             End SyncLock
         End Sub
 
-        ''' <summary>Stores the .msg as MsgFolder/&lt;EmailID&gt;.msg and in the filed mail's row.</summary>
+        ''' <summary>
+        ''' Stores the .msg as MsgFolder/&lt;EmailID&gt;.msg and in the filed mail's row, whose subject,
+        ''' addresses, bodies and dates come from the message (read by the Outlook stand-in's own code).
+        ''' </summary>
         Public Sub UploadEmailMsg(request As EmailMsgModel)
             Dim file As String = IO.Path.Combine(m_Settings.MsgFolder, request.EmailID & ".msg")
             Using f As IO.FileStream = IO.File.Create(file)
                 request.FileByteStream.CopyTo(f)
             End Using
+            Dim mail As Outlook.MailItem
+            SyncLock m_Lock
+                If m_Outlook Is Nothing Then m_Outlook = New Outlook.Application(IO.Path.Combine(m_Settings.MsgFolder, "Outlook"))
+                mail = m_Outlook.CreateItemFromTemplate(file)
+            End SyncLock
+            Dim a = Args("@EmailID", request.EmailID, "@Blob", IO.File.ReadAllBytes(file), "@InFolder", request.InFolder,
+                         "@SentOn", If(request.SentOn.HasValue, CObj(request.SentOn.Value.ToLocalTime()), DBNull.Value),
+                         "@ReceivedOn", If(request.ReceivedOn.HasValue, CObj(request.ReceivedOn.Value.ToLocalTime()), DBNull.Value),
+                         "@Subject", mail.Subject, "@FromAddress", mail.SenderEmailAddress, "@SenderName", mail.SenderName,
+                         "@BodyText", mail.Body, "@BodyHTML", mail.HTMLBody)
+            For Each kind In {New With {.Name = "@ToAddress", .Type = 1}, New With {.Name = "@CC", .Type = 2}, New With {.Name = "@BCC", .Type = 3}}
+                a(kind.Name) = String.Join(";", From r As Outlook.Recipient In mail.Recipients Where r.Type = kind.Type Select If(r.Address <> "", r.Address, r.Name))
+            Next
             Store.RunSql("Update tblClientActionsEmails Set EmailBlob = @Blob, InFolder = IFNULL(@InFolder, InFolder), SentOn = IFNULL(@SentOn, SentOn)," &
-                         " ReceivedOn = IFNULL(@ReceivedOn, ReceivedOn) Where EmailID = @EmailID",
-                         Args("@EmailID", request.EmailID, "@Blob", IO.File.ReadAllBytes(file), "@InFolder", request.InFolder,
-                              "@SentOn", If(request.SentOn.HasValue, CObj(request.SentOn.Value.ToLocalTime()), DBNull.Value),
-                              "@ReceivedOn", If(request.ReceivedOn.HasValue, CObj(request.ReceivedOn.Value.ToLocalTime()), DBNull.Value)))
+                         " ReceivedOn = IFNULL(@ReceivedOn, ReceivedOn), Subject = @Subject, FromAddress = IFNULL(@FromAddress, FromAddress)," &
+                         " SenderName = @SenderName, ToAddress = @ToAddress, CC = @CC, BCC = @BCC, BodyText = @BodyText, BodyHTML = @BodyHTML Where EmailID = @EmailID", a)
         End Sub
 #End Region
 

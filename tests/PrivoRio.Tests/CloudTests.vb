@@ -206,18 +206,21 @@ Public Class CloudTests
     <Fact>
     Public Sub TheUploadLoopSendsASavedMsgAndDeletesIt()
         SignIn("user", "password")
-        Dim emailID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (7, 3, 1, 'Inbox', 'Upload me')")
+        ' Filed as the cloud files a mail, with empty fields: the uploaded message fills them.
+        Dim emailID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, Subject) Values (7, 3, 1, 'Inbox', '')")
         LocalExecute("Insert Into tblHandleEmailMoves (EmailID, ActionID, ClientID, EmpID, ReceivedOn, InFolder, Senderemailaddress) Values (@EmailID, 7, 3, 1, @ReceivedOn, 'Inbox', 'client@firm.test')",
                      "@EmailID", emailID, "@ReceivedOn", Date.Now)
         Dim msg As String = AddinModule.s_FolderCloudSaveName & emailID & ".msg"
-        Dim content As Byte() = Text.Encoding.UTF8.GetBytes("the saved mail " & emailID)
-        File.WriteAllBytes(msg, content)
+        m_Cloud.App.DeliverMail("Cy Client", "client@firm.test", "pat@firm.test", "Upload me", "Body").SaveAs(msg)
+        Dim content As Byte() = File.ReadAllBytes(msg)
 
         m_Cloud.Addin.SendMessage(ConstantsIPC.WmSendUploadLoop, IntPtr.Zero, IntPtr.Zero)
         Assert.True(Pump(Function() Not File.Exists(msg), 30), "the uploaded .msg is still in the local folder")
 
         Assert.Equal(content, File.ReadAllBytes(Path.Combine(m_Cloud.Settings.MsgFolder, emailID & ".msg")))
-        Assert.False(IsDBNull(m_Cloud.Sql("Select EmailBlob From tblClientActionsEmails Where EmailID = @ID", "@ID", emailID).Rows(0)(0)))
+        Dim filed = m_Cloud.Sql("Select EmailBlob, Subject, FromAddress, ToAddress From tblClientActionsEmails Where EmailID = @ID", "@ID", emailID).Rows(0)
+        Assert.False(IsDBNull(filed("EmailBlob")))
+        Assert.Equal({"Upload me", "client@firm.test", "pat@firm.test"}, {filed("Subject"), filed("FromAddress"), filed("ToAddress")})
         Assert.False(IsDBNull(Local("Select userState From tblHandleEmailMoves Where EmailID = @EmailID", "@EmailID", emailID).Rows(0)(0)))
     End Sub
 
