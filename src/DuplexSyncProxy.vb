@@ -47,32 +47,40 @@ Public Class DuplexSyncProxy
                 Dim AutoSync As Boolean = (AddinModule.s_ContactSyncOption = "ON")
                 Dim LastSyncTS As Integer = CInt(local.GetLastSyncTableTS)
                 Dim LastEmailSyncTS As Integer = CInt(local.GetLastEmalTableTS)
-                ' The channel work runs on a thread of its own: under Mono a call on the channel
-                ' leaves an ambient transaction on its thread, and the local cache's connections
-                ' opened later on that thread would enlist in it and keep the file locked.
-                Dim failure As Exception = Nothing
-                Dim worker As New Threading.Thread(Sub()
-                                                       Try
-                                                           If Not OpenChannel() Then Exit Sub
-                                                           If CallForUpdates Then
-                                                               s_Channel.SubscriberCallForUpdates(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
-                                                           Else
-                                                               s_Channel.Subscribe(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
-                                                           End If
-                                                       Catch ex As Exception
-                                                           failure = ex
-                                                       End Try
-                                                   End Sub)
-                worker.IsBackground = True
-                worker.Start()
-                worker.Join()
-                If failure IsNot Nothing Then Throw failure
+                OnChannelThread(Sub()
+                                    If Not OpenChannel() Then Exit Sub
+                                    If CallForUpdates Then
+                                        s_Channel.SubscriberCallForUpdates(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
+                                    Else
+                                        s_Channel.Subscribe(OfficeID, UserID, AutoSync, LastSyncTS, LastEmailSyncTS, False)
+                                    End If
+                                End Sub)
                 AddinModule.MyDebug.HandleLogMsg("Message", "DuplexSyncProxy", IIf(CallForUpdates, "SubscriberCallForUpdates", "Subscribe") & " LastSyncTS=" & LastSyncTS & " LastEmailSyncTS=" & LastEmailSyncTS)
             End SyncLock
         Catch ex As Exception
             AddinModule.MyDebug.HandleLogMsg("ERROR", "DuplexSyncProxy", ex.Message)
             ForceAbort()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs the channel work on a thread of its own and waits for it: under Mono, opening or calling
+    ''' the channel leaves an ambient transaction on its thread, and the local cache's connections
+    ''' opened later on that thread would enlist in it and keep the file locked.
+    ''' </summary>
+    Private Shared Sub OnChannelThread(ByVal work As Action)
+        Dim failure As Exception = Nothing
+        Dim worker As New Threading.Thread(Sub()
+                                               Try
+                                                   work()
+                                               Catch ex As Exception
+                                                   failure = ex
+                                               End Try
+                                           End Sub)
+        worker.IsBackground = True
+        worker.Start()
+        worker.Join()
+        If failure IsNot Nothing Then Throw failure
     End Sub
 
     Private Shared Function OpenChannel() As Boolean
@@ -111,7 +119,7 @@ Public Class DuplexSyncProxy
     Public Shared Sub TestService()
         Try
             SyncLock s_Lock
-                OpenChannel()
+                OnChannelThread(Sub() OpenChannel())
             End SyncLock
         Catch ex As Exception
             AddinModule.MyDebug.HandleLogMsg("ERROR", "DuplexSyncProxy.TestService", ex.Message)

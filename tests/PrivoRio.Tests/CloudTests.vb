@@ -285,6 +285,28 @@ Public Class CloudTests
         Assert.True(Pump(Function() Not IsDBNull(m_Cloud.Sql("Select EmailBlob From tblClientActionsEmails Where EmailID = @ID", "@ID", emailID).Rows(0)(0)), 30), "the found mail was not uploaded")
     End Sub
 
+    ' Job 32 with the cloud provider: the support console's connection test opens the duplex channel,
+    ' and the local cache stays free for the calls that follow on the same thread (as Subscribe's).
+    <Fact>
+    Public Sub TheConnectionTestLeavesTheCacheFreeForTheNextCalls()
+        SignIn("user", "password")
+        Provider.InitDataProvider() ' the next start: the stored sign-in and the company's endpoints
+        DuplexSyncProxy.ForceAbort()
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList
+                                       box.Close()
+                                   Next
+                               End Sub
+            t.Start()
+            DuplexSyncProxy.TestService()
+        End Using
+        Assert.True(DuplexSyncProxy.ChannelIsOpen())
+        Dim cache As New SQLCompact
+        Assert.Equal("1", cache.GetOptionValue("EmpID", ""))
+        Assert.Equal("1", cache.GetOptionValue("EmpID", ""))
+    End Sub
+
     <Fact>
     Public Sub ARefusedSessionClearsTheSignInAndAsksAgain()
         SignIn("user", "password")
