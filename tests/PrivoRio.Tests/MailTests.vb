@@ -404,6 +404,16 @@ Public Class MailFromStartTests
         End Using
     End Sub
 
+    ''' <summary>The add-in started with the CRM's Configuration.xml (handling off) and the explorer's pane.</summary>
+    Private Function StartWithPane(f As AddinFixture, empID As Long) As ADXOlForm1
+        f.Start()
+        AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "OFF",
+                                        "SupportID", "42", "IPCChannelName", "privorio-pane-" & empID, "IxreniaPath", "/nowhere/crm.exe")
+        Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
+        f.Addin.AdxOlFormsManager1.ShowForms(f.App.ActiveExplorer(), False, Olk.OlItemType.olMailItem, New Windows.Forms.Panel, New Windows.Forms.Panel)
+        Return CType(f.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1)
+    End Function
+
     ' Job 9: one selected mail filed by hand with the pane's File button leaves no progress text.
     <Fact>
     Public Sub OneMailFiledByHandLeavesNoProgressText()
@@ -411,12 +421,7 @@ Public Class MailFromStartTests
         Dim address = "lou" & empID & "@client.example"
         Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Lou', 'Hand', @Address)", "@EmpID", empID, "@Address", address)
         Using f As New AddinFixture
-            f.Start()
-            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "OFF",
-                                            "SupportID", "42", "IPCChannelName", "privorio-hand-" & empID, "IxreniaPath", "/nowhere/crm.exe")
-            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
-            f.Addin.AdxOlFormsManager1.ShowForms(f.App.ActiveExplorer(), False, Olk.OlItemType.olMailItem, New Windows.Forms.Panel, New Windows.Forms.Panel)
-            Dim pane = CType(f.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1)
+            Dim pane = StartWithPane(f, empID)
             Dim mail = f.App.DeliverMail("Lou Hand", address, "eve@firm.example", "By hand", "File me.")
             f.App.ActiveExplorer().SetSelection({mail})
 
@@ -434,12 +439,7 @@ Public Class MailFromStartTests
         Dim address = "max" & empID & "@client.example"
         Dim max = Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Max', 'Moved', @Address)", "@EmpID", empID, "@Address", address)
         Using f As New AddinFixture
-            f.Start()
-            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "OFF",
-                                            "SupportID", "42", "IPCChannelName", "privorio-move-" & empID, "IxreniaPath", "/nowhere/crm.exe")
-            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
-            f.Addin.AdxOlFormsManager1.ShowForms(f.App.ActiveExplorer(), False, Olk.OlItemType.olMailItem, New Windows.Forms.Panel, New Windows.Forms.Panel)
-            Dim pane = CType(f.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1)
+            Dim pane = StartWithPane(f, empID)
             Dim filed = Function(mail As Olk.MailItem) Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", mail.EntryID)
             Dim fileByHand = Sub(mail As Olk.MailItem)
                                  f.App.ActiveExplorer().SetSelection({mail})
