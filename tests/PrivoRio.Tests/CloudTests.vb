@@ -152,6 +152,14 @@ Public Class CloudTests
         AddinModule.s_EmailHandlingSent = cache.GetOptionValue("EmailHandlingSent", Guid.Empty.ToString)
     End Sub
 
+    ''' <summary>What the add-in holds for filing mail once the signed-in user's settings are read: the
+    ''' user, filing on and the cloud's templates.</summary>
+    Private Shared Sub FileAsTheSignedInUser()
+        AddinModule.s_EmpID = 1
+        AddinModule.s_EmailHandling = "ON"
+        UseTheCloudsTemplates()
+    End Sub
+
     <Fact>
     Public Sub SignInKeepsTheUserForTheNextStartAndFindsTheCompanyEndpoints()
         Dim f = SignIn("user", "password")
@@ -390,9 +398,7 @@ Public Class CloudTests
     <Fact>
     Public Sub TheWorkersEmailHandlerFilesIncomingMailWithItsClientAndToken()
         SignIn("user", "password")
-        AddinModule.s_EmpID = 1
-        AddinModule.s_EmailHandling = "ON"
-        UseTheCloudsTemplates()
+        FileAsTheSignedInUser()
         Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName, Email1Address) Values (1, 'Cy', 'Cloud', 'cy.cloud@client.test')")
         Dim mail = m_Cloud.App.DeliverMail("Cy Cloud", "cy.cloud@client.test", "pat@firm.test", "Cloud answer", "Filed?")
 
@@ -419,9 +425,7 @@ Public Class CloudTests
         o.Show()
         o.cmdOK.PerformClick()
         Assert.True(Pump(Function() AddinModule.s_TokenName = "JX1ID", 30), "Configuration.xml was not loaded")
-        AddinModule.s_EmpID = 1
-        AddinModule.s_EmailHandling = "ON"
-        UseTheCloudsTemplates()
+        FileAsTheSignedInUser()
         Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName, Email1Address) Values (1, 'Mo', 'Moved', 'mo.moved@client.test')")
         Dim first = m_Cloud.App.DeliverMail("Mo Moved", "mo.moved@client.test", "pat@firm.test", "First", "One")
         Call New EmailHandler(AddinModule.s_StoreIDInbox, "IN", "Inbox", 0).HandleThisEmail(first, "EVENT", True)
@@ -457,9 +461,7 @@ Public Class CloudTests
     <Fact>
     Public Sub ARoutingRuleSavedBeforeTheNextSignInRoutesTheSendersMail()
         SignIn("user", "password")
-        AddinModule.s_EmpID = 1
-        AddinModule.s_EmailHandling = "ON"
-        UseTheCloudsTemplates()
+        FileAsTheSignedInUser()
         Dim clientID As Long = m_Cloud.Insert("Insert Into tblClients (EmpID, FirstName, LastName) Values (1, 'Rue', 'Routed')")
         Dim rule = AddinModule.DataProvider.GetSqlParameterCollection ' as frmJxRoutes.AddNewRoute
         rule.AddWithValue("@EmpID", 1L)
