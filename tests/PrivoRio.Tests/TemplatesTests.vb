@@ -242,6 +242,19 @@ Public Class TemplatesTests
             jx.SaveToolStripMenuItem.PerformClick()
             Assert.Equal(1, Db.Sql("select MFID from tblOutlookEmailTemplateMergeFields where TemplateID = 40").Rows.Count)
             Assert.NotEqual(DBNull.Value, CType(jx.UGFonts.DataSource, DataTable).Rows(0)("MFID"))
+            ' Save As copies the font row to the new template and leaves the old one its own;
+            ' saving the new one again updates its copy.
+            Dim dialog = AnswerSaveDialog(Sub(sv)
+                                              sv.cmdNew.PerformClick()
+                                              sv.cboCategory.Text = "Letters"
+                                              sv.txtName.Text = "Old v2"
+                                              sv.cmdSave.PerformClick()
+                                          End Sub)
+            jx.SaveAsToolStripMenuItem.PerformClick()
+            dialog.Dispose()
+            jx.SaveToolStripMenuItem.PerformClick()
+            Assert.Equal(1, Db.Sql("select MFID from tblOutlookEmailTemplateMergeFields where TemplateID = 40").Rows.Count)
+            Assert.Equal(1, Db.Sql("select MFID from tblOutlookEmailTemplateMergeFields where TemplateID <> 40").Rows.Count)
         End Using
     End Sub
 End Class
