@@ -8,8 +8,9 @@
 '       %TEMP%\OutlookStore when there is none).
 '   RaiseStartup() / RaiseQuit() / RaiseSyncStart() / RaiseSyncEnd()   raise Startup, Quit and the
 '       SyncObject's SyncStart/SyncEnd (SyncObject is Session.SyncObjects(1)).
-'   DeliverMail(senderName, senderAddress, toAddress, subject, body[, htmlBody, attachmentPaths])
+'   DeliverMail(senderName, senderAddress, toAddress, subject, body[, htmlBody, attachmentPaths, ccAddress])
 '       files a received mail in the Inbox and raises NewMailEx with its EntryID; returns the MailItem.
+'       toAddress and ccAddress may each hold several addresses separated by ";": one recipient each.
 '       A sender that is a stored Exchange user (Store.vb) arrives with that user's Exchange address.
 '   DeliverItem(mail)  the same for a MailItem the host filled itself.
 '   Explorer.SetCurrentFolder(folder)   raises Explorer.FolderSwitch.
@@ -130,12 +131,13 @@ Namespace Microsoft.Office.Interop.Outlook
             m_Session.SyncObjects.Item(1).OnSyncEnd()
         End Sub
 
-        Public Function DeliverMail(senderName As String, senderAddress As String, toAddress As String, subject As String, body As String, Optional htmlBody As String = Nothing, Optional attachmentPaths As IEnumerable(Of String) = Nothing) As MailItem
+        Public Function DeliverMail(senderName As String, senderAddress As String, toAddress As String, subject As String, body As String, Optional htmlBody As String = Nothing, Optional attachmentPaths As IEnumerable(Of String) = Nothing, Optional ccAddress As String = Nothing) As MailItem
             Dim mail = CType(Store.NewItem(OlItemType.olMailItem, Nothing), MailItem)
             mail.SetProp("SenderName", senderName)
             Dim user = Store.ExchangeEntry(senderAddress)
             mail.SetProp("SenderEmailAddress", If(user Is Nothing, senderAddress, user.Address))
-            mail.Recipients.Add(toAddress).Type = OlMailRecipientType.olTo
+            mail.To = toAddress
+            mail.CC = ccAddress
             mail.Subject = subject
             If htmlBody IsNot Nothing Then mail.HTMLBody = htmlBody Else mail.Body = body
             If attachmentPaths IsNot Nothing Then

@@ -305,6 +305,21 @@ Public Class MailTests
         Assert.Null(Prop(mail, "JX42ID"))
     End Sub
 
+    ' A BlockCC rule stops only a mail that has its address in Cc; a filed mail keeps its Cc.
+    <Fact>
+    Public Sub BlockedCcStopsOnlyTheMailThatHasIt()
+        Sql("insert into tblOutlookEmailRouter (EmpID, RouteType, EmailAddress) values (@EmpID, 'BlockCC', 'cy@other.example')")
+        Dim blocked = m_App.DeliverMail("Ann", m_AnnAddress, "eve@firm.example; bo@firm.example", "Copied", "Hi", Nothing, Nothing, "cy@other.example")
+        Dim handler As New EmailHandler(InboxStore, "IN", "Inbox", 0)
+        handler.HandleThisEmail(blocked, "EVENT", True)
+        Assert.Null(FiledRow(blocked.EntryID))
+        Assert.EndsWith("(CC Address Blocked)", handler.ThisEmailAddress)
+        Dim filed = m_App.DeliverMail("Ann", m_AnnAddress, "eve@firm.example; bo@firm.example", "Copied", "Hi", Nothing, Nothing, "di@other.example")
+        FileIncoming(filed)
+        Assert.Equal("eve@firm.example", FiledRow(filed.EntryID)("ToAddress"))
+        Assert.Equal("di@other.example", FiledRow(filed.EntryID)("CC"))
+    End Sub
+
     ' A phone rule routes a mail whose subject carries the client's phone number after the word.
     <Fact>
     Public Sub PhoneRuleRoutesByTheNumberInTheSubject()

@@ -26,7 +26,8 @@ Namespace OutlookHost
                                    If(message.Subject, ""),
                                    If(message.TextBody, ""),
                                    message.HtmlBody,
-                                   files)
+                                   files,
+                                   String.Join("; ", message.Cc.Mailboxes.Select(Function(m) m.Address)))
         End Function
 
     End Module
