@@ -143,7 +143,8 @@ Public Class IpcTests
         Dim appt = Items(Olk.OlDefaultFolders.olFolderCalendar).OfType(Of Olk.AppointmentItem).Single(Function(a) a.Subject = "Closing meeting")
         Assert.Equal("Bring the papers", appt.Body)
         Assert.Equal(555, CInt(appt.UserProperties.Item("JX42ID").Value))
-        Assert.Equal(due.Date, appt.Start.Date)
+        ' The start is moved forward from the due time by the gap to the time of day (late in the day, into the next).
+        Assert.InRange(appt.Start - due, TimeSpan.Zero, TimeSpan.FromDays(1))
         Assert.Contains(appt.Start.Minute, {0, 30})
         Assert.Equal(TimeSpan.FromMinutes(90), appt.End - appt.Start)
         Assert.Equal(appt.EntryID, CType(F.App.ActiveInspector().CurrentItem, Olk.AppointmentItem).EntryID)
