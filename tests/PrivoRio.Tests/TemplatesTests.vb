@@ -146,13 +146,7 @@ Public Class TemplatesTests
             jx.ThisItem.Subject = "Welcome letter"
             Dim texts = f.AnswerMessageBoxes(DialogResult.OK)
             InsertField(jx, "Last Name")
-            ' Save As: a new category and name in the Save dialog.
-            Dim dialog = AnswerSaveDialog(Sub(sv)
-                                              sv.cmdNew.PerformClick()
-                                              sv.cboCategory.Text = "Letters"
-                                              sv.txtName.Text = "Welcome"
-                                              sv.cmdSave.PerformClick()
-                                          End Sub)
+            Dim dialog = AnswerSaveAs("Letters", "Welcome")
             jx.SaveAsToolStripMenuItem.PerformClick()
             dialog.Dispose()
             Dim row = Db.Sql("select TemplateID, Category, SavedAs from tblOutlookEmailTemplates")
@@ -182,6 +176,16 @@ Public Class TemplatesTests
             Assert.Contains("[[Last Name]]", back.HTMLBody)
         End Using
     End Sub
+
+    ' Save As in the Save dialog: a new category and name.
+    Private Function AnswerSaveAs(category As String, name As String) As Timer
+        Return AnswerSaveDialog(Sub(sv)
+                                    sv.cmdNew.PerformClick()
+                                    sv.cboCategory.Text = category
+                                    sv.txtName.Text = name
+                                    sv.cmdSave.PerformClick()
+                                End Sub)
+    End Function
 
     ''' <summary>Acts on the Save/Open dialog once it shows (it is modal, so a timer does it).</summary>
     Private Function AnswerSaveDialog(act As Action(Of Save)) As Timer
@@ -244,12 +248,7 @@ Public Class TemplatesTests
             Assert.NotEqual(DBNull.Value, CType(jx.UGFonts.DataSource, DataTable).Rows(0)("MFID"))
             ' Save As copies the font row to the new template and leaves the old one its own;
             ' saving the new one again updates its copy.
-            Dim dialog = AnswerSaveDialog(Sub(sv)
-                                              sv.cmdNew.PerformClick()
-                                              sv.cboCategory.Text = "Letters"
-                                              sv.txtName.Text = "Old v2"
-                                              sv.cmdSave.PerformClick()
-                                          End Sub)
+            Dim dialog = AnswerSaveAs("Letters", "Old v2")
             jx.SaveAsToolStripMenuItem.PerformClick()
             dialog.Dispose()
             jx.SaveToolStripMenuItem.PerformClick()
