@@ -374,10 +374,21 @@ Public Class MailFromStartTests
     Implements IDisposable
 
     Private ReadOnly Db As New CrmDatabaseFixture
+    ' Each test's own employee (the add-in is told it by Configuration.xml) and client Kim Park.
+    Private ReadOnly m_EmpID As Long
+    Private ReadOnly m_Address As String
+    Private ReadOnly m_Kim As Long
 
     Public Sub New()
         AddinFixture.ClearWatchedFolder()
+        m_EmpID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
+        m_Address = "kim" & m_EmpID & "@client.example"
+        m_Kim = Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Kim', 'Park', @Address)", "@EmpID", m_EmpID, "@Address", m_Address)
     End Sub
+
+    Private Function Filed(mail As Olk.MailItem) As DataTable
+        Return Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", mail.EntryID)
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Db.Dispose()
@@ -385,63 +396,59 @@ Public Class MailFromStartTests
 
     <Fact>
     Public Sub NewMailAndSentMailAreFiledByTheRunningAddin()
-        Dim empID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
-        Dim address = "kim" & empID & "@client.example"
-        Dim kim = Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Kim', 'Park', @Address)", "@EmpID", empID, "@Address", address)
         Using f As New AddinFixture
             f.Start()
-            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "ON",
-                                            "SupportID", "42", "IPCChannelName", "privorio-mail-" & empID, "IxreniaPath", "/nowhere/crm.exe",
+            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", m_EmpID.ToString, "EmailHandling", "ON",
+                                            "SupportID", "42", "IPCChannelName", "privorio-mail-" & m_EmpID, "IxreniaPath", "/nowhere/crm.exe",
                                             "ClientDocPath", Path.Combine(f.StoreFolder, "docs"))
-            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
+            Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = m_EmpID), "Configuration.xml was not loaded")
             ' Handling switched on: Timer1's two ticks read what came while Outlook was closed and end the start.
             f.Addin.Timer1.Interval = 50
             Assert.True(f.PumpUntil(Function() AddinModule.s_InitIsComplete AndAlso Not f.Addin.Timer1.Enabled), "the start did not complete")
-            Dim filed = Function(entryID As String) Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", entryID)
 
             ' Job 7: a mail arrives; NewMailEx arms the batch timer, the worker files it.
-            Dim received = f.App.DeliverMail("Kim Park", address, "eve@firm.example", "Papers", "Attached.")
+            Dim received = f.App.DeliverMail("Kim Park", m_Address, "eve@firm.example", "Papers", "Attached.")
             f.Addin.TimerOutlookNewEmailEvent.Interval = 50
-            Assert.True(f.PumpUntil(Function() filed(received.EntryID).Rows.Count = 1), "the new mail was not filed")
-            Assert.Equal(kim, CLng(filed(received.EntryID).Rows(0)("ClientID")))
+            Assert.True(f.PumpUntil(Function() Filed(received).Rows.Count = 1), "the new mail was not filed")
+            Assert.Equal(m_Kim, CLng(Filed(received).Rows(0)("ClientID")))
 
             ' Jobs 6 and 8: a mail sent to the client gets its token on ItemSend and is filed from Sent Items.
             Dim mail = CType(f.App.CreateItem(Olk.OlItemType.olMailItem), Olk.MailItem)
-            mail.Recipients.Add(address)
+            mail.Recipients.Add(m_Address)
             mail.Subject = "Reply"
             mail.HTMLBody = "<html><body>Thanks.</body></html>"
             mail.Send()
             Assert.Contains("(JX42ID: [", mail.HTMLBody)
             f.Addin.SentItemsTimer.Interval = 50
             f.Addin.TimerOutlookSentItemsEvent.Interval = 50
-            Assert.True(f.PumpUntil(Function() filed(mail.EntryID).Rows.Count = 1), "the sent mail was not filed")
-            Assert.Equal("SentItems", filed(mail.EntryID).Rows(0)("InFolder"))
+            Assert.True(f.PumpUntil(Function() Filed(mail).Rows.Count = 1), "the sent mail was not filed")
+            Assert.Equal("SentItems", Filed(mail).Rows(0)("InFolder"))
         End Using
     End Sub
 
     ''' <summary>The add-in started with the CRM's Configuration.xml (handling off) and the explorer's pane.</summary>
-    Private Function StartWithPane(f As AddinFixture, empID As Long) As ADXOlForm1
+    Private Function StartWithPane(f As AddinFixture) As ADXOlForm1
         f.Start()
-        AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", empID.ToString, "EmailHandling", "OFF",
-                                        "SupportID", "42", "IPCChannelName", "privorio-pane-" & empID, "IxreniaPath", "/nowhere/crm.exe")
-        Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = empID), "Configuration.xml was not loaded")
+        AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", m_EmpID.ToString, "EmailHandling", "OFF",
+                                        "SupportID", "42", "IPCChannelName", "privorio-pane-" & m_EmpID, "IxreniaPath", "/nowhere/crm.exe")
+        Assert.True(f.PumpUntil(Function() AddinModule.s_EmpID = m_EmpID), "Configuration.xml was not loaded")
         f.Addin.AdxOlFormsManager1.ShowForms(f.App.ActiveExplorer(), False, Olk.OlItemType.olMailItem, New Windows.Forms.Panel, New Windows.Forms.Panel)
         Return CType(f.Addin.AdxOlFormsCollectionItem3.FormInstances(0), ADXOlForm1)
     End Function
 
+    ''' <summary>Selects the mail and files it with the pane's File button.</summary>
+    Private Sub FileByHand(f As AddinFixture, pane As ADXOlForm1, mail As Olk.MailItem)
+        f.App.ActiveExplorer().SetSelection({mail})
+        pane.cmdFile.PerformClick()
+        Assert.True(f.PumpUntil(Function() Filed(mail).Rows.Count = 1), "the mail was not filed")
+    End Sub
+
     ' Job 9: one selected mail filed by hand with the pane's File button leaves no progress text.
     <Fact>
     Public Sub OneMailFiledByHandLeavesNoProgressText()
-        Dim empID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
-        Dim address = "lou" & empID & "@client.example"
-        Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Lou', 'Hand', @Address)", "@EmpID", empID, "@Address", address)
         Using f As New AddinFixture
-            Dim pane = StartWithPane(f, empID)
-            Dim mail = f.App.DeliverMail("Lou Hand", address, "eve@firm.example", "By hand", "File me.")
-            f.App.ActiveExplorer().SetSelection({mail})
-
-            pane.cmdFile.PerformClick()
-            Assert.True(f.PumpUntil(Function() Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", mail.EntryID).Rows.Count = 1), "the mail was not filed")
+            Dim pane = StartWithPane(f)
+            FileByHand(f, pane, f.App.DeliverMail("Kim Park", m_Address, "eve@firm.example", "By hand", "File me."))
             Assert.Equal("", pane.lblProgress.Text)
         End Using
     End Sub
@@ -450,35 +457,26 @@ Public Class MailFromStartTests
     ' new action of the same client; the other mail stays, and a scan does not file the moved mail again.
     <Fact>
     Public Sub MoveToNewActionTakesTheMailOffItsSharedAction()
-        Dim empID = Db.Insert("insert into tblEmployees (FirstName, LastName) values ('Eve', 'Lee')")
-        Dim address = "max" & empID & "@client.example"
-        Dim max = Db.Insert("insert into tblClients (EmpID, FirstName, LastName, Email1Address) values (@EmpID, 'Max', 'Moved', @Address)", "@EmpID", empID, "@Address", address)
         Using f As New AddinFixture
-            Dim pane = StartWithPane(f, empID)
-            Dim filed = Function(mail As Olk.MailItem) Db.Sql("select * from tblClientActionsEmails where EntryID = @E", "@E", mail.EntryID)
-            Dim fileByHand = Sub(mail As Olk.MailItem)
-                                 f.App.ActiveExplorer().SetSelection({mail})
-                                 pane.cmdFile.PerformClick()
-                                 Assert.True(f.PumpUntil(Function() filed(mail).Rows.Count = 1), "the mail was not filed")
-                             End Sub
-            Dim first = f.App.DeliverMail("Max Moved", address, "eve@firm.example", "First", "One.")
-            fileByHand(first)
-            Dim action = CLng(filed(first).Rows(0)("ClientActionID"))
-            Dim second = f.App.DeliverMail("Max Moved", address, "eve@firm.example", "Second", "Two. (JX42ID: [" & action & "])")
-            fileByHand(second)
-            Assert.Equal(action, CLng(filed(second).Rows(0)("ClientActionID")))
+            Dim pane = StartWithPane(f)
+            Dim first = f.App.DeliverMail("Kim Park", m_Address, "eve@firm.example", "First", "One.")
+            FileByHand(f, pane, first)
+            Dim action = CLng(Filed(first).Rows(0)("ClientActionID"))
+            Dim second = f.App.DeliverMail("Kim Park", m_Address, "eve@firm.example", "Second", "Two. (JX42ID: [" & action & "])")
+            FileByHand(f, pane, second)
+            Assert.Equal(action, CLng(Filed(second).Rows(0)("ClientActionID")))
 
             f.AnswerMessageBoxes(Windows.Forms.DialogResult.Yes)
             f.App.ActiveExplorer().SetSelection({second})
             pane.cmdNewAction.PerformClick()
-            Assert.True(f.PumpUntil(Function() filed(second).Rows.Count = 1 AndAlso CLng(filed(second).Rows(0)("ClientActionID")) <> action), "the mail was not moved")
-            Dim moved = filed(second).Rows(0)
-            Assert.Equal(max, CLng(moved("ClientID")))
-            Assert.Equal(action, CLng(filed(first).Rows(0)("ClientActionID")))
+            Assert.True(f.PumpUntil(Function() Filed(second).Rows.Count = 1 AndAlso CLng(Filed(second).Rows(0)("ClientActionID")) <> action), "the mail was not moved")
+            Dim moved = Filed(second).Rows(0)
+            Assert.Equal(m_Kim, CLng(moved("ClientID")))
+            Assert.Equal(action, CLng(Filed(first).Rows(0)("ClientActionID")))
 
             Dim scan As New EmailHandler(f.Folder(Olk.OlDefaultFolders.olFolderInbox).StoreID, "IN", "Inbox", 0)
             scan.HandleThisEmail(second, "EVENT", True)
-            Dim again = filed(second)
+            Dim again = Filed(second)
             Assert.Equal(1, again.Rows.Count)
             Assert.Equal(moved("EmailID"), again.Rows(0)("EmailID"))
         End Using
