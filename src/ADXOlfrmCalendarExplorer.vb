@@ -64,8 +64,8 @@ Public Class ADXOlfrmCalendarExplorer
             ' strStartDate holds the upper bound and strEndate the lower one: a start on the 10th
             ' and an end on the 20th give ">= 9th 11:59 PM" and "< 21st 12:01 AM", so both picked
             ' days are included.
-            strStartDate = c_EndDate.Month & "/" & c_EndDate.Day & "/" & c_EndDate.Year & " 12:01 AM"
-            Dim strEndate As String = c_StartDate.Month & "/" & c_StartDate.Day & "/" & c_StartDate.Year & " 11:59 PM"
+            strStartDate = c_EndDate.Date.AddMinutes(1).ToString("g")
+            Dim strEndate As String = c_StartDate.Date.AddHours(23).AddMinutes(59).ToString("g")
 
             If olMAPIFolder.DefaultItemType = OlItemType.olAppointmentItem Then
                 ' Retrieve the collection of appointment items in the folder.
@@ -88,9 +88,10 @@ Public Class ADXOlfrmCalendarExplorer
                     oItems = oFilteredItems.Restrict(sFilterNonRecur)
                     ' Outlook collections are 1-based, so the loop runs from 1 to Count.
                     For nIndex As Integer = 1 To oItems.Count
-                        If TypeOf oItems.Item(nIndex) Is Outlook._AppointmentItem Then
+                        Dim oItem As Object = oItems.Item(nIndex)
+                        If TypeOf oItem Is Outlook._AppointmentItem Then
                             Dim nActionID As Int64 = 0
-                            oAppt = oItems.Item(nIndex)
+                            oAppt = oItem
                             If AddinModule.DataProvider.GetProviderName = "Ixrenia" Then
                                 oJCardProperties = oAppt.UserProperties
                                 If oJCardProperties IsNot Nothing Then
@@ -109,6 +110,12 @@ Public Class ADXOlfrmCalendarExplorer
                                 dt.Rows.Add(New Object() {oAppt.EntryID, nActionID, "", oAppt.[Start], If(oAppt.Subject, ""), oAppt.IsRecurring})
                             End If
                         End If
+                        If oJCardProperty IsNot Nothing Then Marshal.ReleaseComObject(oJCardProperty)
+                        oJCardProperty = Nothing
+                        If oJCardProperties IsNot Nothing Then Marshal.ReleaseComObject(oJCardProperties)
+                        oJCardProperties = Nothing
+                        If oItem IsNot Nothing Then Marshal.ReleaseComObject(oItem)
+                        oAppt = Nothing
                     Next
                 Catch ex As Exception
                     'Setting an error handler here could _
@@ -138,10 +145,12 @@ Public Class ADXOlfrmCalendarExplorer
             End If
             ugAppts.Text = dt.Rows.Count.ToString & " Appointments (double click to view)"
         Catch ex As Exception
+            MsgBox("Could not load the appointments" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "Ixrenia Outlook Add-in")
         Finally
             If oItems IsNot Nothing Then Marshal.ReleaseComObject(oItems)
             If oFilteredItems IsNot Nothing Then Marshal.ReleaseComObject(oFilteredItems)
             If oJCardProperty IsNot Nothing Then Marshal.ReleaseComObject(oJCardProperty)
+            If oJCardProperties IsNot Nothing Then Marshal.ReleaseComObject(oJCardProperties)
             If oAppt IsNot Nothing Then Marshal.ReleaseComObject(oAppt)
             If oActionItems IsNot Nothing Then Marshal.ReleaseComObject(oActionItems)
             ' The folder is released here even when the caller passed it in, so callers must not
@@ -267,7 +276,10 @@ Public Class ADXOlfrmCalendarExplorer
                             ' Maybe it's in the appointment from a contact?
                             oActionsExplorer = olApp.ActiveExplorer
                             oFolder = oActionsExplorer.CurrentFolder
-                            oFolder = oNameSpace.GetFolderFromID(oFolder.EntryID)
+                            Dim strFolderID As String = oFolder.EntryID
+                            Marshal.ReleaseComObject(oFolder)
+                            oFolder = Nothing
+                            oFolder = oNameSpace.GetFolderFromID(strFolderID)
                             oFilteredItems = oFolder.Items
                             ' As a fallback, the current folder is searched for an item whose
                             ' token equals the row's action ID, and the first match is opened.
