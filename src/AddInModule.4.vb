@@ -275,6 +275,22 @@ Partial Public Class AddinModule
                     ' DASL filter on a named property in the public-strings namespace, where
                     ' Outlook stores user properties. For EmailID 123 it ends in "= 123".
                     Res = "@SQL=""" & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & s_JXEmailIDName & """ = " & row.Item("EmailID")
+                    If Not HAMItem Is Nothing Then
+                        Marshal.ReleaseComObject(HAMItem)
+                        HAMItem = Nothing
+                    End If
+                    If Not outFolderItems Is Nothing Then
+                        Marshal.ReleaseComObject(outFolderItems)
+                        outFolderItems = Nothing
+                    End If
+                    If Not outFolderItems_ Is Nothing Then
+                        Marshal.ReleaseComObject(outFolderItems_)
+                        outFolderItems_ = Nothing
+                    End If
+                    If Not outInboxentry Is Nothing Then
+                        Marshal.ReleaseComObject(outInboxentry)
+                        outInboxentry = Nothing
+                    End If
                     If row.Item("InFolder").ToString = "Inbox" Then
                         FoundFolder = "Inbox"
                         outInboxentry = HAiNameSpace.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
@@ -319,6 +335,8 @@ Partial Public Class AddinModule
                             Else
                                 Dim emailHandler As New EmailHandler(s_StoreIDSentItems, "OUT", "SentItems", 0)
                                 emailHandler.HandleThisEmail(CType(HAMItem, Outlook.MailItem), "BUTTON", False)
+                                ' HandleThisEmail releases the item it is given.
+                                HAMItem = Nothing
                             End If
                         End If
                     Else
