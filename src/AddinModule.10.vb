@@ -109,7 +109,7 @@ Partial Public Class AddinModule
                     If Not successfullyDeleted Then
                         DraftFolder = nameSpaceObj.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderDeletedItems)
                         objItems = DraftFolder.Items
-                        myItems = objItems.Restrict("[To] = '" & theTo & "'")
+                        myItems = objItems.Restrict("[To] = '" & theTo.Replace("'", "''") & "'")
                         Dim theCount As Integer = myItems.Count
                         ' Outlook Items collections are 1-based. Only the first item with a
                         ' matching ReceivedTime is deleted.
@@ -302,9 +302,9 @@ Partial Public Class AddinModule
             ' No table or no row from the server means no minimum is enforced.
             If ds.Tables.Count > 0 Then
                 If ds.Tables(0).Rows.Count > 0 Then
-                    Dim MinVersionStr As Long = CLng(ds.Tables(0).Rows(0).Item("MinVersion").ToString.Replace(".", ""))
+                    Dim MinVersionStr As Version = New Version(ds.Tables(0).Rows(0).Item("MinVersion").ToString)
                     Dim VersionHelpURL As String = ds.Tables(0).Rows(0).Item("VersionHelpURL").ToString
-                    Dim currVersion As Long = CLng(My.Application.Info.Version.ToString.Replace(".", ""))
+                    Dim currVersion As Version = My.Application.Info.Version
                     ' The dialog appears only when the server's minimum is greater than the
                     ' running version.
                     If MinVersionStr > currVersion Then
@@ -609,6 +609,12 @@ Partial Public Class AddinModule
                             currentform.HandleProgress(s_GlobalEmailCountProcessed, "Verifying Global Emails ")
                         Catch ex As Exception
                         End Try
+                        Marshal.ReleaseComObject(myItems)
+                        myItems = Nothing
+                        Marshal.ReleaseComObject(objItems)
+                        objItems = Nothing
+                        Marshal.ReleaseComObject(theFolder)
+                        theFolder = Nothing
                         theFolder = sessionObj.GetFolderFromID(s_GlobalEmailSentFolderID)
                         Dim eh As New EmailHandler(s_StoreIDSentItems, "OUT", "SentItems", 0)
                         objItems = theFolder.Items
@@ -649,12 +655,17 @@ Partial Public Class AddinModule
                                     MyDebug.HandleLogMsg("ERROR", "HandleGlobalEmails", ex.ToString & vbCrLf & ex.StackTrace)
                                 End Try
                             End If
+                            oMailItem = Nothing
+                            ' HandleThisEmail releases the mail it is given.
+                            If newClass <> 43 Then Marshal.ReleaseComObject(theItemObj)
+                            theItemObj = Nothing
                             theItemObj = objItems.FindNext()
                         Loop
                         ' Items that now carry s_TokenName are counted as processed, and that
                         ' count replaces s_GlobalEmailCountProcessed.
                         filterStr = "@SQL=""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & s_TokenName & """ IS NOT NULL"
                         filterStr &= " AND ""http://schemas.microsoft.com/mapi/proptag/0x0037001E"" = '" & s_GlobalEmailSubject.Replace("'", "''") & "'"
+                        If myItems IsNot Nothing Then Marshal.ReleaseComObject(myItems)
                         myItems = objItems.Restrict(filterStr)
                         s_GlobalEmailCountProcessed = myItems.Count
                         If currentform IsNot Nothing Then
