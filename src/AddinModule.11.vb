@@ -26,7 +26,9 @@ Partial Public Class AddinModule
             _msec = CLng(_StartupDelayMS)
         End If
 
-        Dim _StartupInitOnAutoDiscoverComplete As Boolean = CBool(getConfigValue("StartupInitOnAutoDiscoverComplete"))
+        Dim _StartupInitOnAutoDiscoverCompleteValue As String = getConfigValue("StartupInitOnAutoDiscoverComplete")
+        Dim _StartupInitOnAutoDiscoverComplete As Boolean = False
+        If Not String.IsNullOrEmpty(_StartupInitOnAutoDiscoverCompleteValue) Then _StartupInitOnAutoDiscoverComplete = CBool(_StartupInitOnAutoDiscoverCompleteValue)
 
         ' The email timers return early while this is False.
         s_InitIsComplete = False
@@ -533,6 +535,7 @@ Partial Public Class AddinModule
                             ' below.
                             If Not users.Contains(dr.Item("EntryID")) Then
                                 users.Add(dr.Item("EntryID"))
+                                olMail = Nothing
                                 Try
                                     olMail = CType(olNameSpace.GetItemFromID(dr.Item("EntryID")), Outlook._MailItem)
                                 Catch ex As Exception
@@ -774,6 +777,7 @@ Partial Public Class AddinModule
                 End If
             End If
         Catch ex As Exception
+            MyDebug.HandleLogMsg("ERROR", "PrepEmailHandlingBW", "ERROR " & ex.Message & vbCrLf & ex.StackTrace)
         Finally
             ' ReleaseComObject is repeated until the count reaches zero, which fully detaches
             ' the wrapper. No other reference to the same object in this process may be used
