@@ -65,6 +65,7 @@ Partial Class AddinModule
                 oEmailHandler.ManualReadUpdateLastProcessed(Now(), "1234")
                 If Not My.Computer.FileSystem.FileExists(sFileName) Then
                     MyDebug.HandleLogMsg("EXIT", "GetEmailsForTerminalServer For " & TimeColumn, "File Not Found " & sFileName)
+                    oIntManReadRunning = False
                     Exit Sub
                 End If
             End If
@@ -150,8 +151,8 @@ Partial Class AddinModule
 
                                 Dim HasUserProperty As Boolean = False
                                 o = Nothing
-                                If olItems.Item(i) IsNot Nothing Then
-                                    o = olItems.Item(i)
+                                o = olItems.Item(i)
+                                If o IsNot Nothing Then
 
                                     If TimeColumn = "[ReceivedTime]" Then
                                         ' A fresh EmailHandler is built for each item, with the
@@ -196,6 +197,15 @@ Partial Class AddinModule
 
                                     timer2.Stop()
                                     Trace.WriteLine("Handle Time: " & CStr(timer2.ElapsedMilliseconds))
+                                    If olItemProps IsNot Nothing Then
+                                        Do While Marshal.ReleaseComObject(olItemProps) > 0
+                                        Loop
+                                        olItemProps = Nothing
+                                    End If
+                                    Do While Marshal.ReleaseComObject(o) > 0
+                                    Loop
+                                    o = Nothing
+                                    Mi = Nothing
                                 End If
                             Next
                         Next
@@ -240,6 +250,7 @@ Partial Class AddinModule
             End Try
 
         End If
+        oIntManReadRunning = False
 
     End Sub
 
