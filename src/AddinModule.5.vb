@@ -220,7 +220,7 @@ Partial Public Class AddinModule
                         Case "MixedMode"
 
                             Dim bMixedMode As Boolean = False
-                            If (dr(1).ToString & "") = 1 Then
+                            If IsNumeric(dr(1).ToString & "") AndAlso CDbl(dr(1).ToString & "") = 1 Then
                                 bMixedMode = True
                             End If
 
@@ -528,6 +528,7 @@ Partial Public Class AddinModule
                 If s_EmailHandling <> "OFF" Then
                     'Now set off the Timer event for incoming email below item.ItemAdd, we are interested in the email events but folder watcher will catch 
                     'missing emails, so really only need one.
+                    If Not olread Is Nothing Then Marshal.ReleaseComObject(olread) : olread = Nothing
                     olread = olNameSpace.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox) 'make sure folder exists
 
                     TimerOutlookNewEmailEvent.Interval = 1000

@@ -33,7 +33,8 @@ Public Class StartTests
         Using f As New AddinFixture
             f.Start()
             Dim channel = "privorio-start-" & Guid.NewGuid().ToString("N").Substring(0, 8)
-            AddinFixture.WriteConfiguration("ConnectionString", Db.ConnectionString, "EmpID", "31", "EmailHandling", "OFF",
+            ' An empty MixedMode row does not stop the rows after it.
+            AddinFixture.WriteConfiguration("MixedMode", "", "ConnectionString", Db.ConnectionString, "EmpID", "31", "EmailHandling", "OFF",
                                             "SupportID", "77", "IPCChannelName", channel, "IxreniaPath", "/nowhere/crm.exe")
             Assert.True(f.PumpUntil(Function() AddinModule.s_IPCChannelName = channel), "Configuration.xml was not loaded")
             Assert.Equal(31L, AddinModule.s_EmpID)
