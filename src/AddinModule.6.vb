@@ -72,7 +72,9 @@ Partial Public Class AddinModule
                 ' as a folder, so the walk always ends at the topmost folder it could read.
                 Do While myMapiFolder.Parent IsNot DBNull.Value
                     Try
-                        myMapiFolder = myMapiFolder.Parent
+                        Dim parentFolder As Outlook.MAPIFolder = myMapiFolder.Parent
+                        Marshal.ReleaseComObject(myMapiFolder)
+                        myMapiFolder = parentFolder
                         If myMapiFolder IsNot Nothing Then
                             folders.Add(myMapiFolder.Name)
                         End If
@@ -291,6 +293,7 @@ Partial Public Class AddinModule
         Finally
             If itemPropertys IsNot Nothing Then
                 Marshal.ReleaseComObject(itemPropertys)
+                itemPropertys = Nothing
             End If
 
             If itemPropertys IsNot Nothing Then
@@ -549,7 +552,9 @@ Partial Public Class AddinModule
                     My.Computer.FileSystem.DeleteFile(strIPCFile)
                 End If
 
-                My.Computer.FileSystem.DeleteFile(strIPCFile)
+                If My.Computer.FileSystem.FileExists(strIPCFile) Then
+                    My.Computer.FileSystem.DeleteFile(strIPCFile)
+                End If
             End If
 
 
@@ -750,6 +755,7 @@ Partial Public Class AddinModule
                 ' of the check on both being non-empty.
                 ThisFileFullPath = String.Empty
                 ThisFileName = String.Empty
+                Monitor.Exit(lockThis)
             End Try
         End If
     End Sub
