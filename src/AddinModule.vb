@@ -134,7 +134,7 @@ Partial Public Class AddinModule
     End Function
 
     <DllImport("user32.dll", EntryPoint:="ShowWindow", CharSet:=CharSet.Unicode, SetLastError:=True, CallingConvention:=CallingConvention.StdCall)>
-    Private Shared Function ShowWindow(ByVal handle As IntPtr, ByVal nCmd As Long) As Boolean
+    Private Shared Function ShowWindow(ByVal handle As IntPtr, ByVal nCmd As Integer) As Boolean
     End Function
 
     'Test if the window is minimized 
