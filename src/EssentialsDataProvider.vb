@@ -1118,6 +1118,7 @@ Public Class EssentialsDataProvider
                 da.AddWithValue("DeleteAction", DeleteAction)
                 Dim SqlParams As SqlParameterModel() = FillParameterModel(da)
                 WCFClient.MangeEmail_RemoveFromAction(SqlParams, Sender)
+                Return True
             End If
         Catch ex As Exception
             HandleException("Error", "ManageEmail_RemoveFromAction", ex)
@@ -1452,9 +1453,10 @@ Public Class EssentialsDataProvider
 
     Public Function InitUser(ByVal username As String, ByVal password As String) As Boolean
         Dim result As Boolean = False
+        Dim ChannF As ServiceModel.ChannelFactory(Of IOutlookAddinData) = Nothing
         Try
             'http://stackoverflow.com/questions/5868371/svcutil-generated-proxy-different-behavior
-            Dim ChannF As New ServiceModel.ChannelFactory(Of IOutlookAddinData)("BasicHttpBinding_IOutlookAddinData")
+            ChannF = New ServiceModel.ChannelFactory(Of IOutlookAddinData)("BasicHttpBinding_IOutlookAddinData")
             ChannF.Credentials.UserName.UserName = username.ToString
             ChannF.Credentials.UserName.Password = password.ToString
             Dim client As IOutlookAddinData = Helpers.WithoutSyncContext(ChannF.CreateChannel)
@@ -1494,6 +1496,7 @@ Public Class EssentialsDataProvider
             ChannF.Close()
 
         Catch ex As Exception
+            If ChannF IsNot Nothing Then ChannF.Abort()
             If ex.Message.Contains("security") Or ex.Message.Contains("secure") Then
                 MessageBox.Show("Invalid username or password.", "IxreniaCloud", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ElseIf ex.InnerException IsNot Nothing AndAlso ex.InnerException.Message IsNot Nothing Then
@@ -1554,6 +1557,7 @@ Public Class EssentialsDataProvider
                         AddinModule.MyDebug.HandleLogMsg("ERROR", "WCFEndpoint", ex.Message + vbCrLf + ex.ToString)
                     End If
 
+                    ChannelFactory.Abort()
                     Return ""
                 End Try
                 If Not String.IsNullOrEmpty(result) Then
@@ -1596,6 +1600,11 @@ Public Class EssentialsDataProvider
         Get
             If _Status <> DataProviderStatus.AuthError Then
                 If m_WCFSteamClient Is Nothing Then
+                    Try
+                        factoryStream.Close()
+                    Catch ex As Exception
+                        factoryStream.Abort()
+                    End Try
                     factoryStream = New ChannelFactory(Of IOutlookAddinService)("BasicHttpBinding_IOutlookAddinService")
                     factoryStream.Credentials.UserName.UserName = SenderCreds.UserName
                     factoryStream.Credentials.UserName.Password = SenderCreds.UserNamePassword
@@ -1620,8 +1629,13 @@ Public Class EssentialsDataProvider
         Get
             ' ServicePointManager is process-wide, so this sets TLS 1.2 for every HTTP connection
             ' in the process, not only this channel.
-            If m_WCFClient Is Nothing AndAlso _Status <> DataProviderStatus.AuthError Then
+            If m_WCFClient Is Nothing AndAlso _Status <> DataProviderStatus.AuthError AndAlso SenderCreds IsNot Nothing Then
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
+                Try
+                    factory.Close()
+                Catch ex As Exception
+                    factory.Abort()
+                End Try
                 factory = New ChannelFactory(Of IOutlookAddinData)("BasicHttpBinding_IOutlookAddinData")
                 factory.Credentials.UserName.UserName = SenderCreds.UserName
                 factory.Credentials.UserName.Password = SenderCreds.UserNamePassword

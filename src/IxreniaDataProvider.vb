@@ -396,6 +396,7 @@ Public Class IxreniaDataProvider
                     Next
                 End If
             End If
+            Return True
 
         Catch ex As Exception
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_RemoveFromAction", ex.Message)
