@@ -1,5 +1,6 @@
 Imports System.Runtime.Serialization
 Imports ErikEJ.SqlCe
+Imports System.Data.SqlServerCe
 Imports System.ServiceModel
 Imports AddinExpress.MSO
 Imports System.Runtime.InteropServices
@@ -448,20 +449,28 @@ Public Class EssentialsDuplex
 
                     'Clear the contact Sync table
                     Dim s1 As String = "Delete tblOutlookContactsSync"
-                    ' The table is emptied before the bulk copy runs. If WriteToServer throws, the
-                    ' catch below leaves tblOutlookContactsSync empty until the next push.
-                    ce.ExecuteSQL(s1, Nothing)
-
+                    ' The table is emptied and reloaded in one transaction. If WriteToServer throws,
+                    ' the delete is rolled back and the previous contacts stay in place.
                     Dim sbco As New SqlCeBulkCopyOptions
                     sbco = SqlCeBulkCopyOptions.Default
-                    ' The bulk copy opens its own connection from the connection string. It does
-                    ' not share the SQLCompact instance used for the delete above.
-                    Using bc As New SqlCeBulkCopy(ce.ConnectionString, sbco)
+                    ' The delete and the bulk copy share one connection opened from the connection
+                    ' string. They do not use the SQLCompact instance.
+                    Using conn As New SqlCeConnection(ce.ConnectionString)
+                        conn.Open()
+                        Using tran As SqlCeTransaction = conn.BeginTransaction()
+                            Using cmd As New SqlCeCommand(s1, conn, tran)
+                                cmd.ExecuteNonQuery()
+                            End Using
 
-                        ' Set the destination table name.
-                        bc.DestinationTableName = "tblOutlookContactsSync"
-                        ' write the data
-                        bc.WriteToServer(colContactSync)
+                            Using bc As New SqlCeBulkCopy(conn, sbco, tran)
+
+                                ' Set the destination table name.
+                                bc.DestinationTableName = "tblOutlookContactsSync"
+                                ' write the data
+                                bc.WriteToServer(colContactSync)
+                            End Using
+                            tran.Commit()
+                        End Using
                     End Using
 
                     blnDataUpdated = True

@@ -13,11 +13,17 @@ Namespace ErikEJ.SqlCe
         Implements IDisposable
 
         Private ReadOnly _connectionString As String
+        Private ReadOnly _connection As SqlCeConnection
 
         Public Property DestinationTableName As String
 
         Public Sub New(connectionString As String, options As SqlCeBulkCopyOptions)
             _connectionString = connectionString
+        End Sub
+
+        ''' <summary>Writes on an open connection, inside its transaction, which the caller commits.</summary>
+        Public Sub New(connection As SqlCeConnection, options As SqlCeBulkCopyOptions, transaction As SqlCeTransaction)
+            _connection = connection
         End Sub
 
         ''' <summary>
@@ -26,39 +32,49 @@ Namespace ErikEJ.SqlCe
         ''' column of their name, and columns with no property, are left out.
         ''' </summary>
         Public Sub WriteToServer(Of T)(items As IEnumerable(Of T))
+            If _connection IsNot Nothing Then
+                Write(_connection, items)
+                Return
+            End If
             Using cn As New SqlCeConnection(_connectionString)
                 cn.Open()
-                Dim columns As New List(Of String)
-                Using info = cn.Sqlite.CreateCommand()
-                    info.CommandText = "PRAGMA table_info([" & DestinationTableName & "])"
-                    Using r = info.ExecuteReader()
-                        While r.Read()
-                            If Not (CLng(r("pk")) = 1 AndAlso CStr(r("type")).ToUpper() = "INTEGER") Then columns.Add(CStr(r("name")).ToUpper())
-                        End While
-                    End Using
-                End Using
-                Dim props As New List(Of Reflection.PropertyInfo)
-                For Each p In GetType(T).GetProperties()
-                    If columns.Contains(p.Name.ToUpper()) Then props.Add(p)
-                Next
-                Dim names As New List(Of String), marks As New List(Of String)
-                For i = 0 To props.Count - 1
-                    names.Add("[" & props(i).Name & "]")
-                    marks.Add("@p" & i)
-                Next
-                Using tx = cn.Sqlite.BeginTransaction(), cmd = cn.Sqlite.CreateCommand()
-                    cmd.CommandText = "INSERT INTO [" & DestinationTableName & "] (" & String.Join(", ", names) & ") VALUES (" & String.Join(", ", marks) & ")"
-                    For i = 0 To props.Count - 1
-                        cmd.Parameters.Add(New SqliteParameter(marks(i)))
-                    Next
-                    For Each item In items
-                        For i = 0 To props.Count - 1
-                            cmd.Parameters(i).Value = SqlCeDialect.ToDbValue(props(i).GetValue(item))
-                        Next
-                        cmd.ExecuteNonQuery()
-                    Next
+                Using tx = cn.BeginTransaction()
+                    Write(cn, items)
                     tx.Commit()
                 End Using
+            End Using
+        End Sub
+
+        Private Sub Write(Of T)(cn As SqlCeConnection, items As IEnumerable(Of T))
+            Dim columns As New List(Of String)
+            Using info = cn.Sqlite.CreateCommand()
+                info.CommandText = "PRAGMA table_info([" & DestinationTableName & "])"
+                Using r = info.ExecuteReader()
+                    While r.Read()
+                        If Not (CLng(r("pk")) = 1 AndAlso CStr(r("type")).ToUpper() = "INTEGER") Then columns.Add(CStr(r("name")).ToUpper())
+                    End While
+                End Using
+            End Using
+            Dim props As New List(Of Reflection.PropertyInfo)
+            For Each p In GetType(T).GetProperties()
+                If columns.Contains(p.Name.ToUpper()) Then props.Add(p)
+            Next
+            Dim names As New List(Of String), marks As New List(Of String)
+            For i = 0 To props.Count - 1
+                names.Add("[" & props(i).Name & "]")
+                marks.Add("@p" & i)
+            Next
+            Using cmd = cn.Sqlite.CreateCommand()
+                cmd.CommandText = "INSERT INTO [" & DestinationTableName & "] (" & String.Join(", ", names) & ") VALUES (" & String.Join(", ", marks) & ")"
+                For i = 0 To props.Count - 1
+                    cmd.Parameters.Add(New SqliteParameter(marks(i)))
+                Next
+                For Each item In items
+                    For i = 0 To props.Count - 1
+                        cmd.Parameters(i).Value = SqlCeDialect.ToDbValue(props(i).GetValue(item))
+                    Next
+                    cmd.ExecuteNonQuery()
+                Next
             End Using
         End Sub
 

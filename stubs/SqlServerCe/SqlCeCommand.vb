@@ -6,7 +6,10 @@ Namespace System.Data.SqlServerCe
 
     ''' <summary>A text command; its parameters are matched to the text by SqlCeDialect.</summary>
     Public Class SqlCeCommand
+        Implements IDisposable
+
         Private ReadOnly _connection As SqlCeConnection
+        Private ReadOnly _transaction As SqlCeTransaction
 
         Public Property CommandText As String
         Public Property CommandType As CommandType = CommandType.Text
@@ -15,6 +18,14 @@ Namespace System.Data.SqlServerCe
         Public Sub New(commandText As String, connection As SqlCeConnection)
             Me.CommandText = commandText
             _connection = connection
+        End Sub
+
+        Public Sub New(commandText As String, connection As SqlCeConnection, transaction As SqlCeTransaction)
+            Me.New(commandText, connection)
+            _transaction = transaction
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
         Public Function ExecuteNonQuery() As Integer
@@ -41,6 +52,7 @@ Namespace System.Data.SqlServerCe
         Friend Function ToSqlite() As SqliteCommand
             Dim values As New List(Of Object)
             Dim cmd = _connection.Sqlite.CreateCommand()
+            If _transaction IsNot Nothing Then cmd.Transaction = _transaction.Sqlite
             cmd.CommandText = SqlCeDialect.ToSqlite(CommandText, Parameters, values)
             For i = 0 To values.Count - 1
                 cmd.Parameters.Add(New SqliteParameter("@p" & i, values(i)))

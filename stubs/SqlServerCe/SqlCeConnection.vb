@@ -1,4 +1,4 @@
-' Stands in for SQL Server Compact's SqlCeConnection and SqlCeException (System.Data.SqlServerCe):
+' Stands in for SQL Server Compact's SqlCeConnection, SqlCeTransaction and SqlCeException (System.Data.SqlServerCe):
 ' the local cache file is a SQLite database here, opened with Mono.Data.Sqlite.
 Imports System.Data.Common
 
@@ -45,6 +45,33 @@ Namespace System.Data.SqlServerCe
         Public Function CreateCommand() As SqlCeCommand
             Return New SqlCeCommand("", Me)
         End Function
+
+        Public Function BeginTransaction() As SqlCeTransaction
+            Return New SqlCeTransaction(Sqlite.BeginTransaction())
+        End Function
+    End Class
+
+    ''' <summary>A transaction on one connection; disposed uncommitted, it is rolled back.</summary>
+    Public Class SqlCeTransaction
+        Implements IDisposable
+
+        Friend ReadOnly Sqlite As SqliteTransaction
+
+        Friend Sub New(transaction As SqliteTransaction)
+            Sqlite = transaction
+        End Sub
+
+        Public Sub Commit()
+            Sqlite.Commit()
+        End Sub
+
+        Public Sub Rollback()
+            Sqlite.Rollback()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Sqlite.Dispose()
+        End Sub
     End Class
 
     ''' <summary>An error from the database, or a parameter the command text names but was not given.</summary>
