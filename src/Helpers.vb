@@ -67,6 +67,12 @@ Module Helpers
             'Create New Process for Default Browser & Launch the WebSite using same browser
             System.Diagnostics.Process.Start(LbrowserPath, Link)
         Catch ex As Exception
+            Try
+                ' Fall back to the shell's default handler for the link.
+                System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(Link) With {.UseShellExecute = True})
+            Catch ex2 As Exception
+                AddinModule.MyDebug.HandleLogMsg("ERROR", "LaunchBrowser", "Unable to open " & Link & ": " & ex2.Message)
+            End Try
         End Try
     End Sub
     ''' <summary>
