@@ -410,6 +410,7 @@ Partial Public Class AddinModule
         MyDebug.HandleLogMsg("Event", "AddinModule_OnSendMessage", e.Message.ToString)
         Select Case e.Message
             Case ConstantsIPC.WMSendSetMessage
+                ImplementationClass.TakeNextXML()
                 HandleIPCCommand(Nothing)
             Case ConstantsIPC.WmSendFileMessage
                 HandleFileWatcherCommand()

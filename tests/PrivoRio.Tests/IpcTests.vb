@@ -70,8 +70,8 @@ Public Class IpcTests
         Server.StartServer(Channel)
         Dim before = F.Messages.Count
         Assert.Equal("OK", CrmProgram.Program.Send(Channel, xml))
-        Assert.Equal(xml, AddinModule.s_IPCXMLString)
         Assert.True(F.PumpUntil(Function() F.Messages.Count > before))
+        Assert.Equal(xml, AddinModule.s_IPCXMLString)
         Assert.Equal(ConstantsIPC.WMSendSetMessage, F.Messages(before))
     End Sub
 
@@ -101,6 +101,22 @@ Public Class IpcTests
         Assert.NotNull(mail.UserProperties.Item("JXTextMsg"))
         Assert.Equal("Your visit is tomorrow.", mail.Body)
         Assert.Empty(F.App.Inspectors)
+    End Sub
+
+    <Fact>
+    Public Sub TwoCommandsSentBeforeTheAddinRunsAreBothHandled()
+        Dim before = F.Messages.Count
+        For Each subject In {"First", "Second"}
+            Dim pairs As New List(Of KeyValuePair(Of String, String)) From {
+                New KeyValuePair(Of String, String)("To", "5550100@sms.example"),
+                New KeyValuePair(Of String, String)("subject", subject),
+                New KeyValuePair(Of String, String)("BodyTextOnly", "Text")}
+            Assert.Equal("OK", CrmProgram.Program.Send(Channel, CrmProgram.Program.BuildCommand("TextMsg", pairs)))
+        Next
+        Assert.True(F.PumpUntil(Function() F.Messages.Skip(before).Count(Function(m) m = ConstantsIPC.WMSendSetMessage) = 2))
+        Dim sent = Items(Olk.OlDefaultFolders.olFolderSentMail).OfType(Of Olk.MailItem).Select(Function(m) m.Subject).ToList()
+        Assert.Single(sent.Where(Function(s) s = "First"))
+        Assert.Single(sent.Where(Function(s) s = "Second"))
     End Sub
 
     <Fact>
