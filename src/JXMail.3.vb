@@ -167,8 +167,8 @@ Partial Public Class JXMail
                 ' failure here is logged without a message, and the new body stays.
                 If m_RecipCount > 1 Then
                     ThisItem.To = DataGridView1.Rows(m_CurrentRecord - 1).Cells("To").Value
-                    ThisItem.CC = DataGridView1.Rows(m_CurrentRecord - 1).Cells("CC").Value
-                    ThisItem.BCC = DataGridView1.Rows(m_CurrentRecord - 1).Cells("BCC").Value
+                    ThisItem.CC = DataGridView1.Rows(m_CurrentRecord - 1).Cells("CC").Value & ""
+                    ThisItem.BCC = DataGridView1.Rows(m_CurrentRecord - 1).Cells("BCC").Value & ""
                 End If
             Catch ex As Exception
                 MyDebug.HandleLogMsg("ERROR", "HandleRecordMove ThisItem Recips", "Command = " & cmd & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)

@@ -286,8 +286,8 @@ Partial Public Class JXMail
             'datagrid
             If DataGridView1.Rows.Count = 1 Then
                 ThisItem.To = CType(DataGridView1.Rows(0).Cells("To").Value, String)
-                ThisItem.CC = CType(DataGridView1.Rows(0).Cells("Cc").Value, String)
-                ThisItem.BCC = CType(DataGridView1.Rows(0).Cells("Bcc").Value, String)
+                ThisItem.CC = DataGridView1.Rows(0).Cells("Cc").Value & ""
+                ThisItem.BCC = DataGridView1.Rows(0).Cells("Bcc").Value & ""
             End If
 
             'Find and select the default user configured address for the selected sender

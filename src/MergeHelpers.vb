@@ -49,7 +49,7 @@ Public Class MergeHelpers
 
     ''' <summary>
     ''' Replaces each [[MergeField]] in Body with that field's value from the first row returned for
-    ''' the client. CR is removed and LF becomes a space first, so CRLF lines join into one line. On
+    ''' the client. For HTML, CR is removed and LF becomes a space first, so CRLF lines join into one line. On
     ''' error, the text built so far is returned.
     ''' </summary>
     Public Function BuildBody(ByVal ClientID As Long, ByVal Body As String, ByVal conn As SqlClient.SqlConnection, ByVal DT As DataTable, ByVal IsHTML As Boolean)
@@ -57,19 +57,19 @@ Public Class MergeHelpers
         Dim FoundField As String = ""
         Dim FoundValue As String = ""
 
-        Dim temp As String = Body.Replace(vbCr, "")
+        Dim temp As String = If(IsHTML, Body.Replace(vbCr, ""), Body)
         Dim ColumnList As String = ""
         Try
 
 
             'replace an line feeds with spaces
-            temp = temp.Replace(vbLf, " ")
+            If IsHTML Then temp = temp.Replace(vbLf, " ")
             'build SQL 
             For Each DR As DataRow In DT.Rows
 
                 ' InStr on the bracketed name keeps each field once in the list. Rows Name, Name,
                 ' City give "[Name], [City]".
-                If InStr(ColumnList, "[" & DR.Item("MergeField") & "]") = 0 Then
+                If DR.RowState <> DataRowState.Deleted AndAlso InStr(ColumnList, "[" & DR.Item("MergeField") & "]") = 0 Then
                     If ColumnList <> "" Then ColumnList = ColumnList & ", "
                     ColumnList = ColumnList & "[" & DR.Item("MergeField") & "]"
 
@@ -96,6 +96,7 @@ Public Class MergeHelpers
                                     ' escaped the same way before the search. Newlines in the
                                     ' value become <br>.
                                     FoundField = Replace(MakeField(dr.Item("MergeField").ToString), "&", "&amp;")
+                                    FoundValue = System.Net.WebUtility.HtmlEncode(FoundValue)
                                     FoundValue = Replace(FoundValue, vbCrLf, "<br>")
                                 Else
                                     FoundField = MakeField(dr.Item("MergeField").ToString)
@@ -191,6 +192,8 @@ Public Class MergeHelpers
 
 
             TempMailItem = olApp.CreateItem(Outlook.OlItemType.olMailItem)
+            Marshal.ReleaseComObject(TempMailItem)
+            TempMailItem = Nothing
             ' The send works on a copy, so the template item olMail is never sent.
             TempMailItem = olMail.Copy
 
@@ -228,9 +231,9 @@ Public Class MergeHelpers
                 TempMailItem.To = Nothing
                 TempMailItem.CC = Nothing
                 TempMailItem.BCC = Nothing
-                TempMailItem.To = dr("To")
-                TempMailItem.CC = dr("Cc")
-                TempMailItem.BCC = dr("Bcc")
+                TempMailItem.To = dr("To").ToString
+                TempMailItem.CC = dr("Cc").ToString
+                TempMailItem.BCC = dr("Bcc").ToString
                 RecResolved = HandleRecipients(dr, TempMailItem)
             Else
                 AddinModule.MyDebug.HandleLogMsg("EVENT", "SendThisEmail", "6")

@@ -47,8 +47,10 @@ Public Class TemplatesTests
         For Each c In {"ID", "To", "CC", "BCC", "ClientName", "ClientActionID"}
             dt.Columns.Add(c)
         Next
+        ' Only the first recipient has (empty) Cc and Bcc; the others have none, as CRM rows often do.
         For i As Integer = 0 To recipients.Length - 2 Step 2
-            dt.Rows.Add(recipients(i), recipients(i + 1), "", "", "Client " & recipients(i), CStr(10 + CInt(recipients(i))))
+            Dim copy As String = If(i = 0, "", Nothing)
+            dt.Rows.Add(recipients(i), recipients(i + 1), copy, copy, "Client " & recipients(i), CStr(10 + CInt(recipients(i))))
         Next
         Dim info = ds.Tables.Add("Info")
         info.Columns.Add("Note") : info.Columns.Add("ActionDes") : info.Columns.Add("ActionNote")
