@@ -53,13 +53,16 @@ Public Class OutlookItemsEventsContacts
                 ' messages sent; other item types pass through untouched.
                 If TypeOf Item Is Outlook.ContactItem Then
                     HandleSecurityManager(True)
-                    Dim h As New HandleContacts
-                    h.HandleContactJX(Item, False)
-
-                    HandleSecurityManager(False)
+                    Try
+                        Dim h As New HandleContacts
+                        h.HandleContactJX(Item, False)
+                    Finally
+                        HandleSecurityManager(False)
+                    End Try
                 End If
             End If
         Catch ex As System.Exception
+            AddinModule.MyDebug.HandleLogMsg("Error", "ProcessItemAdd", ex.Message)
 
         End Try
      
@@ -77,15 +80,18 @@ Public Class OutlookItemsEventsContacts
                 ' item, while contact handling below runs only for contacts.
                 HandleSecurityManager(True)
 
-                If TypeOf Item Is Outlook.ContactItem Then
-                    Dim h As New HandleContacts
-                    h.HandleContactJX(Item, False)
-                End If
-
-                HandleSecurityManager(False)
+                Try
+                    If TypeOf Item Is Outlook.ContactItem Then
+                        Dim h As New HandleContacts
+                        h.HandleContactJX(Item, False)
+                    End If
+                Finally
+                    HandleSecurityManager(False)
+                End Try
             End If
 
         Catch ex As System.Exception
+            AddinModule.MyDebug.HandleLogMsg("Error", "ProcessItemChange", ex.Message)
 
         End Try
 
