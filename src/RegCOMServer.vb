@@ -12,7 +12,7 @@ Public Class RegCOMServer
     '          by the LoadLibrary function
     'Inputs  : hLibModule - Handle to the loaded DLL module
     'Returns : Nonzero if the function succeeds
-    Private Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As Integer) As Integer
+    Private Declare Function FreeLibrary Lib "kernel32" (ByVal hLibModule As IntPtr) As Integer
 
     'Purpose : Maps a specified executable module into the address space
     '          of the calling process.
@@ -21,7 +21,7 @@ Public Class RegCOMServer
     'Returns : If the function succeeds, the return value is a handle to
     '          the module;
     '          otherwise, it is NULL.
-    Private Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Integer
+    Private Declare Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As IntPtr
 
     'Purpose : Retrieves the address of an exported function or 
     '          variable from the specified dynamic-link library (DLL).
@@ -37,13 +37,13 @@ Public Class RegCOMServer
     '                       the high-order word must be zero.
     'Returns : If the function succeeds, the return value is the address
     '          of the exported function or variable.
-    Private Declare Function GetProcAddress Lib "kernel32" (ByVal hModule As Integer, ByVal lpProcName As String) As Integer
+    Private Declare Function GetProcAddress Lib "kernel32" (ByVal hModule As IntPtr, ByVal lpProcName As String) As IntPtr
 
     'Purpose : Passes message information to the specified window procedure.
     'Returns : The return value specifies the result of the message processing
     '          and depends on the message sent.
-    Private Declare Function CallWindowProc Lib "user32" Alias "CallWindowProcA" (ByVal lpPrevWndFunc As Integer, _
-                                                           ByVal hWnd As Integer, _
+    Private Declare Function CallWindowProc Lib "user32" Alias "CallWindowProcA" (ByVal lpPrevWndFunc As IntPtr, _
+                                                           ByVal hWnd As IntPtr, _
                                                            ByVal Msg As UInteger, _
                                                            ByVal wParam As UIntPtr, _
                                                            ByVal lParam As IntPtr) As Integer
@@ -51,8 +51,8 @@ Public Class RegCOMServer
     '*/ Methods section
     Public Function RegisterServer(ByRef DllServerPath As String, _
                                   ByRef bRegister As Boolean) As Boolean
-        Dim m_hLib As Integer
-        Dim rtn As Integer
+        Dim m_hLib As IntPtr
+        Dim rtn As IntPtr
 
         Try
             m_hLib = LoadLibrary(DllServerPath)
@@ -65,9 +65,13 @@ Public Class RegCOMServer
                 rtn = GetProcAddress(m_hLib, "DllUnregisterServer")
             End If
 
+            If m_hLib = IntPtr.Zero OrElse rtn = IntPtr.Zero Then
+                Return False
+            End If
+
             ' CallWindowProc calls the export through its address. The export takes no arguments,
             ' and the HRESULT it returns is compared with 0, which equals S_OK.
-            If CallWindowProc(rtn, 0, 0, 0, 0) = ERROR_SUCCESS Then
+            If CallWindowProc(rtn, IntPtr.Zero, 0, UIntPtr.Zero, IntPtr.Zero) = ERROR_SUCCESS Then
                 Return True
             Else
                 Return False
