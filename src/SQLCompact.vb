@@ -435,17 +435,19 @@ Public Class SQLCompact
         ' deleted and replaced by the incoming rows.
         If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 AndAlso Not String.IsNullOrEmpty(ConnectionString) Then
             Dim cn As New SqlCeConnection(ConnectionString)
+            Dim tx As SqlCeTransaction = Nothing
             Try
                 cn.Open()
+                tx = cn.BeginTransaction()
                 Dim sql As String = "Delete from tblOutlookEmailRouter"
-                Dim cmd As New SqlCeCommand(sql, cn)
+                Dim cmd As New SqlCeCommand(sql, cn, tx)
                 cmd.CommandType = CommandType.Text
                 cmd.ExecuteNonQuery()
                 sql = "Insert Into tblOutlookEmailRouter (RouteType, RouteToClientID, EmailAddress, SearchWords, LastWordBeforePhone, EmpID)"
                 sql += " Values (@RouteType, @RouteToClientID, @EmailAddress, @SearchWords, @LastWordBeforePhone, @EmpID)"
 
                 For Each row As DataRow In ds.Tables(0).Rows
-                    cmd = New SqlCeCommand(sql, cn)
+                    cmd = New SqlCeCommand(sql, cn, tx)
                     cmd.Parameters.AddWithValue("@RouteType", row("RouteType"))
                     cmd.Parameters.AddWithValue("@RouteToClientID", row("RouteToClientID"))
                     cmd.Parameters.AddWithValue("@EmailAddress", row("EmailAddress"))
@@ -455,7 +457,10 @@ Public Class SQLCompact
                     cmd.CommandType = CommandType.Text
                     cmd.ExecuteNonQuery()
                 Next
+                tx.Commit()
+                tx = Nothing
             Catch ex As Exception
+                If tx IsNot Nothing Then tx.Rollback()
                 JxAddin.MyDebug.HandleLogMsg("ERROR", "RestoreRoutesFromCloud", ex.Message & vbNewLine)
             Finally
                 cn.Close()
