@@ -28,9 +28,9 @@ Public Class Save
             If m_Mode = "SAVE" Then
                 ' Image 2 is keyed "saveHS.png" and image 1 "OpenSelectedItemHS.png" in the
                 ' designer. Reordering ImageList1 swaps the icons.
-                Me.Icon = Icon.FromHandle(CType(ImageList1.Images(2), Bitmap).GetHicon())
+                Me.Icon = IconFromImage(ImageList1.Images(2))
             Else
-                Me.Icon = Icon.FromHandle(CType(ImageList1.Images(1), Bitmap).GetHicon())
+                Me.Icon = IconFromImage(ImageList1.Images(1))
             End If
         End Set
     End Property
@@ -62,6 +62,20 @@ Public Class Save
 #End Region
 
 #Region "Private Methods"
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
+    Private Function IconFromImage(ByVal img As Image) As Icon
+        Dim h As IntPtr = CType(img, Bitmap).GetHicon()
+        Try
+            Return CType(Icon.FromHandle(h).Clone(), Icon)
+        Finally
+            ' A failed DestroyIcon leaves only the handle behind; the copy is kept.
+            Try
+                DestroyIcon(h)
+            Catch ex As Exception
+            End Try
+        End Try
+    End Function
     ''' <summary>
     ''' FromDropDown True refreshes only the template list and keeps the combo items. False also
     ''' rebuilds the combo, which is done on load and after a new category is typed.
@@ -124,8 +138,8 @@ Public Class Save
                         ' The earlier saved name is preselected only while the name box is still
                         ' empty, so a name the user typed is not overwritten.
                         If (dr.Item("savedAs") = m_SaveAsName) And (txtName.Text = "") Then
-                            LVCategoryItems.Items(Counter).Selected = True
-                            LVCategoryItems.FocusedItem = LVCategoryItems.Items(Counter)
+                            objListItem.Selected = True
+                            LVCategoryItems.FocusedItem = objListItem
                         End If
                     End If
                     ' Ends up as the category of the last returned row, or empty when there are no
