@@ -646,14 +646,14 @@ Public Class SQLCompact
             If My.Computer.FileSystem.FileExists(XMLFile) Then
                 My.Computer.FileSystem.DeleteFile(XMLFile)
             End If
+            ' The file is written under a .temp name first, so Configuration.xml only appears
+            ' after WriteXml finishes.
+            ds.WriteXml(XMLFile, System.Data.XmlWriteMode.WriteSchema)
             ' RenameFile does not overwrite, so an existing Configuration.xml is removed before
             ' the rename.
             If My.Computer.FileSystem.FileExists(XSDFile) Then
                 My.Computer.FileSystem.DeleteFile(XSDFile)
             End If
-            ' The file is written under a .temp name first, so Configuration.xml only appears
-            ' after WriteXml finishes.
-            ds.WriteXml(XMLFile, System.Data.XmlWriteMode.WriteSchema)
             My.Computer.FileSystem.RenameFile(XMLFile, "Configuration.xml")
         End If
     End Sub

@@ -95,6 +95,7 @@ Partial Public Class frmAdvanced
 
         Dim str As String
 
+        If UltraGrid1.ActiveRow Is Nothing Then Exit Sub
         str = "TimeStamp: " & vbTab & UltraGrid1.ActiveRow.Cells("TimeStamp").Text & vbNewLine
         str = str & "Event: " & vbTab & vbTab & UltraGrid1.ActiveRow.Cells("Event").Text & vbNewLine
         str = str & "From: " & vbTab & vbTab & UltraGrid1.ActiveRow.Cells("From").Text & vbNewLine
@@ -145,12 +146,12 @@ Partial Public Class frmAdvanced
             Next
 
             ' Writes to Configuration.tmp in the same folder and then renames it. The original is
-            ' deleted first so that the rename target name is free.
+            ' deleted after the write so that the rename target name is free.
             Dim TempFile As String = SourceFileName.Replace(".xml", ".tmp")
-            My.Computer.FileSystem.DeleteFile(SourceFileName)
             ' WriteSchema keeps the schema in the file so later ReadXml calls get the same column
             ' types.
             sourceXmlDS.WriteXml(TempFile, XmlWriteMode.WriteSchema)
+            My.Computer.FileSystem.DeleteFile(SourceFileName)
             ' RenameFile is given the relative name "Configuration.tmp", so the current directory
             ' must be the file's folder. This changes the process-wide current directory.
             My.Computer.FileSystem.CurrentDirectory = TempFile.Substring(0, TempFile.LastIndexOf("\"))
