@@ -26,9 +26,10 @@ Public Class frmCalendarManage
     ''' </summary>
     Private Sub rb_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbAddToExisting.CheckedChanged, rbToNew.CheckedChanged
         If rbAddToExisting.Checked Then
-            ' Clearing the search box re-runs Search and disables Import. The label is set after
-            ' this so its text is not replaced.
+            ' Clearing the search box re-runs Search only when it held text, so Import is disabled
+            ' here as well. The label is set after this so its text is not replaced.
             txtSearch.Text = ""
+            cmdOK.Enabled = False
             Panel1.Enabled = False
             txtActionID.Enabled = True
             txtActionID.Focus()
@@ -126,11 +127,12 @@ Public Class frmCalendarManage
         Else
             ' Non-numeric text is cleared, which re-enters this handler through the empty-text
             ' branch.
-            If IsNumeric(txtActionID.Text) Then
+            Dim parsedID As Long
+            If Long.TryParse(txtActionID.Text, parsedID) Then
                 lblSelected.Text = "Import to Action ID " & txtActionID.Text
                 cmdOK.Enabled = True
                 cmdViewExisting.Enabled = True
-                m_ActionID = txtActionID.Text
+                m_ActionID = parsedID
             Else
                 cmdOK.Enabled = False
                 txtActionID.Text = ""
@@ -194,11 +196,12 @@ Public Class frmCalendarManage
             ds = AddinModule.DataProvider.Calendar_Import(param)
 
 
-            ' A first row with ActionID above 0 is the only success signal. Any exception leaves
-            ' ok False.
+            ' A first row with ActionID above 0 is the only success signal. An exception after
+            ' that signal is read leaves ok True.
             If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
-                Me.m_msg = ds.Tables(0).Rows(0).Item("Message")
                 Me.m_ActionID = ds.Tables(0).Rows(0).Item("ActionID")
+                ok = Me.m_ActionID > 0
+                Me.m_msg = ds.Tables(0).Rows(0).Item("Message")
                 If Me.m_ActionID > 0 Then
                     If rbAddToExisting.Checked Then
                         ' An existing action keeps its own template, so the selection is reported
@@ -217,6 +220,7 @@ Public Class frmCalendarManage
             End If
 
         Catch ex As Exception
+            AddinModule.MyDebug.HandleLogMsg("ERROR", "cmdOK_Click", ex.Message & vbNewLine & ex.StackTrace)
         End Try
 
         If ok Then
