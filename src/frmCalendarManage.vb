@@ -71,10 +71,11 @@ Public Class frmCalendarManage
             End With
             ds = AddinModule.DataProvider.SeachForClient(sqlparam)
 
-            ' On a failed or empty query the grid keeps its previous rows, and errors are
-            ' swallowed.
+            ' A failed query (no table) empties the grid; errors are swallowed.
             If ds.Tables.Count > 0 Then
                 ugClients.DataSource = ds.Tables(0)
+            Else
+                ugClients.DataSource = Nothing
             End If
             ' New results drop the selection, so a client must be picked again before Import is
             ' allowed.

@@ -48,11 +48,17 @@ Public Class frmClientSearch
             m_Dataset = AddinModule.DataProvider.SeachForClient(oParameters)
 
 
-            ' When no table comes back, the grid keeps its previous results.
+            ' The providers answer a failed lookup with no table; a search with no match has one.
             If m_Dataset.Tables.Count > 0 Then
                 ugClients.DataSource = m_Dataset.Tables(0)
+                ugClients.Text = "Client Search Results"
+            Else
+                ugClients.DataSource = Nothing
+                ugClients.Text = "Client search failed"
             End If
         Catch ex As Exception
+            ugClients.DataSource = Nothing
+            ugClients.Text = "Client search failed: " & ex.Message
         End Try
     End Sub
 

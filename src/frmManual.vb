@@ -24,7 +24,7 @@ Public Class frmManual
         ParmList.AddWithValue("@LastName", LastName)
         ParmList.AddWithValue("@EmpID", AddinModule.s_EmpID)
         Dim dsClients As DataSet = AddinModule.DataProvider.SeachForClient(ParmList)
-        ugClients.DataSource = dsClients.Tables(0)
+        ugClients.DataSource = If(dsClients.Tables.Count > 0, dsClients.Tables(0), Nothing)
     End Sub
 
 
