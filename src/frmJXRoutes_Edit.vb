@@ -381,16 +381,17 @@ Public Class frmJXRoutes_Edit
 
 
     Private Sub cmdSearchClient_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSearchClient.Click
-        Dim Search As New frmClientSearch
-        If Search.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
-            txtClient.Text = Search.ClientName()
-            ' Validation checks this ID, not txtClient. Typing a name without using the search
-            ' leaves the ID unchanged.
-            RouteToClientID = Search.ID
-            ' This call runs as soon as a client is picked, not on Save. It happens even if this
-            ' dialog is then cancelled.
-            AddinModule.DataProvider.Email_RoutingingRulesInsertRouteToClient(Search.ClientName, Search.ID)
-        End If
+        Using Search As New frmClientSearch
+            If Search.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
+                txtClient.Text = Search.ClientName()
+                ' Validation checks this ID, not txtClient. Typing a name without using the search
+                ' leaves the ID unchanged.
+                RouteToClientID = Search.ID
+                ' This call runs as soon as a client is picked, not on Save. It happens even if this
+                ' dialog is then cancelled.
+                AddinModule.DataProvider.Email_RoutingingRulesInsertRouteToClient(Search.ClientName, Search.ID)
+            End If
+        End Using
     End Sub
 
     Private Sub tsClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsClose.Click
@@ -690,7 +691,7 @@ Public Class frmJXRoutes_Edit
                 ReturnValue = "Email Address Already Used In " & DS.Tables(0).Rows(0)(0)
             End If
         Catch ex As Exception
-
+            ReturnValue = "Unable to check whether this email address is already used: " & ex.Message
         End Try
         Return ReturnValue
     End Function
