@@ -101,6 +101,7 @@ Public Class frmJxRoutes
                 AddinModule.MyDebug.HandleLogMsg("ERROR", "JxRoutes: AddNewRoute", "ERROR " & ex.Message & vbCrLf & ex.StackTrace)
             End Try
         End If
+        NewRule.Dispose()
     End Sub
 
 
@@ -229,6 +230,7 @@ Public Class frmJxRoutes
                     ' dirty flag.
                     LoadGrid()
                 End If
+                EditRule.Dispose()
             End If
         End If
     End Sub
