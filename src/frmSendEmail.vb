@@ -74,7 +74,9 @@ Public Class frmSendEmail
             ' This runs in Finally so the False call is made even when a send throws.
             mrgh.HandleSecurityManager(False)
         End Try
-        AddinModule.s_GlobalEmailCount = emailcount
+        If worker.CancellationPending = False Then
+            AddinModule.s_GlobalEmailCount = emailcount
+        End If
         Return Nothing
     End Function
     Private Sub frmSendEmail_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
