@@ -3,7 +3,7 @@ Imports PrivoRio
 Imports Olk = Microsoft.Office.Interop.Outlook
 
 ''' <summary>
-''' The calendar jobs (issue 16): the calendar explorer form lists the appointments of its range that
+''' The calendar jobs: the calendar explorer form lists the appointments of its range that
 ''' carry an action token and opens the action; the appointment inspector form imports the open
 ''' appointment into an action through frmCalendarManage. The add-in module is connected to an
 ''' Outlook stand-in store; modal dialogs are driven by a timer inside their own message loop.
@@ -138,7 +138,6 @@ Public Class CalendarTests
                          "@ClientID", ClientID, "@EmpID", EmpID, "@Note", note)
     End Function
 
-    ' Job 30.
     <Fact>
     Public Sub ExplorerListsTheRangesLinkedAppointmentsAndOpensTheActionInTheCrmProgram()
         Dim action = NewAction("")
@@ -157,7 +156,7 @@ Public Class CalendarTests
         AssertTheCrmProgramOpened(action)
     End Sub
 
-    ' Job 30, the task pane the module registers by ControlProgID, made as the host makes it.
+    ' The task pane the module registers by ControlProgID, made as the host makes it.
     <Fact>
     Public Sub TaskPaneRefreshListsTheLinkedAppointmentsAndViewOpensTheAction()
         Dim action = NewAction("")
@@ -192,7 +191,6 @@ Public Class CalendarTests
         click.Invoke(view, New Object() {New DataGridViewCellEventArgs(view.Columns("View").Index, row)})
     End Sub
 
-    ' Job 31.
     <Fact>
     Public Sub InspectorFormImportsTheAppointmentIntoAnExistingActionAndTokensIt()
         Dim action = NewAction("Call back")

@@ -1,5 +1,5 @@
-' The cloud provider's jobs (issue 11): sign-in, options, upload of the saved .msg files, retry of
-' missed mail, recovery of mail whose .msg the cloud never got, the calendar (issue 16). Each test
+' The cloud provider's jobs: sign-in, options, upload of the saved .msg files, retry of
+' missed mail, recovery of mail whose .msg the cloud never got, the calendar. Each test
 ' goes through the add-in's own code (its dialogs, its window messages, EssentialsDataProvider and
 ' SQLCompact) against the cloud service stand-in, which CloudServiceFixture starts as its own program.
 Imports System.Windows.Forms
@@ -277,7 +277,7 @@ Public Class CloudTests
         Assert.True(IsDBNull(m_Cloud.Sql("Select EntryID From tblClientActionsEmails Where EmailID = @ID", "@ID", lostID).Rows(0)(0)))
     End Sub
 
-    ' Job 14: the scan finds the Inbox mail of a pending row whose .msg was lost, saves it again and it is uploaded.
+    ' The scan finds the Inbox mail of a pending row whose .msg was lost, saves it again and it is uploaded.
     <Fact>
     Public Sub TheScanSavesAFoundMailsLostMsgForItsUpload()
         SignIn("user", "password")
@@ -293,7 +293,7 @@ Public Class CloudTests
         Assert.True(Pump(Function() Not IsDBNull(m_Cloud.Sql("Select EmailBlob From tblClientActionsEmails Where EmailID = @ID", "@ID", emailID).Rows(0)(0)), 30), "the found mail was not uploaded")
     End Sub
 
-    ' Job 32 with the cloud provider: the support console's connection test opens the duplex channel,
+    ' The support console's connection test opens the duplex channel,
     ' and the local cache stays free for the calls that follow on the same thread (as Subscribe's).
     <Fact>
     Public Sub TheConnectionTestLeavesTheCacheFreeForTheNextCalls()
@@ -345,7 +345,7 @@ Public Class CloudTests
         Assert.Equal(2, AddinModule.DataProvider.Email_IsSingleEmailOnAction(p))
     End Sub
 
-    ' Job 31 with the cloud provider: frmCalendarManage's note for an existing action reaches the CRM.
+    ' frmCalendarManage's note for an existing action reaches the CRM.
     <Fact>
     Public Sub TheImportsNoteForAnExistingActionReachesTheCrm()
         SignIn("user", "password")
@@ -414,7 +414,7 @@ Public Class CloudTests
         Assert.Equal(CLng(filed.Rows(0)("EmailID")), CLng(mail.UserProperties.Item(AddinModule.s_JXEmailIDName).Value))
     End Sub
 
-    ' Job 10 with the cloud provider: the mail moved off an action holding two is filed on a new action
+    ' The mail moved off an action holding two is filed on a new action
     ' of its client, and the service moves its old record there (Email_MoveToNewAction).
     <Fact>
     Public Sub AMailMovedToANewActionLeavesTheOtherOnItsAction()
@@ -455,7 +455,7 @@ Public Class CloudTests
         Assert.Equal(action, CLng(filed(first).Rows(0)("ClientActionID")))
     End Sub
 
-    ' Jobs 7 and 12 with the cloud provider (issue 21): a rule saved in the editor is archived when the
+    ' A rule saved in the editor is archived when the
     ' rules list closes, comes back from the cloud at the next sign-in and routes the sender's next
     ' mail. Both steps need the add-in's own version to be at least 4.0.66.0.
     <Fact>
@@ -485,7 +485,7 @@ Public Class CloudTests
         Assert.Equal(clientID, CLng(filed.Rows(0)(0)))
     End Sub
 
-    ' Issue 16 with the cloud provider: the import through the add-in's inspector form.
+    ' The import through the add-in's inspector form.
     <Fact>
     Public Sub AnAppointmentImportedThroughTheInspectorFormBecomesACloudActionWithItsToken()
         SignIn("user", "password")

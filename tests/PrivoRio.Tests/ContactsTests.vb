@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports PrivoRio
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-' Contact sync both ways (jobs 28 and 29) with the SQL Server provider, against the CRM database
+' Contact sync both ways with the SQL Server provider, against the CRM database
 ' stand-in and an Outlook store of the Outlook stand-in: the synced folder's listener
 ' (OutlookItemsEventsContacts) sends Outlook's changes to the CRM, and the Progress form writes the
 ' CRM's queued rows into the folder, as HandleIPCCommand "SyncContacts" starts it.
@@ -169,7 +169,7 @@ Public Class ContactsTests
     End Sub
 End Class
 
-' The cloud's push (job 29): DuplexSyncProxy subscribes over net.tcp to the cloud service stand-in
+' The cloud's push: DuplexSyncProxy subscribes over net.tcp to the cloud service stand-in
 ' (CloudService.exe, started on free loopback ports over a CRM data file of its own), the service
 ' answers through EssentialsDuplex.UpdateData into the local cache, and the Progress form's cloud
 ' import writes the pushed contact into the synced folder. It shares the add-in's settings with the

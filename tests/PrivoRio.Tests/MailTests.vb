@@ -4,7 +4,7 @@ Imports Olk = Microsoft.Office.Interop.Outlook
 Imports PrivoRio
 
 ''' <summary>
-''' Filing mail (jobs 6 to 17) through EmailHandler and the mail forms, with the SQL Server provider
+''' Filing mail through EmailHandler and the mail forms, with the SQL Server provider
 ''' against a CRM database stand-in of its own (CrmDatabaseFixture, so no other test's rows move)
 ''' and the Outlook stand-in over a store in a temporary folder.
 ''' </summary>
@@ -116,7 +116,7 @@ Public Class MailTests
 #End Region
 
 #Region "One test per job"
-    ' Job 6: a mail to a client gets the client's new action token in its body when it is sent.
+    ' A mail to a client gets the client's new action token in its body when it is sent.
     <Fact>
     Public Sub SendingStampsTheActionToken()
         Dim mail = CType(m_App.CreateItem(Outlook.OlItemType.olMailItem), Outlook.MailItem)
@@ -128,7 +128,7 @@ Public Class MailTests
         Assert.Contains("(JX42ID: [" & action & "])</font></body>", mail.HTMLBody)
     End Sub
 
-    ' Job 7: an incoming mail from a client is filed: row, user properties, body token, .msg copy
+    ' An incoming mail from a client is filed: row, user properties, body token, .msg copy
     ' and the attachment saved under the client's folder and registered.
     <Fact>
     Public Sub IncomingMailIsFiledWithItsCopyAndAttachment()
@@ -151,7 +151,7 @@ Public Class MailTests
         Assert.True(Directory.Exists(Path.Combine(m_Dir, "docs", "Clients", m_Ann.ToString, "Correspondence")))
     End Sub
 
-    ' Job 8: a sent mail carrying its token is filed to that action, and its body is not changed.
+    ' A sent mail carrying its token is filed to that action, and its body is not changed.
     <Fact>
     Public Sub SentMailIsFiledToItsToken()
         Dim mail = CType(m_App.CreateItem(Outlook.OlItemType.olMailItem), Outlook.MailItem)
@@ -174,7 +174,7 @@ Public Class MailTests
         Assert.Equal(body, sent.HTMLBody)
     End Sub
 
-    ' Job 9: the selected mail of an unknown sender files by hand to the client chosen in frmManual.
+    ' The selected mail of an unknown sender files by hand to the client chosen in frmManual.
     <Fact>
     Public Sub SelectedMailFilesToTheChosenClient()
         Dim mail = Deliver("bob@nowhere.example", "Question")
@@ -187,7 +187,7 @@ Public Class MailTests
         Assert.Equal(m_Ann, CLng(Prop(mail, "ClientID")))
     End Sub
 
-    ' Job 11: frmMoveEmails moves a filed mail to another existing action and re-files it there.
+    ' frmMoveEmails moves a filed mail to another existing action and re-files it there.
     <Fact>
     Public Sub ManageEmailsMovesMailToAnExistingAction()
         Dim first = Deliver(m_AnnAddress, "First")
@@ -214,7 +214,7 @@ Public Class MailTests
         Assert.Equal(1, CInt(Scalar("select count(*) from tblClientActionsEmails where EntryID = '" & first.EntryID & "'")))
     End Sub
 
-    ' Job 12: the routing-rules list shows the rules, and the edit dialog refuses a domain rule that
+    ' The routing-rules list shows the rules, and the edit dialog refuses a domain rule that
     ' clashes with an address rule of the same domain.
     <Fact>
     Public Sub RoutingRulesListAndEditCheck()
@@ -240,7 +240,7 @@ Public Class MailTests
         End Using
     End Sub
 
-    ' Job 16: with the database unreachable the mail goes to Que.csv; the replay files it and
+    ' With the database unreachable the mail goes to Que.csv; the replay files it and
     ' removes the queue.
     <Fact>
     Public Sub OfflineMailIsQueuedAndReplayed()
@@ -257,7 +257,7 @@ Public Class MailTests
         Assert.False(File.Exists(que))
     End Sub
 
-    ' Job 17: an Exchange sender is turned into its SMTP address from the look-up cache, and a miss
+    ' An Exchange sender is turned into its SMTP address from the look-up cache, and a miss
     ' is added to the cache.
     <Fact>
     Public Sub ExchangeSenderResolvesThroughTheCache()
@@ -274,7 +274,7 @@ Public Class MailTests
         Assert.Equal(1, CInt(Scalar("select count(*) from tblOutlookSMTPLookup where ExchangeAddress = '/o=Firm/ou=Admin/cn=Recipients/cn=zed" & m_EmpID & "'")))
     End Sub
 
-    ' Job 17: a mail from an Exchange user of the Global Address List (added to store.xml, then
+    ' A mail from an Exchange user of the Global Address List (added to store.xml, then
     ' Outlook started) is filed to the client with the user's SMTP address, which is then cached.
     <Fact>
     Public Sub ExchangeUserOfTheAddressListIsFiledBySmtpAddressAndCached()
@@ -406,13 +406,13 @@ Public Class MailFromStartTests
             f.Addin.Timer1.Interval = 50
             Assert.True(f.PumpUntil(Function() AddinModule.s_InitIsComplete AndAlso Not f.Addin.Timer1.Enabled), "the start did not complete")
 
-            ' Job 7: a mail arrives; NewMailEx arms the batch timer, the worker files it.
+            ' A mail arrives; NewMailEx arms the batch timer, the worker files it.
             Dim received = f.App.DeliverMail("Kim Park", m_Address, "eve@firm.example", "Papers", "Attached.")
             f.Addin.TimerOutlookNewEmailEvent.Interval = 50
             Assert.True(f.PumpUntil(Function() Filed(received).Rows.Count = 1), "the new mail was not filed")
             Assert.Equal(m_Kim, CLng(Filed(received).Rows(0)("ClientID")))
 
-            ' Jobs 6 and 8: a mail sent to the client gets its token on ItemSend and is filed from Sent Items.
+            ' A mail sent to the client gets its token on ItemSend and is filed from Sent Items.
             Dim mail = CType(f.App.CreateItem(Olk.OlItemType.olMailItem), Olk.MailItem)
             mail.Recipients.Add(m_Address)
             mail.Subject = "Reply"
@@ -443,7 +443,7 @@ Public Class MailFromStartTests
         Assert.True(f.PumpUntil(Function() Filed(mail).Rows.Count = 1), "the mail was not filed")
     End Sub
 
-    ' Job 9: one selected mail filed by hand with the pane's File button leaves no progress text.
+    ' One selected mail filed by hand with the pane's File button leaves no progress text.
     <Fact>
     Public Sub OneMailFiledByHandLeavesNoProgressText()
         Using f As New AddinFixture
@@ -453,7 +453,7 @@ Public Class MailFromStartTests
         End Using
     End Sub
 
-    ' Job 10: the pane's New Action button takes the selected mail off an action holding two mails to a
+    ' The pane's New Action button takes the selected mail off an action holding two mails to a
     ' new action of the same client; the other mail stays, and a scan does not file the moved mail again.
     <Fact>
     Public Sub MoveToNewActionTakesTheMailOffItsSharedAction()

@@ -4,7 +4,7 @@ Imports AddinExpress.MSO
 Imports PrivoRio
 
 ''' <summary>
-''' The support console frmAdvanced (job 32) and help (job 33), driven through their own buttons as
+''' The support console frmAdvanced and help, driven through their own buttons as
 ''' the main pane opens them, with the Outlook stand-in over a store in a temporary folder and the
 ''' add-in module connected to it. Message boxes and input boxes are answered by DialogAnswerer.
 ''' The local cache tests use the cloud provider's SQL CE file, copied per profile on first use.
@@ -119,7 +119,7 @@ Public Class SupportTests
     End Class
 #End Region
 
-#Region "Job 32: the support console"
+#Region "The support console"
     <Fact>
     Public Sub Console_ShowsTheLogAndTurnsDebugOnInConfiguration()
         StartModule(False)
@@ -238,7 +238,7 @@ Public Class SupportTests
     End Sub
 #End Region
 
-#Region "Job 33: help"
+#Region "Help"
     <Fact>
     Public Sub Help_OpensOneHelpWindowAtTheHelpUrlSetting()
         Dim helpBase = AddinModule.GetConfigValue("HelpURL")

@@ -3,7 +3,7 @@ Imports AddinExpress.OL
 Imports PrivoRio
 Imports Olk = Microsoft.Office.Interop.Outlook
 
-' Templates and merge (jobs 18 to 22): a template the CRM drops into the watched folder opens in a
+' Templates and merge: a template the CRM drops into the watched folder opens in a
 ' mail inspector with the JXMail form, whose buttons the tests click. The test plays the host's part
 ' of showing the inspector's forms (ADXOlFormsManager.ShowForms into a window of its own).
 <Collection("CrmDatabase")>
@@ -81,7 +81,6 @@ Public Class TemplatesTests
         DoubleClick(jx.ListBox1)
     End Sub
 
-    ' Job 18
     <Fact>
     Public Sub TemplateFromTheCrmOpensWithItsMergeFieldsAndRecipients()
         Using f As New AddinFixture
@@ -96,7 +95,6 @@ Public Class TemplatesTests
         End Using
     End Sub
 
-    ' Job 19
     <Fact>
     Public Sub InsertedFieldIsPreviewedRecordByRecord()
         Using f As New AddinFixture
@@ -121,7 +119,6 @@ Public Class TemplatesTests
         Assert.True(f.PumpUntil(Function() f.Folder(Olk.OlDefaultFolders.olFolderSentMail).Items.Count = 2), "the merged mails were not sent")
     End Sub
 
-    ' Job 20
     <Fact>
     Public Sub MergeAndSendSendsOneMergedMailPerRecipientAndDeletesTheDraft()
         Using f As New AddinFixture
@@ -140,7 +137,6 @@ Public Class TemplatesTests
         End Using
     End Sub
 
-    ' Job 21
     <Fact>
     Public Sub TemplateSavedAsAndOpenedAgainComesBack()
         Using f As New AddinFixture
@@ -202,7 +198,6 @@ Public Class TemplatesTests
         Return t
     End Function
 
-    ' Job 22
     <Fact>
     Public Sub MassMailFollowUpCountsWhatWasSent()
         Using f As New AddinFixture
