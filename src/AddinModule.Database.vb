@@ -109,8 +109,8 @@ Partial Public Class AddinModule
                     obj = OutSelection.Item(1)
                     If Not obj Is Nothing Then
                         ' The Class value is read late-bound, so non-mail items are skipped
-                        ' without a failed cast. 43 is olMail.
-                        If Convert.ToInt32(obj.GetType().InvokeMember("Class", BindingFlags.GetProperty, Nothing, obj, Nothing)) = 43 Then
+                        ' without a failed cast.
+                        If Convert.ToInt32(obj.GetType().InvokeMember("Class", BindingFlags.GetProperty, Nothing, obj, Nothing)) = Outlook.OlObjectClass.olMail Then
 
                             MItem = CType(obj, Outlook._MailItem)
                             ' Any failure reading the token property leaves JXEmailID at 0, which

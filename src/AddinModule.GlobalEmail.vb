@@ -642,9 +642,9 @@ Partial Public Class AddinModule
                             If theItemObj Is Nothing Then Exit Do
 
                             ' Class is read late-bound so reports and meeting items can be
-                            ' told apart without a failing cast; 43 is olMail.
+                            ' told apart without a failing cast.
                             Dim newClass As Integer = Convert.ToInt32(theItemObj.GetType().InvokeMember("Class", BindingFlags.GetProperty, Nothing, theItemObj, Nothing))
-                            If newClass = 43 Then 'olMail
+                            If newClass = Outlook.OlObjectClass.olMail Then
                                 Try
                                     oMailItem = theItemObj
                                     MyDebug.HandleLogMsg("Message", "HandleGlobalEmails Handle Global Email", s_GlobalEmailCountProcessed.ToString)
@@ -657,7 +657,7 @@ Partial Public Class AddinModule
                             End If
                             oMailItem = Nothing
                             ' HandleThisEmail releases the mail it is given.
-                            If newClass <> 43 Then Marshal.ReleaseComObject(theItemObj)
+                            If newClass <> Outlook.OlObjectClass.olMail Then Marshal.ReleaseComObject(theItemObj)
                             theItemObj = Nothing
                             theItemObj = objItems.FindNext()
                         Loop

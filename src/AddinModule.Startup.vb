@@ -34,7 +34,7 @@ Partial Public Class AddinModule
         s_InitIsComplete = False
         ' Init waits for the delay only when the connection mode is 0 or the auto-discover
         ' wait is off. In every other case Timer_Init is not started here.
-        If OutlookApp.Session.ExchangeConnectionMode = 0 Then
+        If OutlookApp.Session.ExchangeConnectionMode = Outlook.OlExchangeConnectionMode.olNoExchange Then
             Timer_Init.Interval = _msec
             Timer_Init.Enabled = True
         ElseIf (_StartupInitOnAutoDiscoverComplete = False) Then 'https://learn.microsoft.com/en-us/office/client-developer/outlook/mapi/mapi-events
@@ -277,7 +277,7 @@ Partial Public Class AddinModule
                     MyDebug.HandleLogMsg("Message", "IntMAPI", "No current user address: " & ex.Message)
                 End Try
                 ' Online mode (800 and up) is Exchange without the local cache.
-                s_ExchangeCachedModeOff = OutlookApp.Session.ExchangeConnectionMode >= 800
+                s_ExchangeCachedModeOff = OutlookApp.Session.ExchangeConnectionMode >= Outlook.OlExchangeConnectionMode.olOnline
 
                 objInboxEvent = New OutlookItemsEventsInbox(Me)
                 objInboxEvent.ConnectTo(olInbox, True)
@@ -738,9 +738,9 @@ Partial Public Class AddinModule
                                         olMail = olItems.Item(i)
                                         ' Class is read by late binding because a folder can
                                         ' hold any kind of Outlook item. Only items whose
-                                        ' Class is 43 are collected.
+                                        ' Class is olMail are collected.
                                         Dim _mailClass As Integer = Convert.ToInt32(olMail.GetType().InvokeMember("Class", Reflection.BindingFlags.GetProperty, Nothing, olMail, Nothing))
-                                        If _mailClass = 43 Then
+                                        If _mailClass = Outlook.OlObjectClass.olMail Then
                                             ' EntryIDs written by the previous run are skipped
                                             ' here, which absorbs the one-minute overlap of the
                                             ' filter. An empty or missing ID file means every
@@ -841,7 +841,7 @@ Partial Public Class AddinModule
                     Dim _mailClass As Integer = Convert.ToInt32(_Item.GetType().InvokeMember("Class", Reflection.BindingFlags.GetProperty, Nothing, _Item, Nothing))
                     EmailHandler = New EmailHandler(args.Item("StoreID"), args.Item("InorOut"), args.Item("InFolder"), 0)
 
-                    If _mailClass = 43 Then
+                    If _mailClass = Outlook.OlObjectClass.olMail Then
                         Try
                             _olMail = _Item
 

@@ -242,12 +242,11 @@ Partial Public Class AddinModule
                                     If Not ThisEmail Is Nothing Then
                                         MyDebug.HandleLogMsg("Message", "MoveSelectedEmailToJX", "Getting Item " & i & " Of " & fSelection.Count & " Items Selected")
                                         ' The item class is read late-bound so any selected item
-                                        ' type can be tested without a cast; 43 is the Outlook
-                                        ' mail class, and any other class is passed over without
-                                        ' logging.
+                                        ' type can be tested without a cast; any class but mail
+                                        ' is passed over without logging.
                                         Dim inClass As Integer = Convert.ToInt32(ThisEmail.GetType().InvokeMember("Class", System.Reflection.BindingFlags.GetProperty, Nothing, ThisEmail, Nothing))
                                         MyDebug.HandleLogMsg("Message", "MoveSelectedEmailToJX", "Checking item class")
-                                        If inClass = 43 Then
+                                        If inClass = Outlook.OlObjectClass.olMail Then
                                             MyDebug.HandleLogMsg("Message", "MoveSelectedEmailToJX", "Item class is mail item")
                                             ThisMailItem = TryCast(ThisEmail, Outlook.MailItem)
                                             MyDebug.HandleLogMsg("Message", "MoveSelectedEmailToJX", "casted to mail item")

@@ -623,14 +623,14 @@ Public Class EmailHandler
                 m_SenderName = If(Item.SenderName, "")
 
                 For counter = 1 To myRecipients.Count()
-                    ' Recipient Type 1 is To, 2 is CC and 3 is BCC. Addresses are joined with ";".
-                    If myRecipients.Item(counter).Type = 2 Then
+                    ' Addresses are joined with ";".
+                    If myRecipients.Item(counter).Type = Outlook.OlMailRecipientType.olCC Then
                         If m_CC = "" Then
                             m_CC = SMTPAddress(myRecipients.Item(counter).AddressEntry)
                         Else
                             m_CC += ";" & SMTPAddress(myRecipients.Item(counter).AddressEntry)
                         End If
-                    ElseIf myRecipients.Item(counter).Type = 3 Then
+                    ElseIf myRecipients.Item(counter).Type = Outlook.OlMailRecipientType.olBCC Then
                         If m_BCC = "" Then
                             m_BCC = SMTPAddress(myRecipients.Item(counter).AddressEntry)
                         Else
@@ -649,7 +649,7 @@ Public Class EmailHandler
                     AddinModule.s_SentItemsEventHanled = True
                     For counter = 1 To myRecipients.Count()
                         If Not myRecipients.Item(counter) Is Nothing Then
-                            If myRecipients.Item(counter).Type = 1 Then
+                            If myRecipients.Item(counter).Type = Outlook.OlMailRecipientType.olTo Then
                                 If m_ToAddress = "" Then
                                     m_ToAddress = SMTPAddress(myRecipients.Item(counter).AddressEntry)
                                 Else
@@ -659,9 +659,9 @@ Public Class EmailHandler
                         End If
                     Next
                     m_MailDate = Item.SentOn
-                    ' #12:00:00 AM# is DateTime.MinValue, which is what an unset date reads as.
+                    ' An unset date reads as Date.MinValue.
                     ' This is not the 1899 marker used for m_SentOn and m_ReceivedOn.
-                    If m_MailDate = #12:00:00 AM# Then  'If its Nothing
+                    If m_MailDate = Date.MinValue Then  'If its Nothing
                         m_MailDate = Now    'Use Outlook's System server time and if that fails
                     End If                  ' use this computer
                     m_SentOn = m_MailDate
@@ -712,7 +712,7 @@ Public Class EmailHandler
                         m_ToAddress = ""
                     End If
                     m_MailDate = Item.ReceivedTime
-                    If m_MailDate = #12:00:00 AM# Then  'If its Nothing
+                    If m_MailDate = Date.MinValue Then  'If its Nothing
                         m_MailDate = Now    'Use Outlook's System server time and if that fails
                     End If                  ' use this computer
                     m_ReceivedOn = m_MailDate

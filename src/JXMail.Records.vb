@@ -618,8 +618,8 @@ Partial Public Class JXMail
             ThisItem.CC = ""
 
             Me.ClearSpellAndGrammar()
-            ' Save type 2 is olTemplate, which writes an .oft file.
-            ThisItem.SaveAs(NewFile, 2)
+            ' olTemplate writes an .oft file.
+            ThisItem.SaveAs(NewFile, Outlook.OlSaveAsType.olTemplate)
             ThisItem.To = CC
             ThisItem.CC = BCC
 
