@@ -20,9 +20,9 @@ Public Class EssentialsDuplex
     ''' IDs above WM_USER (1024) lie in the range Windows leaves for application-defined messages.
     ''' </summary>
     Private Const WM_USER As Integer = &H400
-    Private Const WM_MYMESSAGES17 As Integer = 2041
-    Private Const WM_MYMESSAGES22 As Integer = 2046
-    Private Const WM_MYMESSAGES28 As Integer = 2052
+    Private Const WM_MYMESSAGES17 As Integer = ConstantsIPC.WmSendSyncUpdates
+    Private Const WM_MYMESSAGES22 As Integer = ConstantsIPC.WmSendInitDuplexSyncProxy
+    Private Const WM_MYMESSAGES28 As Integer = ConstantsIPC.WmSendCheckDuplexSyncProxy
 
 #End Region
 

@@ -7,8 +7,8 @@ Imports AddinExpress.MSO
 ''' </summary>
 Public Class MergeHelpers
 
-    Private Const WM_MYMESSAGES14 As Integer = &H7F6
-    Private Const WM_MYMESSAGES15 As Integer = &H7F7
+    Private Const WM_MYMESSAGES14 As Integer = ConstantsIPC.WmSendSecurityOn
+    Private Const WM_MYMESSAGES15 As Integer = ConstantsIPC.WmSendSecurityOff
     ''' <summary>
     ''' Runs proc_spEmailMergeData for one client, passing sql as the column list. An empty sql
     ''' returns an empty DataSet without touching the database. Errors are logged, not thrown.

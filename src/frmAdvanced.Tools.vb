@@ -9,15 +9,14 @@ Imports PrivoRio.AddinModule
 Partial Public Class frmAdvanced
     Inherits System.Windows.Forms.Form
 
-    Const WM_MYMESSAGES10 = &H7F2  '//2034 Create test email subject=Seas, Body=Ind, From=Minn, categories=UW.., Assign property Key=Rome, value=Bur
+    Const WM_MYMESSAGES10 = ConstantsIPC.WmSendCheckEmail  '//2034 Create test email subject=Seas, Body=Ind, From=Minn, categories=UW.., Assign property Key=Rome, value=Bur
     ''' <summary>
-    ''' These numbers are the only link between this form and the handler of SendMessage in the
-    ''' add-in module. A value changed here must match there.
+    ''' The messages the handler of SendMessage in the add-in module takes.
     ''' </summary>
-    Const WM_MYMESSAGES1 = &H7E9
-    Const WM_MYMESSAGES24 = &H800
-    Const WM_MYMESSAGES27 = &H803  '//2051  Handle Empty emails
-    Const WM_MYMESSAGES33 = &H809  '//2057 Clear selected User Properties
+    Const WM_MYMESSAGES1 = ConstantsIPC.WMSendSetMessage
+    Const WM_MYMESSAGES24 = ConstantsIPC.WmSendCheckLoopEmail
+    Const WM_MYMESSAGES27 = ConstantsIPC.WmSendFixNullEmails  '//2051  Handle Empty emails
+    Const WM_MYMESSAGES33 = ConstantsIPC.WmSendClearUserProperties  '//2057 Clear selected User Properties
 
     'Used for speed Checking
     'This declares BOTH functions!
