@@ -118,7 +118,7 @@ Partial Public Class AddinModule
                             Try
                                 Props = MItem.UserProperties
                                 If Not Props.Item(s_TokenName) Is Nothing Then
-                                    Prop = CType(Props.Item(s_TokenName), Outlook.UserProperty)
+                                    Prop = Props.Item(s_TokenName)
                                     JXEmailID = CLng(Prop.Value)
                                 End If
                             Catch ex As Exception

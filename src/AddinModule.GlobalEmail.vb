@@ -417,7 +417,7 @@ Partial Public Class AddinModule
                                         ' - the COM classes
                                         For Each childXmlNode As XmlNode In xmlNode.ChildNodes
                                             If childXmlNode.Name = "comClass" Then
-                                                Dim comClassNode As XmlNode = CType(childXmlNode, XmlNode)
+                                                Dim comClassNode As XmlNode = childXmlNode
 
                                                 Dim clsid As String = comClassNode.Attributes("clsid").Value
                                                 ' Layout written: CLSID\{CLSID} holds the
@@ -514,7 +514,7 @@ Partial Public Class AddinModule
                             If registeredFiles.ContainsKey(name) Then
                                 For Each childXmlNode As XmlNode In xmlNode.ChildNodes
                                     If childXmlNode.Name = "typelib" Then
-                                        Dim typeLibNode As XmlNode = CType(childXmlNode, XmlNode)
+                                        Dim typeLibNode As XmlNode = childXmlNode
                                         Dim tlbid As String = typeLibNode.Attributes("tlbid").Value
                                         Using regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes\TypeLib", True)
                                             If regKey IsNot Nothing Then
@@ -528,7 +528,7 @@ Partial Public Class AddinModule
                                             End If
                                         End Using
                                     ElseIf childXmlNode.Name = "comClass" Then
-                                        Dim comClassNode As XmlNode = CType(childXmlNode, XmlNode)
+                                        Dim comClassNode As XmlNode = childXmlNode
                                         Dim clsid As String = comClassNode.Attributes("clsid").Value
                                         Using regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes\CLSID", True)
                                             If regKey IsNot Nothing Then

@@ -452,7 +452,7 @@ Partial Public Class AddinModule
     End Sub
 
     Private Sub AdxCommandBarButton1_Click(ByVal sender As Object)
-        Dim olInspector As Outlook.Inspector = CType(OutlookApp.ActiveInspector(), Outlook.Inspector)
+        Dim olInspector As Outlook.Inspector = OutlookApp.ActiveInspector()
         Dim mail As Outlook.MailItem = CType(olInspector.CurrentItem, Outlook.MailItem)
         mail.Save()
     End Sub

@@ -85,7 +85,7 @@ Public Class ucCalendarExplorer
             If olMAPIFolder Is Nothing Then
                 'Get current folder from outlook...
                 olExplorer = Me.olApp.ActiveExplorer
-                olMAPIFolder = CType(olExplorer.CurrentFolder, Outlook.MAPIFolder)
+                olMAPIFolder = olExplorer.CurrentFolder
             End If
 
             Dim fullname As String = CurrentFolderName(olMAPIFolder)
@@ -107,9 +107,9 @@ Public Class ucCalendarExplorer
             ' The picked range is widened a day on each side: dtStart 5/10 and dtEnd 5/20 give
             ' "5/9/yyyy 11:59 PM" to "5/21/yyyy 12:01 AM". Only the date parts of the pickers are
             ' used.
-            d1 = CDate(Me.dtEnd.Value)
+            d1 = Me.dtEnd.Value
             d1 = d1.AddDays(1) 'needs to be end of next day
-            d2 = CDate(Me.dtStart.Value)
+            d2 = Me.dtStart.Value
             d2 = d2.AddDays(-1) 'start the day before
             ' The strings are always built month/day/year, whatever the user's regional settings.
             sEnd = CStr(d1.Month) + "/" + CStr(d1.Day) + "/" + CStr(d1.Year) + " 12:01 AM"
