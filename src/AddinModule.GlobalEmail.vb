@@ -302,12 +302,11 @@ Partial Public Class AddinModule
             ' No table or no row from the server means no minimum is enforced.
             If ds.Tables.Count > 0 Then
                 If ds.Tables(0).Rows.Count > 0 Then
-                    Dim MinVersionStr As Version = New Version(ds.Tables(0).Rows(0).Item("MinVersion").ToString)
+                    Dim MinVersion As Version = New Version(ds.Tables(0).Rows(0).Item("MinVersion").ToString)
                     Dim VersionHelpURL As String = ds.Tables(0).Rows(0).Item("VersionHelpURL").ToString
-                    Dim currVersion As Version = My.Application.Info.Version
                     ' The dialog appears only when the server's minimum is greater than the
                     ' running version.
-                    If MinVersionStr > currVersion Then
+                    If MinVersion > My.Application.Info.Version Then
                         Dim frm As New frmNewVersion
                         frm.URLInfo = VersionHelpURL
                         frm.ShowDialog()
