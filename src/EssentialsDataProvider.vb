@@ -1431,11 +1431,11 @@ Public Class EssentialsDataProvider
     ''' </summary>
     Private Function GetSenderFromSystem() As SenderModel
         Dim result As SenderModel = Nothing
-        Dim meowstr As String
+        Dim senderXml As String
         Dim sqldata As New SQLCompact
-        meowstr = sqldata.GetSender()
-        If Not String.IsNullOrEmpty(meowstr) Then
-            result = DeserializeObject(Of SenderModel)(meowstr)
+        senderXml = sqldata.GetSender()
+        If Not String.IsNullOrEmpty(senderXml) Then
+            result = DeserializeObject(Of SenderModel)(senderXml)
             result.UserName = JxEncrypt.Decrypt(result.UserName, result.AuthToken)
             result.UserNamePassword = JxEncrypt.Decrypt(result.UserNamePassword, result.AuthToken)
         End If

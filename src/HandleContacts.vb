@@ -28,9 +28,9 @@ Public Class HandleContacts
     ''' </summary>
     Public ReadingFromQ As Boolean = False
     Public RunningFromImport As Boolean = False
-    Private m_fld2 As Outlook.MAPIFolder = Nothing
+    Private m_RecurseFolder As Outlook.MAPIFolder = Nothing
     Private m_RunningFolders As Boolean = False
-    Private m_fld22 As Outlook.MAPIFolder = Nothing
+    Private m_SubFolder As Outlook.MAPIFolder = Nothing
 
     ''' <summary>
     ''' Joins the Asc code of each character with no separator. "Ab" gives "6598" (65 then 98). A
@@ -300,9 +300,9 @@ Public Class HandleContacts
                 Loop
             End If
 
-            If Not m_fld2 Is Nothing Then
+            If Not m_RecurseFolder Is Nothing Then
                 Do While Marshal.ReleaseComObject _
-                    (m_fld2) > 0
+                    (m_RecurseFolder) > 0
                 Loop
             End If
             If Not myFolder Is Nothing Then
@@ -341,9 +341,9 @@ Public Class HandleContacts
                     (AEs) > 0
                 Loop
             End If
-            If Not m_fld22 Is Nothing Then
+            If Not m_SubFolder Is Nothing Then
                 Do While Marshal.ReleaseComObject _
-                    (m_fld22) > 0
+                    (m_SubFolder) > 0
                 Loop
             End If
 
@@ -367,22 +367,22 @@ Public Class HandleContacts
 
             For ii = 1 To fldCount
                 Try
-                    ' m_fld22 and m_fld2 are class fields shared by every recursion level. Only
+                    ' m_SubFolder and m_RecurseFolder are class fields shared by every recursion level. Only
                     ' the last folder they hold is released, in BuildFolderTable's Finally.
-                    m_fld22 = subFolders.Item(ii)
-                    m_Path = fldPath & "\" & m_fld22.Name
+                    m_SubFolder = subFolders.Item(ii)
+                    m_Path = fldPath & "\" & m_SubFolder.Name
                     MyDebug.HandleLogMsg("Message", "RecursiveFolders Folder ", m_Path)
                     Dim DR As DataRow = m_DT.Rows.Add()
 
                     DR.BeginEdit()
                     DR.Item("EmpID") = s_EmpID
                     DR.Item("Path") = m_Path
-                    DR.Item("StoreID") = m_fld22.StoreID
-                    DR.Item("FolderID") = m_fld22.EntryID
-                    DR.Item("DefaultItemType") = m_fld22.DefaultItemType
+                    DR.Item("StoreID") = m_SubFolder.StoreID
+                    DR.Item("FolderID") = m_SubFolder.EntryID
+                    DR.Item("DefaultItemType") = m_SubFolder.DefaultItemType
                     DR.EndEdit()
-                    m_fld2 = m_fld22
-                    RecursiveFolders(m_fld2)
+                    m_RecurseFolder = m_SubFolder
+                    RecursiveFolders(m_RecurseFolder)
 
 
                 Catch ex As Exception
@@ -706,20 +706,20 @@ Public Class HandleContacts
     ''' only entries while the result stays under 500 characters. "Red,Blue" gives "Blue, Red".
     ''' </summary>
     Public Function BuildOLToJxClassifications(ByVal TheValue As Object, ByVal TheLen As Integer)
-        Dim Junx As String
+        Dim categoriesText As String
         Dim strJX As String
         Dim GotOLs As ArrayList
         Dim StartJX As String
         If TheValue Is Nothing Then
             BuildOLToJxClassifications = DBNull.Value
         Else
-            Junx = TheValue.ToString
-            StartJX = Junx
+            categoriesText = TheValue.ToString
+            StartJX = categoriesText
             strJX = ""
             Try
-                If Junx.Contains(",") Then
+                If categoriesText.Contains(",") Then
                     GotOLs = New ArrayList
-                    GotOLs.AddRange(Junx.Split(","))
+                    GotOLs.AddRange(categoriesText.Split(","))
                     GotOLs.Sort()
                     For Each Item As String In GotOLs
                         If strJX = "" Then

@@ -495,9 +495,9 @@ Partial Public Class JXMail
         ' This blocks only when another merge is running and this one has more than one row. A
         ' single-row send goes ahead.
         If JxAddin.EmailMergeRunning = True Then
-            Dim Iprov As DataTable = DataGridView1.DataSource
-            Dim RowCount As Integer = Iprov.Rows.Count
-            If Iprov.Rows.Count > 1 Then
+            Dim recipientsTable As DataTable = DataGridView1.DataSource
+            Dim RowCount As Integer = recipientsTable.Rows.Count
+            If recipientsTable.Rows.Count > 1 Then
                 MessageBox.Show("You can only run 1 Mail Merge at a time." & vbCrLf & "Please try again when your current Mail Merge has completed.", _
                     "Ixrenia Global Email", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
