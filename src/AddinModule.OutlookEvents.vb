@@ -296,10 +296,6 @@ Partial Public Class AddinModule
                 itemPropertys = Nothing
             End If
 
-            If itemPropertys IsNot Nothing Then
-                Marshal.ReleaseComObject(itemPropertys)
-            End If
-
             ' This runs in Finally so the warnings come back even when preparation throws.
             If Not IsfrmSendEmailRunning() Then
                 HandleSecurityManager(False)

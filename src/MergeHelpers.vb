@@ -191,9 +191,6 @@ Public Class MergeHelpers
             olMail = olApp.CreateItemFromTemplate(Path)
 
 
-            TempMailItem = olApp.CreateItem(Outlook.OlItemType.olMailItem)
-            Marshal.ReleaseComObject(TempMailItem)
-            TempMailItem = Nothing
             ' The send works on a copy, so the template item olMail is never sent.
             TempMailItem = olMail.Copy
 

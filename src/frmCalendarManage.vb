@@ -216,7 +216,6 @@ Public Class frmCalendarManage
                             Me.m_Body = strSQL
                         End If
                     End If
-                    ok = True
                 End If 'ActionID <= 0 (meaning it did not insert to the database)
             End If
 
