@@ -176,6 +176,8 @@ Partial Class AddinModule
 
                                             If HasUserProperty = False Then
                                                 oEmailHandler.HandleThisEmail(CType(Mi, Outlook.MailItem), "EVENT", True)
+                                                ' HandleThisEmail releases the item it is given.
+                                                o = Nothing
                                             Else
                                                 If TimeColumn = "[ReceivedTime]" Then
                                                     oEmailHandler.ManualReadUpdateLastProcessed(Mi.ReceivedTime, Mi.EntryID)
@@ -202,8 +204,10 @@ Partial Class AddinModule
                                         Loop
                                         olItemProps = Nothing
                                     End If
-                                    Do While Marshal.ReleaseComObject(o) > 0
-                                    Loop
+                                    If o IsNot Nothing Then
+                                        Do While Marshal.ReleaseComObject(o) > 0
+                                        Loop
+                                    End If
                                     o = Nothing
                                     Mi = Nothing
                                 End If
