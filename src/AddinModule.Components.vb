@@ -267,7 +267,6 @@ Partial Public Class AddinModule
         Dim i As Long
         Dim objNameSpace As Outlook._NameSpace = Nothing
         Dim myItem As Outlook._MailItem = Nothing
-        Dim myFolder As Outlook.MAPIFolder = Nothing
         Dim _recipients As Outlook.Recipients = Nothing
         Dim _reply As Outlook.Recipients = Nothing
         Dim oSqlCompact As New SQLCompact
@@ -316,6 +315,12 @@ Partial Public Class AddinModule
                     For Each _DataRow As DataRow In _DataSet.Tables(0).Rows
                         Dim isOK As Boolean = False
                         i = i + 1
+                        ' Nothing the last row held is carried on: its item, recipients and reply
+                        ' are released, and its sender is cleared.
+                        If Not myItem Is Nothing Then Marshal.ReleaseComObject(myItem)
+                        If Not _recipients Is Nothing Then Marshal.ReleaseComObject(_recipients)
+                        If Not _reply Is Nothing Then Marshal.ReleaseComObject(_reply)
+                        myItem = Nothing : _recipients = Nothing : _reply = Nothing : sSenderEmailAddress = ""
                         If Not frmProgress Is Nothing Then
                             frmProgress.HandleProgress(i, "Synchronizing ")
                         End If
@@ -352,10 +357,6 @@ Partial Public Class AddinModule
                                 'Cant use environ$("userprofile")
 
                                 myItem.SaveAs(s_FolderCloudSaveName & _MyFileName, Outlook.OlSaveAsType.olMSG) 'save item to folder
-                                ' The parent folder's name decides the direction. Only a folder
-                                ' named exactly "Inbox" counts as received. Any other folder,
-                                ' including a subfolder of the inbox, is recorded as Sent Items.
-                                myFolder = CType(myItem.Parent, Outlook.MAPIFolder)
                                 _recipients = myItem.Recipients
                                 If s_UseSenderEmailAddress = False Then
                                     Try
@@ -371,11 +372,10 @@ Partial Public Class AddinModule
                                 End If
 
 
-                                Dim myFolderName As String = myFolder.Name
+                                'Test if sent item is sent item: the item itself tells, in
+                                'whatever folder it lies and whatever that folder is called
 
-                                'Test if sent item is sent item
-
-                                If myFolderName = "Inbox" Then
+                                If Not New clsPropAccessor().IsSentItem(myItem) Then
 
 
                                     ' 1900-01-01 marks the date that does not apply. Received

@@ -267,9 +267,14 @@ Public Class CloudTests
         Dim mail = m_Cloud.App.DeliverMail("Bo Null", "bo@client.test", "pat@firm.test", "Never uploaded", "Body")
         Dim emailID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, EntryID, Subject) Values (21, 4, 1, 'Inbox', @EntryID, 'Never uploaded')", "@EntryID", mail.EntryID)
         Dim lostID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, EntryID, Subject) Values (22, 4, 1, 'Inbox', 'no-such-entry', 'Gone')")
+        ' A received mail the user filed into a folder of the Inbox is still a received one.
+        Dim inbox = m_Cloud.App.GetNamespace("MAPI").GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderInbox)
+        Dim filed = CType(m_Cloud.App.DeliverMail("Di Filed", "di@client.test", "pat@firm.test", "Filed away", "Body").Move(inbox.Folders.Add("Clients")), Microsoft.Office.Interop.Outlook.MailItem)
+        Dim filedID As Long = m_Cloud.Insert("Insert Into tblClientActionsEmails (ClientActionID, ClientID, EmpID, InFolder, EntryID, Subject) Values (24, 4, 1, 'Inbox', @EntryID, 'Filed away')", "@EntryID", filed.EntryID)
 
         m_Cloud.Addin.SendMessage(ConstantsIPC.WmSendFixNullEmails, IntPtr.Zero, IntPtr.Zero)
         Assert.True(Pump(Function() Local("Select ActionID From tblHandleEmailMoves Where EmailID = @EmailID", "@EmailID", emailID).Rows.Count = 1, 30), "no pending upload row")
+        Assert.True(Pump(Function() Local("Select InFolder From tblHandleEmailMoves Where EmailID = @EmailID And InFolder = 'Inbox'", "@EmailID", filedID).Rows.Count = 1, 30), "the filed mail was not queued as received")
 
         Assert.True(File.Exists(AddinModule.s_FolderCloudSaveName & emailID & ".msg") OrElse
                     File.Exists(Path.Combine(m_Cloud.Settings.MsgFolder, emailID & ".msg")))
