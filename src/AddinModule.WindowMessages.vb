@@ -655,10 +655,6 @@ Partial Public Class AddinModule
             Return True                 '' No global email...disable the timer
         End If
 
-        ' The subject is cleared before the done check, so a new global email can start whether or
-        ' not this one has finished.
-        s_GlobalEmailSubject = ""     '' clearing this allows another global email 
-
         ' Done needs both counts to reach the total. For example, with a count of 10, processed 10
         ' and sent 10 finish, but sent 9 returns False.
         If s_GlobalEmailCountProcessed >= s_GlobalEmailCount And s_GlobalEmailCount <= s_GlobalEmailCountSent Then
@@ -666,8 +662,10 @@ Partial Public Class AddinModule
             If s_GlobalEmailCount > 1 Then
                 MessageBox.Show("Successfully processed and sent all " & s_GlobalEmailCount.ToString & " Ixrenia Global Emails!", "Ixrenia Global Email", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
-            ' Counters are reset and the file deleted only once all emails are done, so a restart
-            ' does not pick up a finished run.
+            ' Subject and counters are reset and the file deleted only once all emails are done, so
+            ' the next tick keeps watching an unfinished run and a restart does not pick up a
+            ' finished one.
+            s_GlobalEmailSubject = ""     '' clearing this allows another global email 
             s_GlobalEmailCount = 0
             s_GlobalEmailCountProcessed = 0
             s_GlobalEmailCountSent = 0

@@ -214,6 +214,29 @@ Public Class TemplatesTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MassMailFollowUpWaitsForTheOutboxBeforeCounting()
+        Using f As New AddinFixture
+            Dim jx = OpenTemplate(f, 7, "1", "ann@smith.example", "2", "bob@jones.example")
+            jx.ThisItem.Subject = "Spring news"
+            Dim texts = f.AnswerMessageBoxes(DialogResult.OK)
+            InsertField(jx, "First Name")
+            MergeAndSend(f, jx)
+            Assert.True(f.PumpUntil(Function() f.Addin.TimerGlobalEmail.Enabled), "the follow-up was not armed")
+            ' One of them still waits in the Outbox at the first check, which then checks again later.
+            Dim waiting = CType(f.App.CreateItem(Olk.OlItemType.olMailItem), Olk.MailItem)
+            waiting.Subject = "Spring news"
+            waiting.Save()
+            waiting = CType(waiting.Move(f.Folder(Olk.OlDefaultFolders.olFolderOutbox)), Olk.MailItem)
+            f.Addin.TimerGlobalEmail.Interval = 50
+            Assert.True(f.PumpUntil(Function() f.Messages.Contains(ConstantsIPC.WmSendCheckGlobalEmail) AndAlso f.Addin.TimerGlobalEmail.Interval = 10000), "the follow-up was not armed again")
+            waiting.Delete()
+            f.Addin.TimerGlobalEmail.Interval = 50
+            Assert.True(f.PumpUntil(Function() texts.Count > 0), "the sent mail was not counted")
+            Assert.Contains(texts, Function(t) t.Contains("sent all 2"))
+        End Using
+    End Sub
+
     ' Rules the jobs rest on.
 
     <Fact>
