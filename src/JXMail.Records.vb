@@ -319,8 +319,8 @@ Partial Public Class JXMail
 
     ''' <summary>
     ''' Toggles between the merged preview and the template. Turning the preview on stores the body,
-    ''' locks editing controls and shows record 1. Turning it off restores the HTML body and, with
-    ''' several recipients, clears the addresses.
+    ''' locks editing controls and shows record 1. Turning it off restores the body, HTML or plain,
+    ''' and, with several recipients, clears the addresses.
     ''' </summary>
     Private Sub HandleMerge()
         HandleSecurityManager(1)
@@ -342,6 +342,8 @@ Partial Public Class JXMail
 
                     If m_ThisFormat = "HTML" Then
                         ThisItem.HTMLBody = m_MyDocument
+                    Else
+                        ThisItem.Body = m_MyDocument
                     End If
 
                     TSMerge.Checked = m_ImMerged

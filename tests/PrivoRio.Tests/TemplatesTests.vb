@@ -113,6 +113,25 @@ Public Class TemplatesTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub APlainTextPreviewTurnedOffGivesTheTemplateBack()
+        Using f As New AddinFixture
+            Dim jx = OpenTemplate(f, 7, "1", "ann@smith.example", "2", "bob@jones.example")
+            Dim mail = jx.ThisItem
+            InsertField(jx, "First Name")
+            mail.BodyFormat = Olk.OlBodyFormat.olFormatPlain
+            mail.Body = "Dear [[First Name]]"
+            ' The next field asked for finds the mail in plain text, as the box then says.
+            Dim texts = f.AnswerMessageBoxes(DialogResult.OK)
+            InsertField(jx, "City")
+            Assert.Contains(texts, Function(t) t.Contains("Plain Text"))
+            jx.TSMerge.PerformClick()
+            Assert.Contains("Dear Ann", mail.Body)
+            jx.TSMerge.PerformClick()
+            Assert.Contains("Dear [[First Name]]", mail.Body)
+        End Using
+    End Sub
+
     ''' <summary>Merge and Send to the two recipients.</summary>
     Private Sub MergeAndSend(f As AddinFixture, jx As JXMail)
         jx.TSMergeAndSend.PerformClick()
