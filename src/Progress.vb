@@ -185,8 +185,8 @@ Public Class Progress
                 If InitSync = "" Then
                     If Mode = "ByRule" Then
                         Mode = "Default"
-                        ' Reloads DT and Count from the database. If that returns no rows, DT and
-                        ' Count keep their previous values.
+                        ' Reloads DT and Count from the database. If that returns no rows or
+                        ' fails, DT is Nothing and the import does nothing.
                         CheckDbForContacts()
                         UltraStatusBar1.Panels(1).Text = "Importing " & Count & " Ixrenia Contacts...Please Wait"
                         BackgroundWorker1.RunWorkerAsync(DT)
@@ -251,6 +251,8 @@ Public Class Progress
             CurRow += 1
             worker.ReportProgress((CurRow / ContactsCount) * 100)
             ThisClientID = row.Item("ClientID")
+            ' A failed lookup must not leave the previous row's contacts in hand.
+            olItemsx = Nothing
             Try
                 olItems = ps_olMAPIFolder.Items  'Items is equivalent to Contacts
                 ' Matches on the custom "ID" user property, with ClientID compared as text.
@@ -584,6 +586,9 @@ Public Class Progress
                     BackgroundWorker1.RunWorkerAsync(DT)
                 End If
             End If
+            ' With no rows nothing runs, so the form is not left marked running and closes when
+            ' asked.
+            If Not BackgroundWorker1.IsBusy Then SetImRunning = False
         Else
             Me.Close()
         End If
@@ -591,11 +596,13 @@ Public Class Progress
 
     ''' <summary>
     ''' Fills DT and Count with the rows to import. Returns Count, or 0 when the connection or query
-    ''' fails. A connection failure also closes the form.
+    ''' fails. A connection failure also closes the form. Rows of an earlier phase are dropped
+    ''' first, so no rows leave DT Nothing and Count 0.
     ''' </summary>
     Function CheckDbForContacts()
         'get a list of all eligible contacts to import
         'and set the number to a public var So the routine that does the upload can use it
+        DT = Nothing : Count = 0
         Dim DS As DataSet = New DataSet
         Dim DA As SqlDataAdapter = New SqlDataAdapter
         Dim CMD As SqlCommand = Nothing
@@ -767,7 +774,8 @@ Public Class Progress
             ' The random number plus the current time makes the subject unique enough to find
             ' again. Dots from the random value are removed.
             Dim RandomSubject As String = "_" & Replace(Rnd() * 100000 & Format(Now, "DDMMYYYYHmmss"), ".", "")
-            ' The running flags are set before the test, and they stay set when it fails.
+            ' The running flags are set before the test and cleared again when it fails, so the
+            ' form can close.
             SetImRunning = True
             AddinModule.frmImportRunning = True
             olItems = ps_olMAPIFolder.Items
@@ -792,6 +800,8 @@ Public Class Progress
             If Not olItem Is Nothing Then olItem.Delete()
             rtn = True
         Catch ex As Exception
+            SetImRunning = False
+            AddinModule.frmImportRunning = False
             MessageBox.Show("You do not have the proper permissions for Ixrenia to interface with this contact folder!" & vbCrLf _
             & "Ask your system administrator to grant you permissions to this folder." & vbCrLf _
             & ex.Message, "Ixrenia Contacts", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -258,6 +258,28 @@ Public Class CloudContactsTests
         Assert.Equal("Cleo", CType(found.Item(1), Outlook.ContactItem).FirstName)
     End Sub
 
+    <Fact>
+    Public Sub WithNothingPushedTheImportRunsNothingAndCloses()
+        Call New SQLCompact().ExecuteSQL("Update tblOutlookContactsSync Set Processed = 1", Nothing)
+        Dim app As New Outlook.Application(Folder & "store")
+        AddinModule.s_IOutlookDataProvider = New EssentialsDataProvider
+        Dim running As Boolean = True
+        TestUiThread.RunForm(Function()
+                                 Dim frm As New Progress
+                                 frm.SetFolder(app.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts))
+                                 frm.SetOlApp(app)
+                                 frm.SetMode("Essentials")
+                                 frm.GooseImportEssentails()
+                                 frm.Show()
+                                 ' Closing a form still marked running asks whether to abort and stays open.
+                                 running = frm.SetImRunning
+                                 frm.SetImRunning = False
+                                 frm.Close()
+                                 Return frm
+                             End Function)
+        Assert.False(running)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         DuplexSyncProxy.ForceAbort()
         If Not Service.HasExited Then Service.Kill()
