@@ -442,6 +442,7 @@ Public Class HandleContacts
                 If DS.Tables(0).Rows.Count > 0 Then
                     MyDebug.HandleLogMsg("Message", "UpdateOutlookContacts", "Getting Contacts " & DS.Tables(0).Rows.Count)
                     secure.DisableOOMWarnings = True
+                    Dim RowFailed As Boolean = False
                     For Each DR As DataRow In DS.Tables(0).Rows
                         Dim Item As Outlook._ContactItem = Nothing
                         Try
@@ -475,7 +476,7 @@ Public Class HandleContacts
                                 HandleContactOutlook(Item, DR)
                             End If
                         Catch ex As Exception
-
+                            RowFailed = True
                         Finally
                             If Not Item Is Nothing Then
                                 Do While Marshal.ReleaseComObject(Item) > 0
@@ -488,9 +489,11 @@ Public Class HandleContacts
                                 Loop
                             End If
                         End Try
-                        ' This is the largest TS among all rows returned, including deletes. With
-                        ' TS values 10, 42 and 17, @TS becomes 42.
-                        If DR("TS") > HighestTaskTime Then
+                        ' Rows come oldest first, and @TS is the largest TS before the first row
+                        ' that failed, deletes included: with TS values 10, 17 and 42 all applied
+                        ' it becomes 42, and with 17 failing it stays 10, so the failed change and
+                        ' those after it stay queued for the next sync.
+                        If Not RowFailed AndAlso DR("TS") > HighestTaskTime Then
                             HighestTaskTime = DR("TS")
                         End If
 
@@ -1005,7 +1008,7 @@ Public Class HandleContacts
         Try
             ' Errors here are swallowed. MyFolder is released in the Finally whether or not
             ' anything was deleted.
-            Items = MyFolder.Items.Find("[restricted] = '" & Restricted & "'")
+            Items = MyFolder.Items.Restrict("[restricted] = '" & Restricted & "'")
             For Each Item In Items
                 Item.Delete()
             Next
