@@ -1059,7 +1059,7 @@ Public Class EssentialsDataProvider
     End Function
 
     Public Function ManageEmail_MoveToExistingAction(ByVal parameterCollection As Data.SqlClient.SqlParameterCollection) As Boolean Implements IOutlookDataProvider.ManageEmail_MoveToExistingAction
-        ' Returns True even when the call failed or no client was available.
+        ' Returns False when the call failed, and True when it ran or no client was available.
         Dim result As Boolean = True
         Try
             Dim SqlParams As SqlParameterModel() = FillParameterModel(parameterCollection)
@@ -1068,6 +1068,7 @@ Public Class EssentialsDataProvider
             End If
         Catch ex As Exception
             HandleException("Error", "ManageEmail_MoveToExistingAction", ex)
+            result = False
         End Try
         Return result
     End Function

@@ -348,6 +348,7 @@ Public Class IxreniaDataProvider
             Next
 
             Cmd.ExecuteNonQuery()
+            Return True
         Catch ex As Exception
             Call AddinModule.MyDebug.HandleLogMsg("Error", "ManageEmail_MoveToExistingAction", ex.Message)
         Finally

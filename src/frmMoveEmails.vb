@@ -271,6 +271,14 @@ Public Class frmMoveEmails
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Navigation is on only so that each DocumentText loads (through about:blank): a link, form,
+    ''' frame or script in the mail that would open another page is stopped.
+    ''' </summary>
+    Private Sub wbEmail_Navigating(ByVal sender As Object, ByVal e As WebBrowserNavigatingEventArgs) Handles wbEmail.Navigating
+        If e.Url.AbsoluteUri <> "about:blank" Then e.Cancel = True
+    End Sub
     Private Sub HandleHelp()
         Dim EnableGo As Boolean = False
 
@@ -492,7 +500,8 @@ Public Class frmMoveEmails
                         End If
                     ElseIf JobsToDo = "EXISTING" Then
                         NewActionID = Me.txtActionID.Text
-                        HandleExistingAction(DV(I).Row, NewActionID)
+                        ' A mail the database did not move keeps its old action's tags.
+                        If Not HandleExistingAction(DV(I).Row, NewActionID) Then Continue For
                     Else
                         NewActionID = 0
                         HandleRemoveFromAction(DV(I)("EmailID").ToString)
@@ -544,6 +553,7 @@ Public Class frmMoveEmails
 
                     End If
                 Catch ex As Exception
+                    AddinModule.MyDebug.HandleLogMsg("ERROR", "HandleTheMove", ex.Message & vbCrLf & ex.StackTrace)
                 End Try
             Next
             HandleCleanUp(m_ActionID, LastMailID)
@@ -609,17 +619,18 @@ Public Class frmMoveEmails
         Return ID
     End Function
 
-    Private Sub HandleExistingAction(ByVal DR As DataRow, ByVal NewActionID As Long)
+    Private Function HandleExistingAction(ByVal DR As DataRow, ByVal NewActionID As Long) As Boolean
         Try
             Dim param As SqlParameterCollection = AddinModule.DataProvider.GetSqlParameterCollection
             param.AddWithValue("@OrgActionID", DR("ClientActionID"))
             param.AddWithValue("@EmailID", DR("EmailID"))
             param.AddWithValue("@NewActionID", NewActionID)
 
-            AddinModule.DataProvider.ManageEmail_MoveToExistingAction(param)
+            Return AddinModule.DataProvider.ManageEmail_MoveToExistingAction(param)
         Catch ex As Exception
         End Try
-    End Sub
+        Return False
+    End Function
 
     Private Sub HandleRemoveFromAction(ByVal EmailID As Long)
         Try
