@@ -1081,10 +1081,11 @@ Public Class IxreniaDataProvider
             da.Fill(ds)
 
         Catch ex As Exception
+            AddinModule.MyDebug.HandleLogMsg("Error", "Calendar_Import", ex.Message)
+        Finally
             cn.Close()
             da.Dispose()
             cn.Dispose()
-            AddinModule.MyDebug.HandleLogMsg("Error", "Calendar_Import", ex.Message)
         End Try
         Return ds
     End Function
