@@ -13,9 +13,11 @@ Public Class clsPropAccessor
         ' PropertyAccessor is held as Object, so every later call on it is also late-bound through
         ' InvokeMember.
         Dim PA As Object = GetType(Outlook.AddressEntry).InvokeMember("PropertyAccessor", System.Reflection.BindingFlags.GetProperty, Nothing, Item, Nothing)
-        Dim SMTPAddress As String = GetMapiProperty(PA, MAPIPA.PR_SMTP_ADDRESS).ToString
+        ' The accessor is released before the value is read, so a missing property, which the
+        ' callers catch to keep the raw address, does not leave it held.
+        Dim SMTPAddress As Object = GetMapiProperty(PA, MAPIPA.PR_SMTP_ADDRESS)
         Marshal.ReleaseComObject(PA)
-        Return SMTPAddress
+        Return SMTPAddress.ToString
     End Function
     Public Function IsSentItem(ByVal Item As Microsoft.Office.Interop.Outlook.MailItem) As Boolean
         Dim ReturnValue As Boolean = False
@@ -113,8 +115,11 @@ Public Class clsPropAccessor
 
     Public Function GetAppointmentOwner(ByVal item As Microsoft.Office.Interop.Outlook.AppointmentItem) As String
         Dim PA As Object = GetType(Outlook.AppointmentItem).InvokeMember("PropertyAccessor", System.Reflection.BindingFlags.GetProperty, Nothing, item, Nothing)
-        Return GetMapiProperty(PA, MAPIPA.PR_SENT_REPRESENTING_EMAIL_ADDRESS).ToString
-
+        ' As in GetSMTPAddress: a missing property still throws, which the caller catches to use
+        ' the current user, and the accessor is released first.
+        Dim Owner As Object = GetMapiProperty(PA, MAPIPA.PR_SENT_REPRESENTING_EMAIL_ADDRESS)
+        Marshal.ReleaseComObject(PA)
+        Return Owner.ToString
 
     End Function
     ''' <summary>
