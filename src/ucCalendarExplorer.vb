@@ -105,15 +105,14 @@ Public Class ucCalendarExplorer
             Dim d1, d2 As Date
 
             ' The picked range is widened a day on each side: dtStart 5/10 and dtEnd 5/20 give
-            ' "5/9/yyyy 11:59 PM" to "5/21/yyyy 12:01 AM". Only the date parts of the pickers are
-            ' used.
+            ' 5/9 11:59 PM to 5/21 12:01 AM. Only the date parts of the pickers are used.
             d1 = Me.dtEnd.Value
             d1 = d1.AddDays(1) 'needs to be end of next day
             d2 = Me.dtStart.Value
             d2 = d2.AddDays(-1) 'start the day before
-            ' The strings are always built month/day/year, whatever the user's regional settings.
-            sEnd = CStr(d1.Month) + "/" + CStr(d1.Day) + "/" + CStr(d1.Year) + " 12:01 AM"
-            sStart = CStr(d2.Month) + "/" + CStr(d2.Day) + "/" + CStr(d2.Year) + " 11:59 PM"
+            ' The strings take the user's regional short date and time, as Restrict reads them.
+            sEnd = d1.Date.AddMinutes(1).ToString("g")
+            sStart = d2.Date.AddHours(23).AddMinutes(59).ToString("g")
 
             If olMAPIFolder.DefaultItemType = Outlook.OlItemType.olAppointmentItem Then
                 Dim filter As String = ""
