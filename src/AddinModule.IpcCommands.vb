@@ -612,13 +612,14 @@ Partial Public Class AddinModule
 			DS.Dispose()
 			HandleSecurityManager(False)
 			' These class-level fields are reused across commands, so every runtime-callable
-			' wrapper reference to them is dropped here. The local wrappers below are released
-			' once.
-			If olMAPIFolder IsNot Nothing Then Do : Loop While ReleaseComObject(olMAPIFolder) > 0
-			If olMailItem IsNot Nothing Then Do : Loop While ReleaseComObject(olMailItem) > 0
-			If olContactItem IsNot Nothing Then Do : Loop While ReleaseComObject(olContactItem) > 0
-			If olAppointmentItem IsNot Nothing Then Do : Loop While ReleaseComObject(olAppointmentItem) > 0
-			If olNameSpace IsNot Nothing Then Do : Loop While ReleaseComObject(olNameSpace) > 0
+			' wrapper reference to them is dropped here and the field cleared, so a later command
+			' that does not set it again does not release it twice. The local wrappers below are
+			' released once.
+			If olMAPIFolder IsNot Nothing Then Do : Loop While ReleaseComObject(olMAPIFolder) > 0 : olMAPIFolder = Nothing
+			If olMailItem IsNot Nothing Then Do : Loop While ReleaseComObject(olMailItem) > 0 : olMailItem = Nothing
+			If olContactItem IsNot Nothing Then Do : Loop While ReleaseComObject(olContactItem) > 0 : olContactItem = Nothing
+			If olAppointmentItem IsNot Nothing Then Do : Loop While ReleaseComObject(olAppointmentItem) > 0 : olAppointmentItem = Nothing
+			If olNameSpace IsNot Nothing Then Do : Loop While ReleaseComObject(olNameSpace) > 0 : olNameSpace = Nothing
 			If userProperty IsNot Nothing Then ReleaseComObject(userProperty)
 			If userProperties IsNot Nothing Then ReleaseComObject(userProperties)
 			If tmpitems IsNot Nothing Then ReleaseComObject(tmpitems)
