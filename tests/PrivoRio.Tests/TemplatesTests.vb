@@ -225,24 +225,9 @@ Public Class TemplatesTests
             Dim texts = f.AnswerMessageBoxes(DialogResult.OK)
             InsertField(jx, "First Name")
             MergeAndSend(f, jx)
-            ' The send form closes and arms the follow-up timer; message 13 then counts the mail.
+            ' The send form closes and arms the follow-up timer; message 13 then counts the mail. One
+            ' of them still waits in the Outbox at the first check, which then checks again later.
             Assert.True(f.PumpUntil(Function() f.Addin.TimerGlobalEmail.Enabled), "the follow-up was not armed")
-            f.Addin.TimerGlobalEmail.Interval = 50
-            Assert.True(f.PumpUntil(Function() f.Messages.Contains(ConstantsIPC.WmSendCheckGlobalEmail) AndAlso texts.Count > 0), "the sent mail was not counted")
-            Assert.Contains(texts, Function(t) t.Contains("sent all 2"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub MassMailFollowUpWaitsForTheOutboxBeforeCounting()
-        Using f As New AddinFixture
-            Dim jx = OpenTemplate(f, 7, "1", "ann@smith.example", "2", "bob@jones.example")
-            jx.ThisItem.Subject = "Spring news"
-            Dim texts = f.AnswerMessageBoxes(DialogResult.OK)
-            InsertField(jx, "First Name")
-            MergeAndSend(f, jx)
-            Assert.True(f.PumpUntil(Function() f.Addin.TimerGlobalEmail.Enabled), "the follow-up was not armed")
-            ' One of them still waits in the Outbox at the first check, which then checks again later.
             Dim waiting = CType(f.App.CreateItem(Olk.OlItemType.olMailItem), Olk.MailItem)
             waiting.Subject = "Spring news"
             waiting.Save()
