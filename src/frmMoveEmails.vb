@@ -504,7 +504,8 @@ Public Class frmMoveEmails
                         If Not HandleExistingAction(DV(I).Row, NewActionID) Then Continue For
                     Else
                         NewActionID = 0
-                        HandleRemoveFromAction(DV(I)("EmailID").ToString)
+                        ' A mail the database did not remove keeps its action's tags.
+                        If Not HandleRemoveFromAction(DV(I)("EmailID").ToString) Then Continue For
 
                         itemp = MailItem.UserProperties
                         If Not itemp.Item(AddinModule.s_TokenName) Is Nothing Then
@@ -632,16 +633,17 @@ Public Class frmMoveEmails
         Return False
     End Function
 
-    Private Sub HandleRemoveFromAction(ByVal EmailID As Long)
+    Private Function HandleRemoveFromAction(ByVal EmailID As Long) As Boolean
         Try
             Dim param As New SqlParameter
             param.ParameterName = "@EmailID"
             param.Value = EmailID
 
-            AddinModule.DataProvider.ManageEmail_RemoveFromAction(param)
+            Return AddinModule.DataProvider.ManageEmail_RemoveFromAction(param)
         Catch ex As Exception
         End Try
-    End Sub
+        Return False
+    End Function
 
     Private Sub HandleCleanUp(ByVal ActionID As Long, ByVal LastEmailID As Long)
         Try
