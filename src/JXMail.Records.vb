@@ -553,6 +553,7 @@ Partial Public Class JXMail
 
                 HandleButtons(True)
                 TabControl1.Enabled = True
+                TS.Enabled = True
                 Cursor.Current = Cursors.Default
 
                 If SendSuccess Then

@@ -258,6 +258,21 @@ Public Class TemplatesTests
         End Using
     End Sub
 
+    ' An address Outlook cannot resolve stops Merge and Send before anything is sent, and the
+    ' toolbar is given back, so that the user can correct it and send again.
+    <Fact>
+    Public Sub AnUnresolvedAddressStopsTheSendAndGivesTheToolbarBack()
+        Using f As New AddinFixture
+            Dim jx = OpenTemplate(f, 7, "1", "ann@smith.example")
+            jx.ThisItem.To = "Nobody Known"
+            Dim texts = f.AnswerMessageBoxes(DialogResult.OK)
+            jx.TSMergeAndSend.PerformClick()
+            Assert.Contains(texts, Function(t) t.Contains("'Nobody Known' is invalid"))
+            Assert.Equal(0, f.Folder(Olk.OlDefaultFolders.olFolderSentMail).Items.Count)
+            Assert.True(jx.TS.Enabled)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SavingTwiceKeepsOneFontRowPerField()
         Using f As New AddinFixture
