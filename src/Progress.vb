@@ -301,6 +301,11 @@ Public Class Progress
             Finally
                 If Not olContItem Is Nothing Then Marshal.ReleaseComObject(olContItem)
                 If Not olItms Is Nothing Then Marshal.ReleaseComObject(olItms)
+                ' Each row fetches its own items, filter and properties, so they are released with it.
+                If Not olItemsx Is Nothing Then Marshal.ReleaseComObject(olItemsx) : olItemsx = Nothing
+                If Not olItems Is Nothing Then Marshal.ReleaseComObject(olItems) : olItems = Nothing
+                If Not olUserProperty Is Nothing Then Marshal.ReleaseComObject(olUserProperty) : olUserProperty = Nothing
+                If Not olAllProps Is Nothing Then Marshal.ReleaseComObject(olAllProps) : olAllProps = Nothing
             End Try
             ' The timestamp column depends on the provider: TS for the CRM provider, TableTS for
             ' the local sync table. TimeStamp is Shared, so it only ever rises across runs in the
@@ -496,7 +501,10 @@ Public Class Progress
                         olAllProps = olContact.UserProperties
                         If olAllProps.Item("ID") Is Nothing Then   'contact is not in ixrenia
                             HandleContacts.HandleContactJX(olContact, False)
+                        Else
+                            Marshal.ReleaseComObject(olContact) 'HandleContactJX releases the contacts it is given
                         End If
+                        Marshal.ReleaseComObject(olAllProps) : olAllProps = Nothing : olContact = Nothing
                     End If
                 Next vIdx
             End If
