@@ -459,7 +459,9 @@ Public Class Progress
                                             LastEntryID = olContact.EntryID
                                             ' A False result clears LastEntryID, so the Finally
                                             ' block writes no new queue stamp for this run.
-                                            If Not HandleContacts.HandleContactJX(olContact, True) Then LastEntryID = "" : Exit Do
+                                            Dim Sent As Boolean = HandleContacts.HandleContactJX(olContact, True)
+                                            olContact = Nothing 'HandleContactJX has released it, so the Finally block must not
+                                            If Not Sent Then LastEntryID = "" : Exit Do
                                         End If
                                     End If
                                 Next vIdx
