@@ -251,8 +251,6 @@ Public Class Progress
             CurRow += 1
             worker.ReportProgress((CurRow / ContactsCount) * 100)
             ThisClientID = row.Item("ClientID")
-            ' A failed lookup must not leave the previous row's contacts in hand.
-            olItemsx = Nothing
             Try
                 olItems = ps_olMAPIFolder.Items  'Items is equivalent to Contacts
                 ' Matches on the custom "ID" user property, with ClientID compared as text.
